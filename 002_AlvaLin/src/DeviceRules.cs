@@ -1,0 +1,122 @@
+using System;
+using System.IO;
+using GeoFramework.Gps.Emulators;
+using GeoFramework;
+using ZalleRex;
+using GeoFramework.IO;
+
+namespace AlvaLin
+{
+    #region Device Abstraction
+
+    /// <summary>
+    /// Default device rules: a live receiver whose time delta counts as stable at once and whose
+    /// timestamps are valid.
+    /// </summary>
+    public class DeviceRules
+    {
+        /// <summary>
+        /// Offset of satellite time minus device time, used when judging fix age.
+        /// </summary>
+        protected TimeSpan D0SatLocal = TimeSpan.Zero;
+
+        public virtual void ResetDevice()
+        {
+            this.D0SatLocal = TimeSpan.Zero;
+        }
+
+        public virtual bool TimeDeltaStable()
+        {
+            return true;
+        }
+
+        public virtual void FixFoundCallback(PositionEventArgs e)
+        {
+        }
+
+        public virtual bool HasValidTimestamps()
+        {
+            return true;
+        }
+
+        /// <summary>
+        /// This version returns a GpsStream.  Subclasses should use different streams.
+        /// </summary>
+        public virtual Stream CreateNMEAStream()
+        {
+            return new GpsStream();
+        }
+
+        public TimeSpan GetTimeDelta()
+        {
+            return D0SatLocal;
+        }
+    }
+
+
+    public class EmptyDeviceRules : DeviceRules
+    {
+        
+        public override Stream CreateNMEAStream()
+        {
+            return null;
+        }
+
+        public override bool HasValidTimestamps()
+        {
+            return false;
+        }
+    }
+
+
+    /// <summary>
+    /// Trusts the time delta only after more than two consecutive fixes whose offsets differ by
+    /// under 1 second.
+    /// </summary>
+    public class HTCDeviceRules : DeviceRules
+    {
+        private int StableQueueFixes;
+        private int RequiredStableFixes;
+
+        public HTCDeviceRules()
+        {
+            this.ResetDevice();
+        }
+
+        public override void ResetDevice()
+        {
+            base.ResetDevice();
+            this.StableQueueFixes = 0;
+            this.RequiredStableFixes = 2;
+        }
+
+        public override void FixFoundCallback(PositionEventArgs e)
+        {
+            DateTime gpsTime = e.PositionTimeStamp;
+            DateTime deviceTime = DateTime.Now;
+            TimeSpan delta = gpsTime.Subtract(deviceTime);
+
+            // A zero offset means no fix has been seen yet since the last reset.
+            if (D0SatLocal.CompareTo(TimeSpan.Zero) == 0)
+            {
+                D0SatLocal = delta; // first sentence ?
+            }
+            else
+            {
+                // take the sentence into account it if it does not differ more than 1 sec from the last one
+                if (Math.Abs(delta.Subtract(D0SatLocal).TotalMilliseconds) < 1000)
+                {
+                    // Unstable fixes do not reset the count; they only replace the stored offset.
+                    this.StableQueueFixes += 1;
+                }
+                D0SatLocal = delta;
+            }
+        }
+
+        public override bool TimeDeltaStable()
+        {
+            return this.StableQueueFixes > this.RequiredStableFixes;
+        }
+    }
+    #endregion
+}

@@ -1,0 +1,5 @@
+Public Interface IJob
+
+    Sub Execute()
+
+End Interface

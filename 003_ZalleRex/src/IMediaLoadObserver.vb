@@ -1,0 +1,5 @@
+Public Interface IMediaLoadObserver
+
+    Sub NotifyMediaAvailable()
+
+End Interface

@@ -1,0 +1,64 @@
+using AWEClientLibrary.WorldModel;
+using System.Collections;
+
+using GeoFramework;
+using ZalleRex;
+
+namespace GPSMission
+{
+	/// <summary>
+	/// Orders world objects nearest first, measuring from the position given at construction.
+	/// </summary>
+	public class WODistanceComparer:IComparer
+	{
+		private TemporaryPosition pos;
+		private Hashtable cache = new Hashtable();
+		
+		private double getDistance(WorldObject obj)
+		{
+			// Distances are cached by object ID and never refreshed, so each comparer only serves
+			// one sort at one position.
+			if( cache[obj.GetID()] != null )
+			{
+				return (double)cache[obj.GetID()];
+			}
+			
+			double dist;
+			
+			Distance d = pos.DistanceTo(obj.GetPosition());
+			dist = d.ToMeters().Value;
+			
+			cache.Add(obj.GetID(), dist);
+			
+			return dist;
+		}
+		
+		public WODistanceComparer(TemporaryPosition position)
+		{
+			pos = position;
+		}
+		
+		public int Compare(object objx, object objy)
+		{
+			if( (objx is WorldObject) && (objy is WorldObject ) )
+			{
+				WorldObject x = (WorldObject)objx;
+				WorldObject y = (WorldObject)objy;
+				double d1 = this.getDistance(x);
+				double d2 = this.getDistance(y);
+				
+				// Equal distances return 1, never 0, so tied objects have no defined order.
+				if( d1 < d2 )
+				{
+					return -1;
+				}
+				else
+				{
+					return 1;
+				}
+			}
+			// Any pair where either item is not a world object compares as equal.
+			return 0;
+		}
+	}
+}

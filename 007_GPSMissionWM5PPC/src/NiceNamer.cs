@@ -1,0 +1,119 @@
+using System;
+using AWEClientLibrary.WorldModel;
+using AWEClientLibrary.Types;
+using GPSMission;
+
+namespace GPSMissionWM5PPC
+{
+	/// <summary>
+	/// This class generates a nice name for every world object that's to be shown in a
+	/// playground bar.
+	/// </summary>
+	public class NiceNamer
+	{
+		string headline;
+		public string Headline
+		{
+			get { return headline; }
+		}
+
+		string subline;
+		public string Subline
+		{
+			get { return subline; }
+		}
+
+		ILocatable target;
+
+		/// <summary>
+		/// Creates a nice name.
+		/// </summary>
+		/// <param name="lo">A world object for which a description is to be generated.</param>
+		public NiceNamer(ILocatable lo)
+		{
+			target = lo;
+
+			if(lo == null)
+			{
+				SetBothLines("---", "no selection");
+				return;
+			}
+			else if(lo.GetTypeInfo() == ILocatable.LocatableType.WorldObject) // the object is some arbitrary world object
+			{
+				WorldObject WObj = (WorldObject) lo;
+
+
+        if(WObj.GetItemType().HasType(TypeSystem.GetWOType("QUESTENTRY")))
+          SetHeadlineAsName("Mission entry point.");
+
+        else if(WObj.GetItemType().HasType(TypeSystem.GetWOType(TypeSystem.GOLD_ID)))  // a gold heap
+					SetHeadlineAsName("A heap of gold.");
+				
+        else if(WObj.GetItemType().HasType(TypeSystem.GetWOType("PC")))	// a player
+					SetHeadlineAsName("Another player.");
+
+        else if(WObj.GetItemType().HasType(TypeSystem.GetWOType("PHOTOTASK")))	// a photo task
+					SetBothLines("Photo spot", "Take a photo here.");    
+        
+        else	// some other wo
+					SetHeadlineAsName(WObj.GetItemType().ToString());
+        
+			}
+
+			// QuestCheckpoint and AbstractLocation objects are also cast to MessageModel here, so
+			// they must be MessageModel instances.
+			if(lo.GetTypeInfo() == ILocatable.LocatableType.MessageModel ||
+				 lo.GetTypeInfo() == ILocatable.LocatableType.QuestCheckpoint ||
+				 lo.GetTypeInfo() == ILocatable.LocatableType.AbstractLocation ) // the world object is a waymark or a checkpoint
+			{
+				MessageModel messageModel = (MessageModel) lo;
+        
+				// checkpoint symbols
+				if(messageModel.Type == MessageModel.MessageType.QuestCheckpoint) {
+					SetBothLines("Checkpoint", "");
+          return;
+        }
+        
+				// waymark symbols
+				if(messageModel.Type == MessageModel.MessageType.QuestWaymark) {
+          SetBothLines("Waymark", "");
+          return;
+        }
+			}		
+		}
+
+		/// <summary>
+		/// Sets the name and the subline to the values given in the parameters.
+		/// </summary>
+		/// <param name="subline">what goes into the second line</param>
+		private void SetHeadlineAsName(string subline)
+		{
+			if(target.GetNiceName() != null && target.GetNiceName() != "")
+			{
+				headline = target.GetNiceName();
+				this.subline = subline;
+
+				if(target.GetNiceName().Length > 10)
+				{
+					headline = target.GetNiceName().Substring(0,10)+ "...";
+				}
+			}
+			else
+			{
+				headline = subline;
+				this.subline = "";
+			}
+		}
+
+		/// <summary>
+		/// Sets the field headline and subline.
+		/// </summary>
+		/// <param name="headline">what goes into the first line</param>
+		/// <param name="subline">what goes into the second line</param>
+		private void SetBothLines(string headline, string subline)
+		{
+			this.headline = headline;
+			this.subline = subline;
+		}
+	}
+}
