@@ -8,7 +8,7 @@ Public Class LocalDirectoryManager
     ''' <summary>
     ''' Directory of the executing assembly's CodeBase.
     ''' </summary>
-    Public Shared InstallationDirectory As String = Path.GetDirectoryName([Assembly].GetExecutingAssembly().GetName().CodeBase())
+    Public Shared InstallationDirectory As String = Path.GetDirectoryName(New Uri([Assembly].GetExecutingAssembly().GetName().CodeBase()).LocalPath)
 
     ''' <summary>
     ''' Creation errors are swallowed. The path is returned even if the directory could not be made.

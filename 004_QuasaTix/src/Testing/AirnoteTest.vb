@@ -13,7 +13,7 @@ Namespace Testing
 ''' second reads the airnotes model back.
 ''' </summary>
 Public Class AirnoteTest
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     Private RunCount As Integer = 0
 

@@ -12,7 +12,7 @@ Namespace Testing
 ''' reads the character model.
 ''' </summary>
 Public Class CharacterTest
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     Private RunCount As Integer = 0
 

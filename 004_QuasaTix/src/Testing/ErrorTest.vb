@@ -11,7 +11,7 @@ Namespace Testing
 ''' Two-call test: the first call loads errortest.xml and triggers a position update.
 ''' </summary>
 Public Class ErrorTest
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     Private RunCount As Integer = 0
 

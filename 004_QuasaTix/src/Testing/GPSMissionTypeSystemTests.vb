@@ -10,7 +10,7 @@ Namespace Testing
 ''' Single-call test of type relations.
 ''' </summary>
 Public Class GPSMissionTypeSystemTests
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     Private RunOnce As Boolean = False
 

@@ -11,7 +11,7 @@ Namespace Testing
 ''' Two-call test: the first call loads envtest1.xml, the second queries the environment model.
 ''' </summary>
 Public Class GetClosestTest
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     Private RunCount As Integer = 0
 

@@ -12,7 +12,7 @@ Namespace Testing
 ''' Two-call test: the first call loads invtest1.xml, the second reads the inventory model.
 ''' </summary>
 Public Class InventoryTest1
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     Private RunCount As Integer = 0
 

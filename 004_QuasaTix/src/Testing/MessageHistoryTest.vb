@@ -13,7 +13,7 @@ Namespace Testing
 ''' </summary>
 ''' <remarks></remarks>
 Public Class MessageHistoryTest
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     ''' <summary>
     ''' Stage counter: one stage per Run call, done after four calls.

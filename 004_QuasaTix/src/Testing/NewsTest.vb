@@ -13,7 +13,7 @@ Namespace Testing
 ''' </summary>
 ''' <remarks></remarks>
 Public Class NewsTest1
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     ''' <summary>
     ''' Two-call test: the first call loads newstest1.xml, the second reads the news list.
@@ -59,7 +59,7 @@ End Class
 ''' </summary>
 ''' <remarks></remarks>
 Public Class NewsTest2
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     ''' <summary>
     ''' Same as NewsTest1 but with newstest2.xml.
@@ -105,7 +105,7 @@ End Class
 ''' </summary>
 ''' <remarks></remarks>
 Public Class NewsTest3
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     ''' <summary>
     ''' Four-call test that loads newstest1.xml, then newstest2.xml, then newstest3.xml to compare

@@ -14,7 +14,7 @@ Namespace Testing
 ''' </summary>
 ''' <remarks></remarks>
 Public Class ParserPerformanceTest
-    Inherits AWEClientLibrary.Testing.Test
+    Inherits Test
 
     ''' <summary>
     ''' The test runs in a single Run call.

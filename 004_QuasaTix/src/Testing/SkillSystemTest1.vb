@@ -31,9 +31,9 @@ Namespace Testing
 
 		Private Sub TestSingleSkill()
 			Dim fireball As Skill = ReadSingleSkillTestFile("single-skill.xml")
-			' Expected values in parameter order: points 7, Sorcery, level 1, the five attributes
+			' Expected values in parameter order: points 7, SCHOLASTICS, level 1, the five attributes
 			' 0, guilds 0, inquisition 0, scholastics 3, action "fireball".
-			AssertSkillData(fireball, "fireball", "Die Luft um Deinen Gegner verbrennt in einer tödlichen Explosion.", 7, PlayerAttributeMaster.Schools.Sorcery, 1, 0, 0, 0, 0, 0, 0, 0, 3, "fireball")
+			AssertSkillData(fireball, "fireball", "Die Luft um Deinen Gegner verbrennt in einer tödlichen Explosion.", 7, PlayerAttributeMaster.Schools.SCHOLASTICS, 1, 0, 0, 0, 0, 0, 0, 0, 3, "fireball")
 		End Sub
 
 		Private Sub TestSkillSet()
@@ -46,42 +46,42 @@ Namespace Testing
 			Skills.ClearFilter()
 			For Each currentSkill As Skill In Skills
 				If count = 0 Then
-					AssertSkillData(currentSkill, "fireball", "Die Luft um Deinen Gegner verbrennt in einer tödlichen Explosion.", 7, PlayerAttributeMaster.Schools.Sorcery, 1, 0, 0, 0, 0, 0, 0, 0, 3, "fireball")
+					AssertSkillData(currentSkill, "fireball", "Die Luft um Deinen Gegner verbrennt in einer tödlichen Explosion.", 7, PlayerAttributeMaster.Schools.SCHOLASTICS, 1, 0, 0, 0, 0, 0, 0, 0, 3, "fireball")
 				End If
 
 				If count = 1 Then
-					AssertSkillData(currentSkill, "fart_deadly", "Lähmende Gase entweichen Deinem Rektalslot.", 3, PlayerAttributeMaster.Schools.Monk, 0, 0, 0, 0, 0, 0, 1, 2, 1, "fart")
+					AssertSkillData(currentSkill, "fart_deadly", "Lähmende Gase entweichen Deinem Rektalslot.", 3, PlayerAttributeMaster.Schools.INQUISITION, 0, 0, 0, 0, 0, 0, 1, 2, 1, "fart")
 				End If
 
 				If count = 2 Then
-					AssertSkillData(currentSkill, "healing", "Automatische Heilung.", 0, PlayerAttributeMaster.Schools.Monk, 2, 0, 0, 0, 0, 0, 1, 3, 1, "")
+					AssertSkillData(currentSkill, "healing", "Automatische Heilung.", 0, PlayerAttributeMaster.Schools.INQUISITION, 2, 0, 0, 0, 0, 0, 1, 3, 1, "")
 				End If
 				count = count + 1
 			Next
 			' Lookup by id must return the same data as enumeration.
-			AssertSkillData(Skills.GetSkill("fart_deadly"), "fart_deadly", "Lähmende Gase entweichen Deinem Rektalslot.", 3, PlayerAttributeMaster.Schools.Monk, 0, 0, 0, 0, 0, 0, 1, 2, 1, "fart")
+			AssertSkillData(Skills.GetSkill("fart_deadly"), "fart_deadly", "Lähmende Gase entweichen Deinem Rektalslot.", 3, PlayerAttributeMaster.Schools.INQUISITION, 0, 0, 0, 0, 0, 0, 1, 2, 1, "fart")
 
-			testfilter = New SchoolFilter(PlayerAttributeMaster.Schools.None)
+			testfilter = New SchoolFilter(PlayerAttributeMaster.Schools.ILLEGAL)
 			Skills.SetFilter(testfilter)
-			' Count restarts so it reflects only skills passing the None filter.
+			' Count restarts so it reflects only skills passing the ILLEGAL filter.
 			count = 0
 
 			For Each currentSkill As Skill In Skills
 				count = count + 1
 			Next
 
-			' Under the Monk filter, fireball (Sorcery) is skipped, so fart_deadly comes first and
+			' Under the INQUISITION filter, fireball (SCHOLASTICS) is skipped, so fart_deadly comes first and
 			' healing second.
-			testfilter = New SchoolFilter(PlayerAttributeMaster.Schools.Monk)
+			testfilter = New SchoolFilter(PlayerAttributeMaster.Schools.INQUISITION)
 			Skills.SetFilter(testfilter)
 			count = 0
 			For Each currentSkill As Skill In Skills
 				If count = 0 Then
-					AssertSkillData(currentSkill, "fart_deadly", "Lähmende Gase entweichen Deinem Rektalslot.", 3, PlayerAttributeMaster.Schools.Monk, 0, 0, 0, 0, 0, 0, 1, 2, 1, "fart")
+					AssertSkillData(currentSkill, "fart_deadly", "Lähmende Gase entweichen Deinem Rektalslot.", 3, PlayerAttributeMaster.Schools.INQUISITION, 0, 0, 0, 0, 0, 0, 1, 2, 1, "fart")
 				End If
 
 				If count = 1 Then
-					AssertSkillData(currentSkill, "healing", "Automatische Heilung.", 0, PlayerAttributeMaster.Schools.Monk, 2, 0, 0, 0, 0, 0, 1, 3, 1, "")
+					AssertSkillData(currentSkill, "healing", "Automatische Heilung.", 0, PlayerAttributeMaster.Schools.INQUISITION, 2, 0, 0, 0, 0, 0, 1, 3, 1, "")
 				End If
 				count = count + 1
 			Next

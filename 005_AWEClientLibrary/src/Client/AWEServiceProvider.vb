@@ -1,5 +1,3 @@
-Imports AWEClientLibrary.Client.ICommandQueueClient
-Imports AWEClientLibrary.Client.WorldServer
 Imports AWEClientLibrary.Protocol.CommandQueueInterpreter
 
 Namespace Client

@@ -614,7 +614,7 @@ Public Class CommandQueueClient
         ' After applying the NetworkStatus, determine whether the server denied access
         '
         If Not lastError Is Nothing Then
-            Dim errorText As String = lastError.Message
+            Dim errorText As String = lastError.Message?.MessageText
             ' Only error code 2 counts as refused access. Any other code still leads to the
             ' not-logged-in notice with the flag False.
             serverRefusedAccess = (lastError.Code = 2)

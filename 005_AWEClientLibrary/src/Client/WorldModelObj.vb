@@ -33,11 +33,11 @@ Namespace Client
         Public Function WorldGetWO(ByVal id As String) As WorldModel.WorldObject
             Dim result As WorldModel.WorldObject = Nothing
             If Inv IsNot Nothing Then
-                result = Inv.CarriedObjects.GetObj(id)
+                result = Inv.CarriedObjects.GetWO(id)
             End If
             If result Is Nothing Then
                 If Env IsNot Nothing Then
-                    result = Env.WorldObjects.GetObj(id)
+                    result = Env.WorldObjects.GetWO(id)
                 End If
             End If
             Return result
