@@ -29,6 +29,7 @@ Public Class LocalDirectoryManager
 
         Dim SubDir As New DirectoryInfo(localSubdirectory)
         Dim Files As System.IO.FileInfo() = SubDir.GetFiles()
+        Array.Sort(Files, Function(a, b) a.LastWriteTime.CompareTo(b.LastWriteTime))
         Dim SizeBytes As Long = FileListSize(Files)
 
         ' Bytes to free. For example, 5,000,000 on disk with a 3,000,000 limit gives 2,000,000. At
@@ -38,7 +39,7 @@ Public Class LocalDirectoryManager
         Dim DeletedBytes As Long = 0,obsoleteFile As FileInfo
         Dim fileEnumerator As IEnumerator = Files.GetEnumerator()
 
-        ' Files are taken in GetFiles order, not by age. The loop stops once enough bytes are
+        ' Files are taken oldest first. The loop stops once enough bytes are
         ' freed or the list ends.
         While fileEnumerator.MoveNext() And DeletedBytes < TotalSizeBytes
             obsoleteFile = CType(fileEnumerator.Current, FileInfo)
