@@ -316,7 +316,7 @@ namespace Radar
 				echoBitmap = skin.redEcho;
                 // The target type picks a skin bitmap. Types not listed keep the plain red echo,
                 // or the plain blue echo for unselected ones.
-                if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.WORLDOBJECT)
+                if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.WorldObject)
 				{
                     WorldObject wo = e.GetTarget() as WorldObject;
                     // The checks run in order, so an object carrying several of these types gets
@@ -338,18 +338,18 @@ namespace Radar
 						echoBitmap = skin.itemEchoActive;
 					}
 				}
-                else if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.MESSAGE)
+                else if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.QuestMessage)
                 {
                     MessageModel msg = e.GetTarget() as MessageModel;
-                    if (msg.Type == MessageModel.MessageType.CIRCLE)
+                    if (msg.Type == MessageModel.MessageType.RIDDLE_LOC)
                     {
-                        // A CIRCLE message also gets a red ring, drawn at four times the bitmap
+                        // A location riddle also gets a red ring, drawn at four times the bitmap
                         // size and centered on the echo.
                         shockwave = true;
                     }
                     echoBitmap = skin.questEchoActive;
                 }
-                else if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.AIRNOTE)
+                else if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.Airnote)
                 {
                     echoBitmap = skin.airnoteEchoActive;
                 }
@@ -357,7 +357,7 @@ namespace Radar
 			else
 			{
 				echoBitmap = skin.blueEcho;
-                if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.WORLDOBJECT)
+                if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.WorldObject)
 				{
                     WorldObject wo = e.GetTarget() as WorldObject;
                     if (wo.GetItemType().HasType(TypeSystem.GetWOType("PC")))
@@ -377,16 +377,16 @@ namespace Radar
 						echoBitmap = skin.itemEchoInactive;
 					}
 				}
-                else if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.MESSAGE)
+                else if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.QuestMessage)
                 {
                     MessageModel msg = e.GetTarget() as MessageModel;
-                    if (msg.Type == MessageModel.MessageType.CIRCLE)
+                    if (msg.Type == MessageModel.MessageType.RIDDLE_LOC)
                     {
                         shockwave = true;
                     }
                     echoBitmap = skin.questEchoInactive;
                 }
-                else if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.AIRNOTE)
+                else if (e.GetTarget().GetTypeInfo() == ILocatable.LocatableType.Airnote)
                 {
                     echoBitmap = skin.airnoteEchoInactive;
                 }
@@ -581,7 +581,7 @@ namespace Radar
 				if (pcModel != null)
 				{
 					// The player's own object is filtered out below by comparing ids.
-					pcID = ((WorldObject)pcModel.GetStandardCharacter()).GetID();
+					pcID = ((WorldObject)pcModel.GetStandardCharacter()).GetId();
 				}
 				if (worldObjects != null)
 				{
@@ -595,7 +595,7 @@ namespace Radar
 							mayShow=false;
 						}
 						//don't show player
-						if (mayShow && (pcModel != null) && (wo.GetID().Equals(pcID)))
+						if (mayShow && (pcModel != null) && (wo.GetId().Equals(pcID)))
 						{
 							mayShow = false;
 						}

@@ -242,7 +242,7 @@ namespace SeldeTor
     internal class BitmapResourceHelper
     {
         /// <summary>
-        /// name for the resource, MUST be e.g. "foldername.filename-without-extension".
+        /// The manifest name of the resource, e.g. "GPSMissionWM5PPC.Graphics_240x320.header.png".
         /// </summary>
         public string name;
 
