@@ -51,6 +51,25 @@ namespace AlvaLin
         {
             return D0SatLocal;
         }
+
+        /// <summary>
+        /// The source the helper reads: an interpreter over CreateNMEAStream.
+        /// </summary>
+        internal virtual IGPSSource CreateSource()
+        {
+            return new NMEAInterpreterWrapper(this.CreateNMEAStream());
+        }
+    }
+
+    /// <summary>
+    /// Walks the built-in tour (TourGPSSource) instead of reading a device.
+    /// </summary>
+    public class TourDeviceRules : DeviceRules
+    {
+        internal override IGPSSource CreateSource()
+        {
+            return new TourGPSSource();
+        }
     }
 
 

@@ -340,8 +340,7 @@ namespace AlvaLin
 
         private void StartInterpreter()
         {
-            this.interpreter = new NMEAInterpreterWrapper(
-                gpsDevice.CreateNMEAStream());
+            this.interpreter = gpsDevice.CreateSource();
 
             this.interpreter.Register(this);
 

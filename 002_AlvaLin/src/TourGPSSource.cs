@@ -43,13 +43,13 @@ namespace AlvaLin
         }
 
         /// <summary>
-        /// Stop disposes the timer and sets it to null, so a later Dispose call would fail.
+        /// Stop disposes the timer; the helper's Dispose that follows disposes it again, which is
+        /// harmless.
         /// </summary>
         public void Stop()
         {
             this.workerThreadTimer.Change(-1, -1);
             this.workerThreadTimer.Dispose();
-            this.workerThreadTimer = null;
         }
 
         public void Dispose()

@@ -69,7 +69,7 @@ namespace GPSMission
             WorldServer worldServer = serviceProvider.GetCommandQueueClientWorldServer();
             TemporaryPosition pos = worldServer.GetCurrentPlayerPosition();
 
-            if (goldHeap.GetDistanceTo(pos).IsLessThan(new Distance(40.0, DistanceUnit.StatuteMiles)))
+            if (goldHeap.GetDistanceTo(pos).IsLessThan(new Distance(40.0, DistanceUnit.Meters)))
             {
                 worldServer.Pickup(goldHeap, pos);
             }

@@ -16,6 +16,11 @@ namespace GPSMission
         Searching,
         OK,
         Error,
+        Ok = OK,
+        Okay = OK,
+        ServerAvailable = OK,
+        Connecting = Searching,
+        NotConnected = Uninitialized,
     }
     /// <summary>
     /// Carries the new status to subscribers each time it changes.

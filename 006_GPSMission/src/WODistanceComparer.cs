@@ -18,9 +18,9 @@ namespace GPSMission
 		{
 			// Distances are cached by object ID and never refreshed, so each comparer only serves
 			// one sort at one position.
-			if( cache[obj.GetID()] != null )
+			if( cache[obj.GetId()] != null )
 			{
-				return (double)cache[obj.GetID()];
+				return (double)cache[obj.GetId()];
 			}
 			
 			double dist;
@@ -28,7 +28,7 @@ namespace GPSMission
 			Distance d = pos.DistanceTo(obj.GetPosition());
 			dist = d.ToMeters().Value;
 			
-			cache.Add(obj.GetID(), dist);
+			cache.Add(obj.GetId(), dist);
 			
 			return dist;
 		}

@@ -1,0 +1,188 @@
+using System.Collections;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using AlvaLin;
+using AWEClientLibrary.Client;
+using AWEClientLibrary.WorldModel;
+using GPSMission;
+using Xunit;
+using ZalleRex;
+
+namespace CSharpParts.Tests
+{
+    /// <summary>The game object against the server stand-in, each test in a fresh domain.</summary>
+    public class GPSMissionTests
+    {
+        private const string BueroLon = "8.4100", BueroLat = "49.0080";
+
+        [Fact]
+        public void LoggingInReachesServerStatusOK()
+        {
+            Isolated.Run(delegate
+            {
+                using (Game game = new Game())
+                {
+                    Assert.True(game.WaitFor(() => game.Mission.ServerStatus.Type == StatusType.OK), "server status " + game.Mission.ServerStatus.Type);
+                    Assert.Equal("demo", game.Mission.UserName);
+                }
+            });
+        }
+
+        [Fact]
+        public void AnUnknownUserLeadsToRedoLogin()
+        {
+            Isolated.Run(delegate
+            {
+                using (Game game = new Game("player", "nobody"))
+                {
+                    Assert.True(game.WaitFor(() => game.RedoLogins > 0), "no RedoLogin");
+                    Assert.Equal(StatusType.NotConnected, game.Mission.ServerStatus.Type);
+                }
+            });
+        }
+
+        [Fact]
+        public void APositionUpdateListsTheQuestEntriesNearestFirst()
+        {
+            Isolated.Run(delegate
+            {
+                using (Game game = new Game())
+                {
+                    game.GoTo(BueroLon, BueroLat);
+                    Assert.True(game.WaitFor(() => game.Mission.QuestEntries.Count >= 2), "no quest entries");
+                    ArrayList entries = game.Mission.QuestEntries;
+                    Assert.Equal("1", ((WorldObject)entries[0]).GetId());
+                    TemporaryPosition here = game.Mission.GetPosition();
+                    for (int i = 1; i < entries.Count; i++)
+                    {
+                        Assert.True(here.GetValidDistanceInMeters(((WorldObject)entries[i - 1]).GetPosition())
+                            <= here.GetValidDistanceInMeters(((WorldObject)entries[i]).GetPosition()));
+                    }
+                }
+            });
+        }
+
+        [Fact]
+        public void EnteringAQuestGivesNewRiddleWithCurrentRiddle()
+        {
+            Isolated.Run(delegate
+            {
+                using (Game game = new Game())
+                {
+                    EnterFirstQuest(game);
+                    Assert.Equal("Kronenplatz Trail", game.Mission.CurrentRiddle.Name);
+                    Assert.Equal(GameMode.InQuestMode, game.Mission.GameMode);
+                    Assert.Equal(MessageModel.MessageType.RIDDLE_TEXT, Riddle(game).Type);
+                }
+            });
+        }
+
+        [Fact]
+        public void AWrongAndARightAnswerGiveTheFailedAndTheSolvedResult()
+        {
+            Isolated.Run(delegate
+            {
+                using (Game game = new Game())
+                {
+                    EnterFirstQuest(game);
+                    int riddles = game.NewRiddles;
+                    game.Mission.AnswerQuest(Riddle(game), "a door");
+                    Assert.True(game.WaitFor(() => game.HasMessage(MessageModel.MessageType.RIDDLE_RESULT_FAILED)), "no failed result");
+                    Assert.True(game.WaitFor(() => game.NewRiddles > riddles), "the riddle did not come back");
+
+                    game.Mission.AnswerQuest(Riddle(game), "Piano");
+                    Assert.True(game.WaitFor(() => game.HasMessage(MessageModel.MessageType.RIDDLE_RESULT)), "no solved result");
+                    Assert.True(game.WaitFor(() => Riddle(game).Type == MessageModel.MessageType.RIDDLE_LOC), "no next riddle");
+                }
+            });
+        }
+
+        [Fact]
+        public void GoldInRangeIsPickedUpAndItemPickupCarriesTheAmount()
+        {
+            Isolated.Run(delegate
+            {
+                using (Game game = new Game())
+                {
+                    int gold = 0;
+                    game.Mission.ItemPickup += delegate(ItemPickupEventArgs args) { gold += args.Gold; };
+                    game.GoTo("8.4105", "49.0085");
+                    Assert.True(game.WaitFor(() => gold > 0), "no ItemPickup");
+                    Assert.Equal(10, gold);
+                    Assert.Equal(10, CommandQueueClient.GetConfigurationInstance().GetInventoryModel().GoldCount);
+                }
+            });
+        }
+
+        [Fact]
+        public void SendWayMarkWithAPictureUploadsItAndReportsOK()
+        {
+            Isolated.Run(delegate
+            {
+                using (Game game = new Game())
+                {
+                    game.GoTo(BueroLon, BueroLat);
+                    Assert.True(game.WaitFor(() => game.Mission.ServerStatus.Type == StatusType.OK), "not logged in");
+                    string picture = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".jpg");
+                    using (Bitmap photo = new Bitmap(64, 48))
+                    {
+                        photo.Save(picture, ImageFormat.Jpeg);
+                    }
+                    Status? result = null;
+                    game.Mission.SendWayMark("Here", picture, true, delegate(Status status) { result = status; });
+                    Assert.True(game.WaitFor(() => result.HasValue), "no way mark result");
+                    Assert.Equal(StatusType.OK, result.Value.Type);
+                    Assert.True(game.WaitFor(() => HasAirnoteWithPicture()), "the way mark did not come back with its picture");
+                    File.Delete(picture);
+                }
+            });
+        }
+
+        [Fact]
+        public void TheReplayFileMovesGPSPositionUpdateAndSetsGPSStatusOK()
+        {
+            Isolated.Run(delegate
+            {
+                using (Game game = new Game("replay_file", "replay.nmea"))
+                {
+                    ArrayList seen = ArrayList.Synchronized(new ArrayList());
+                    game.Mission.GPSPositionUpdate += delegate(GPSHelperEventArgs args) { seen.Add(args.Position.Latitude.DecimalDegrees); };
+                    Assert.True(game.WaitFor(() => seen.Count >= 2), "fewer than two position updates");
+                    Assert.Equal(49.008, (double)seen[0], 3);
+                    Assert.True((double)seen[1] > (double)seen[0], "the position did not move");
+                    Assert.Equal(StatusType.OK, game.Mission.GPSStatus.Type);
+                }
+            });
+        }
+
+        private static void EnterFirstQuest(Game game)
+        {
+            game.GoTo(BueroLon, BueroLat);
+            Assert.True(game.WaitFor(() => game.Mission.QuestEntries.Count > 0), "no quest entries");
+            game.Mission.EnterQuest((WorldObject)game.Mission.QuestEntries[0]);
+            Assert.True(game.WaitFor(() => game.NewRiddles > 0 && game.Mission.CurrentRiddle != null), "no NewRiddle");
+        }
+
+        private static MessageModel Riddle(Game game)
+        {
+            return (MessageModel)game.Mission.CurrentRiddle.Messages[0];
+        }
+
+        private static bool HasAirnoteWithPicture()
+        {
+            AirnotesModel notes = CommandQueueClient.GetConfigurationInstance().GetAirnotes();
+            if (notes != null)
+            {
+                foreach (MessageModel note in notes.AirNotes)
+                {
+                    if (note.MessageText == "Here" && note.ImageId.EndsWith(".JPG"))
+                    {
+                        return true;
+                    }
+                }
+            }
+            return false;
+        }
+    }
+}
