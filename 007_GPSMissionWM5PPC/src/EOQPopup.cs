@@ -9,7 +9,6 @@ using ZalleRex;
 using GeoFramework;
 
 using GPSMission;
-using AWEClientLibrary.GlobalNotification;
 
 namespace GPSMissionWM5PPC
 {

@@ -2,17 +2,11 @@ using System;
 using GPSMission;
 using System.Threading;
 using System.Windows.Forms;
-using GPSMission.Logic;
-using GPSMission.Protocol;
-using AlvaLin.Game;
-using AlvaLin.Objects.MissionCenter;
 using ZalleRex;
 using GeoFramework;
-using GeoFramework.POSController;
-using GeoFramework.UI;
 using System.Drawing;
 using AWEClientLibrary.Protocol;
-using AWEClientLibrary.Network;
+using AWEClientLibrary;
 
 using SeldeTor;
 using System.Reflection;using System.IO;using System.Resources;
@@ -256,9 +250,9 @@ namespace GPSMissionWM5PPC
 
 		private void KeyboardButton_Click(object sender, EventArgs e)
 		{
-			if (SIP.SipStatus() == SIP.SipState.SIF_VISIBLE)
+			if (SIP.SipStatus() == SIP.SIP_STATUS_AVAILABLE)
 			{
-				SIP.SipShowIM(SIP.SipBool.SIPF_ON);
+				SIP.SipShowIM(SIP.SIPF_ON);
 			}
 			MoveControls();
 		}
@@ -317,9 +311,9 @@ namespace GPSMissionWM5PPC
 
 		private void LoginButton_Click(object sender, EventArgs e)
 		{
-			if (SIP.SipStatus() == SIP.SipState.SIF_VISIBLE)
+			if (SIP.SipStatus() == SIP.SIP_STATUS_AVAILABLE)
 			{
-				SIP.SipShowIM(SIP.SipBool.SIPF_OFF);
+				SIP.SipShowIM(SIP.SIPF_OFF);
 			}
 			Confirmed = true;
 
@@ -586,7 +580,7 @@ namespace GPSMissionWM5PPC
 			yDeltaTextboxes = 32;
 
 			// Move controls up if SIP is visible    
-			if (( SIP.GetSipInfo().fdwFlags & SIP.ShowSIPFlags.SIPF_ON) != 0)
+			if (( SIP.GetSipInfo().fdwFlags & SIP.SIPF_ON) != 0)
 			{
 				MoveControls();
 			}
@@ -642,7 +636,7 @@ namespace GPSMissionWM5PPC
 			yDeltaTextboxes = 60;
       
 			// Move controls up if SIP is visible    
-			if (( SIP.GetSipInfo().fdwFlags & SIP.ShowSIPFlags.SIPF_ON) != 0)
+			if (( SIP.GetSipInfo().fdwFlags & SIP.SIPF_ON) != 0)
 			{
 				MoveControls();
 			}
@@ -743,7 +737,7 @@ namespace GPSMissionWM5PPC
 		protected void Paint_240x320(PaintEventArgs e)
 		{
 			// Draw controls at default position
-			if (( SIP.GetSipInfo().fdwFlags & SIP.ShowSIPFlags.SIPF_ON) == 0 && this.LoginPassword != null && this.LoginName != null)
+			if (( SIP.GetSipInfo().fdwFlags & SIP.SIPF_ON) == 0 && this.LoginPassword != null && this.LoginName != null)
 			{
 				DrawTextBoxDown_240x320();
 			}
@@ -822,7 +816,7 @@ namespace GPSMissionWM5PPC
 
 		protected void Paint_480x640(PaintEventArgs e)
 		{
-			if (( SIP.GetSipInfo().fdwFlags & SIP.ShowSIPFlags.SIPF_ON) == 0)
+			if (( SIP.GetSipInfo().fdwFlags & SIP.SIPF_ON) == 0)
 			{
 				DrawTextBoxDown_480x640();
 			}

@@ -129,23 +129,23 @@ namespace GPSMissionWM5PPC
 
             if (quest.GetRenderModifiers() != null)
             {
-                if (quest.GetRenderModifiers().Contains(RenderModifier.Rating1))
+                if (quest.GetRenderModifiers().Contains(RenderModifier.RATING1))
                 {
                     starnumber = 1;
                 }
-                else if (quest.GetRenderModifiers().Contains(RenderModifier.Rating2))
+                else if (quest.GetRenderModifiers().Contains(RenderModifier.RATING2))
                 {
                     starnumber = 2;
                 }
-                else if (quest.GetRenderModifiers().Contains(RenderModifier.Rating3))
+                else if (quest.GetRenderModifiers().Contains(RenderModifier.RATING3))
                 {
                     starnumber = 3;
                 }
-                else if (quest.GetRenderModifiers().Contains(RenderModifier.Rating4))
+                else if (quest.GetRenderModifiers().Contains(RenderModifier.RATING4))
                 {
                     starnumber = 4;
                 }
-                else if (quest.GetRenderModifiers().Contains(RenderModifier.Rating5))
+                else if (quest.GetRenderModifiers().Contains(RenderModifier.RATING5))
                 {
                     starnumber = 5;
                 }
@@ -333,13 +333,13 @@ namespace GPSMissionWM5PPC
             string mapInfo = "";
             int mapInfoWidth = (int)e.Graphics.MeasureString("  " + mapInfo + " ", this.Font).Width;
             e.Graphics.DrawString(" " + mapInfo + "  ", GlobalDrawingObjects.defaultFont, GlobalDrawingObjects.textBrush, this.Width - mapInfoWidth, TopMargin);
-            if (Quest.GetRenderModifiers() != null && Quest.GetRenderModifiers().Contains(RenderModifier.Pinned))
+            if (Quest.GetRenderModifiers() != null && Quest.GetRenderModifiers().Contains(RenderModifier.SUBSCRIBED))
             {
                 e.Graphics.DrawImage(PinIcon, this.Width - mapInfoWidth - PinIcon.Width, TopMargin);
             }
             // The pin icon's width is subtracted even when no pin is drawn, so unpinned names get
             // the same truncation width.
-            string textToGo = GetTruncatedString("  " + Quest.GetName(), this.Width - mapInfoWidth - PinIcon.Width, e.Graphics);
+            string textToGo = GetTruncatedString("  " + Quest.GetNiceName(), this.Width - mapInfoWidth - PinIcon.Width, e.Graphics);
             e.Graphics.DrawString(textToGo, GlobalDrawingObjects.defaultFont, GlobalDrawingObjects.textBrush, 0, TopMargin);
         }
 

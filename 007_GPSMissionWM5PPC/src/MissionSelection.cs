@@ -286,7 +286,7 @@ namespace GPSMissionWM5PPC
 				{
 					// Same count but a different id at any position also forces a rebuild; only an
 					// identical order leads to the cheap update.
-					if (Int64.Parse(((WorldObject)tempQuestEntries[i]).GetID()) != ((CustomListViewItem)QuestsListView.Items.Items[i]).id)
+					if (Int64.Parse(((WorldObject)tempQuestEntries[i]).GetId()) != ((CustomListViewItem)QuestsListView.Items.Items[i]).id)
 					{
 						this.UpdateQuests();
 						return;
@@ -354,9 +354,9 @@ namespace GPSMissionWM5PPC
 
 				// Update some values
 				bool IsActive = false;
-				// A quest counts as active when its render modifiers include ChangeColor; it is
+				// A quest counts as active when its render modifiers include SUBSCRIBED; it is
 				// passed to the row as Subscribed.
-				if (thisWO.GetRenderModifiers() != null && thisWO.GetRenderModifiers().Contains(RenderModifier.ChangeColor))
+				if (thisWO.GetRenderModifiers() != null && thisWO.GetRenderModifiers().Contains(RenderModifier.SUBSCRIBED))
 					IsActive = true;
 				else
 					IsActive = false;
@@ -392,8 +392,8 @@ namespace GPSMissionWM5PPC
 				CustomListViewItem thisCustomQuestEntry = QuestsListView.Items[iterator];
 
 				// Update all parameters of the quest
-				thisCustomQuestEntry.id = Int64.Parse(thisWO.GetID());
-				thisCustomQuestEntry.Name = thisWO.GetName();
+				thisCustomQuestEntry.id = Int64.Parse(thisWO.GetId());
+				thisCustomQuestEntry.Name = thisWO.GetNiceName();
 				thisCustomQuestEntry.Subscribed = IsActive;
 				thisCustomQuestEntry.Distance = DistanceToSet;
 

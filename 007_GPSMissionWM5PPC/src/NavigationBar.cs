@@ -30,7 +30,7 @@ namespace GPSMissionWM5PPC
 		private PBButton LeftButton;
 		private PBButton RightButton;
 		private int selectedIndex = 0;
-		private Resolution resolution = null;
+		private Resolution resolution;
 		#endregion
 		///################################# PROPERTY ##########################################
 		#region public property

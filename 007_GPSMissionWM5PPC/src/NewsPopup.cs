@@ -8,7 +8,6 @@ using GPSMission;
 using AWEClientLibrary.WorldModel;
 using AlvaLin;
 using SeldeTor;
-using ZalleRex.Graphics;
 
 namespace GPSMissionWM5PPC
 {
@@ -204,7 +203,7 @@ namespace GPSMissionWM5PPC
 
             currentIndex = index;
             Title.Text = ((MessageModel)newsMessages[currentIndex]).MessageTitle;
-            NewsText.Text = ((MessageModel)newsMessages[currentIndex]).GetMessageText();
+            NewsText.Text = ((MessageModel)newsMessages[currentIndex]).MessageText;
             NewsImage.Image = ImageManager.GetInstance().GetImage(((MessageModel)newsMessages[currentIndex]).GetImageId());
             NewsImage.Invalidate();
         }

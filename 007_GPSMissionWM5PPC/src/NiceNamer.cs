@@ -60,22 +60,22 @@ namespace GPSMissionWM5PPC
         
 			}
 
-			// QuestCheckpoint and AbstractLocation objects are also cast to MessageModel here, so
+			// Quest messages and airnotes are also cast to MessageModel here, so
 			// they must be MessageModel instances.
-			if(lo.GetTypeInfo() == ILocatable.LocatableType.MessageModel ||
-				 lo.GetTypeInfo() == ILocatable.LocatableType.QuestCheckpoint ||
-				 lo.GetTypeInfo() == ILocatable.LocatableType.AbstractLocation ) // the world object is a waymark or a checkpoint
+			if(lo.GetTypeInfo() == ILocatable.LocatableType.Message ||
+				 lo.GetTypeInfo() == ILocatable.LocatableType.QuestMessage ||
+				 lo.GetTypeInfo() == ILocatable.LocatableType.Airnote ) // the world object is a waymark or a checkpoint
 			{
 				MessageModel messageModel = (MessageModel) lo;
         
 				// checkpoint symbols
-				if(messageModel.Type == MessageModel.MessageType.QuestCheckpoint) {
+				if(messageModel.Type == MessageModel.MessageType.RIDDLE_LOC) {
 					SetBothLines("Checkpoint", "");
           return;
         }
         
 				// waymark symbols
-				if(messageModel.Type == MessageModel.MessageType.QuestWaymark) {
+				if(messageModel.Type == MessageModel.MessageType.WAYMARKER) {
           SetBothLines("Waymark", "");
           return;
         }

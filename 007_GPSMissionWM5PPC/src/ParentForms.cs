@@ -1,5 +1,4 @@
 using SeldeTor;
-using AWEClientLibrary.GlobalNotification;
 
 
 namespace GPSMissionWM5PPC

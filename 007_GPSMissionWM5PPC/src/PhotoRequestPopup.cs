@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using AWEClientLibrary.GUI;
-using AWEClientLibrary.Network;
 using Forms = System.Windows.Forms;
 
 

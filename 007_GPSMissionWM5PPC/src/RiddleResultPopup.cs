@@ -7,7 +7,6 @@ using System.Drawing.Imaging;
 using SeldeTor;
 using ZalleRex;
 using AWEClientLibrary.WorldModel;
-using ZalleRex.Graphics;
 
 namespace GPSMissionWM5PPC
 {

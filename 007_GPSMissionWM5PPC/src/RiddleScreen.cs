@@ -71,6 +71,8 @@ namespace GPSMissionWM5PPC
 			InitializeComponent();
 
 			GPSMissionObj.NewRiddle += new GPSMissionGeneralUpdateHandler(GPSMissionObj_NewRiddle);
+			// The handler posts through BeginInvoke, which needs a window handle.
+			this.CreateHandle();
 
 			// Called once here so a riddle that already exists is shown without waiting for the
 			// next NewRiddle event.
@@ -112,10 +114,10 @@ namespace GPSMissionWM5PPC
 				// field pointing at the disposed one.
 				switch (msg.Type)
 				{
-					case AWEClientLibrary.WorldModel.MessageModel.MessageType.Location:
+					case AWEClientLibrary.WorldModel.MessageModel.MessageType.RIDDLE_LOC:
 						this.SpezializedRiddleScreen = new LocationRiddleScreen(this.GPSMissionObj, resolution, msg);
 						break;
-					case AWEClientLibrary.WorldModel.MessageModel.MessageType.Text:
+					case AWEClientLibrary.WorldModel.MessageModel.MessageType.RIDDLE_TEXT:
 						this.SpezializedRiddleScreen = new TextRiddleScreen(this.GPSMissionObj, resolution, msg, this.Location);
 						break;
 				}

@@ -47,6 +47,8 @@ public sealed class StatusBarControl : BaseScreen
 		// The layout is resumed here and suspended again once the controls are built and laid out.
 		this.ResumeLayout(); // rebuild layout
 
+		// The handlers below post through BeginInvoke, which needs a window handle.
+		this.CreateHandle();
 		GPSStatusCntrl = new StopLightControl();
 		GPSStatusCntrl.State = StopLightControl.StopLightControlState.Red;
 		this.Controls.Add(GPSStatusCntrl);

@@ -126,9 +126,28 @@ namespace CSharpParts.Tests
         /// <summary>Writes the configuration (test values over the defaults) and starts the game.</summary>
         public Game(params string[] settings)
         {
+            WriteConfig(Server, settings);
+            Mission = new GPSMission.GPSMission(this);
+            Mission.NewMessage += delegate(NewMessageEventArgs args)
+            {
+                lock (Messages)
+                {
+                    Messages.Add(new MessageModelSeen { Type = args.Message.Type, Title = args.Message.MessageTitle });
+                }
+            };
+            Mission.NewRiddle += delegate { NewRiddles++; };
+            Mission.Start();
+        }
+
+        /// <summary>
+        /// Writes the game's configuration file: the server stand-in, the player demo, no GPS
+        /// replay, and the given key and value pairs over these.
+        /// </summary>
+        public static void WriteConfig(StandInServer server, params string[] settings)
+        {
             Dictionary<string, string> config = new Dictionary<string, string>
             {
-                { "ip", Server.Url }, { "subdir", "gps-mission" }, { "player", "demo" }, { "password", "secret" },
+                { "ip", server.Url }, { "subdir", "gps-mission" }, { "player", "demo" }, { "password", "secret" },
                 { "offline", "False" }, { "remote_media", "False" }, { "replay_file", "" }, { "cheating", "False" },
                 { "serverbuild", "" },
             };
@@ -143,17 +162,6 @@ namespace CSharpParts.Tests
             }
             lines.Add("THEENB");
             File.WriteAllLines(Path.Combine(LocalDirectoryManager.EnsureDirectory("Config"), GPSMission.GPSMission.ConfigFile), lines);
-
-            Mission = new GPSMission.GPSMission(this);
-            Mission.NewMessage += delegate(NewMessageEventArgs args)
-            {
-                lock (Messages)
-                {
-                    Messages.Add(new MessageModelSeen { Type = args.Message.Type, Title = args.Message.MessageTitle });
-                }
-            };
-            Mission.NewRiddle += delegate { NewRiddles++; };
-            Mission.Start();
         }
 
         public static bool WaitFor(Func<bool> condition, int milliseconds)

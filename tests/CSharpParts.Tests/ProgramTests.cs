@@ -1,0 +1,80 @@
+using System.Drawing;
+using System.Windows.Forms;
+using GPSMissionWM5PPC;
+using Xunit;
+
+namespace CSharpParts.Tests
+{
+    /// <summary>The program from its own start, against the server stand-in.</summary>
+    public class ProgramTests
+    {
+        [Fact]
+        public void TheProgramStartsToTheMissionListWithTheConfiguredPlayerAndTheReplay()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = new ProgramUnderTest("replay_file", "replay.nmea"))
+                {
+                    Assert.True(program.WaitFor(() => program.Find<NewsPopup>() != null && program.Find<NewsPopup>().GetChildAtPoint(new Point(120, 275)) != null), "no start button on the news");
+                    program.Tap(program.Find<NewsPopup>(), 120, 275);
+                    Assert.True(program.WaitFor(() => program.Find<NewsPopup>() == null), "the news did not close");
+
+                    MissionSelection missions = program.Find<MissionSelection>();
+                    CustomListView list = program.Find<CustomListView>();
+                    Assert.True(program.WaitFor(() => missions.Visible && list.Items.Items.Count == 3), "no missions listed");
+                    Assert.Equal("Kronenplatz Trail", program.OnUi(() => list.Items[0].Name));
+                    Assert.True(program.WaitFor(() => AllLightsGreen(program)), "the status lights are not green");
+                }
+            });
+        }
+
+        [Fact]
+        public void WithoutAPlayerTheLoginLogsInAndClosesWhenTheServerIsAvailable()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = new ProgramUnderTest("player", ""))
+                {
+                    Assert.True(program.WaitFor(() => program.Find<LoginPopup>() != null), "no login popup");
+                    LoginPopup login = program.Find<LoginPopup>();
+                    program.OnUi(delegate
+                    {
+                        login.Controls[0].Text = "alice";
+                        login.Controls[1].Text = "secret";
+                        return true;
+                    });
+                    program.Tap(login, 125, 280);
+                    Assert.True(program.WaitFor(() => program.Find<LoginPopup>() == null), "the login did not close");
+                    Assert.Equal("alice", program.OnUi(() => ZalleRex.Config.GetInstance().GetConfig("player")));
+                    Assert.True(program.WaitFor(() => program.Find<NewsPopup>() != null), "no news after the login");
+                }
+            });
+        }
+
+        [Fact]
+        public void AnUnsupportedScreenSizeShowsTheFallback()
+        {
+            Isolated.Run(delegate
+            {
+                using (MainForm form = new MainForm(new Size(320, 240)))
+                {
+                    Assert.Equal(SeldeTor.Resolution.UNSUPPORTED, form.DefaultResolution);
+                    Assert.IsType<FallbackControl>(form.Controls[0]);
+                    Assert.Equal("Resolution not supported.", form.Controls[0].Controls[0].Text);
+                }
+            });
+        }
+
+        private static bool AllLightsGreen(ProgramUnderTest program)
+        {
+            foreach (Control light in program.Find<StatusBarControl>().Controls)
+            {
+                if (light.GetType().Name == "StopLightControl" && light.GetType().GetProperty("State").GetValue(light, null).ToString() != "Green")
+                {
+                    return false;
+                }
+            }
+            return true;
+        }
+    }
+}
