@@ -7,6 +7,7 @@ using AWEClientLibrary.Protocol;
 using AWEClientLibrary.WorldModel;
 using GPSMission;
 using SeldeTor;
+using ZalleRex;
 
 namespace GPSMissionWM5PPC
 {
@@ -141,6 +142,9 @@ namespace GPSMissionWM5PPC
 			base.OnLoad(e);
 			if (gpsMission != null)
 			{
+				// The riddle screen posts its riddles with BeginInvoke, which needs its window even
+				// while the screen is hidden.
+				IntPtr riddleWindow = riddleScreen.Handle;
 				startupPopup = new StartupPopup(gpsMission, resolution);
 				ShowScreenAsPopup(startupPopup, false);
 				mediaTimer.Enabled = true;
@@ -253,6 +257,12 @@ namespace GPSMissionWM5PPC
 		{
 			KeyEventArgs e = new KeyEventArgs(keyData);
 			bool inTextBox = FocusedControl() is TextBox;
+			if (keyData == Keys.F1 && gpsMission != null && gpsMission.Configuration.GetConfig(Config.KEY_CHEATING) == bool.TrueString)
+			{
+				// The left soft key opens the debug panel when the config allows cheating.
+				ShowScreenAsPopup(new Cheating(gpsMission, resolution), false);
+				return true;
+			}
 			if (popups.Count > 0)
 			{
 				((BaseScreen)popups[0]).ProcessKeyEvent(e);

@@ -71,8 +71,6 @@ namespace GPSMissionWM5PPC
 			InitializeComponent();
 
 			GPSMissionObj.NewRiddle += new GPSMissionGeneralUpdateHandler(GPSMissionObj_NewRiddle);
-			// The handler posts through BeginInvoke, which needs a window handle.
-			this.CreateHandle();
 
 			// Called once here so a riddle that already exists is shown without waiting for the
 			// next NewRiddle event.
@@ -84,8 +82,12 @@ namespace GPSMissionWM5PPC
 		private void GPSMissionObj_NewRiddle()
 		{
 			// The event may be raised off the UI thread, so the rebuild is queued onto the
-			// control's thread instead of run inline.
-			this.BeginInvoke(new InvokedNewRiddleDelegate(this.InvokedNewRiddle));
+			// control's thread instead of run inline; before the control has a window (in the
+			// constructor) it runs inline.
+			if (this.IsHandleCreated)
+				this.BeginInvoke(new InvokedNewRiddleDelegate(this.InvokedNewRiddle));
+			else
+				this.InvokedNewRiddle();
 		}
 
 		private delegate void InvokedNewRiddleDelegate();

@@ -15,9 +15,7 @@ namespace CSharpParts.Tests
             {
                 using (ProgramUnderTest program = new ProgramUnderTest("replay_file", "replay.nmea"))
                 {
-                    Assert.True(program.WaitFor(() => program.Find<NewsPopup>() != null && program.Find<NewsPopup>().GetChildAtPoint(new Point(120, 275)) != null), "no start button on the news");
-                    program.Tap(program.Find<NewsPopup>(), 120, 275);
-                    Assert.True(program.WaitFor(() => program.Find<NewsPopup>() == null), "the news did not close");
+                    program.StartPlaying();
 
                     MissionSelection missions = program.Find<MissionSelection>();
                     CustomListView list = program.Find<CustomListView>();

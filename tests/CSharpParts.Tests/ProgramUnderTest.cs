@@ -61,16 +61,92 @@ namespace CSharpParts.Tests
             return null;
         }
 
-        /// <summary>Taps the child of the control at the point, as the player would.</summary>
+        /// <summary>The first control with the type name among the form's children, or null.</summary>
+        public Control Find(string typeName)
+        {
+            return OnUi(() => Find(Form, typeName));
+        }
+
+        private static Control Find(Control parent, string typeName)
+        {
+            foreach (Control child in parent.Controls)
+            {
+                Control found = child.GetType().Name == typeName ? child : Find(child, typeName);
+                if (found != null)
+                {
+                    return found;
+                }
+            }
+            return null;
+        }
+
+        /// <summary>
+        /// Taps the child of the control at the point, as the player would; the tap runs on the
+        /// UI thread without waiting for it, since it may open a dialog.
+        /// </summary>
         public void Tap(Control parent, int x, int y)
         {
-            OnUi(delegate
+            Control target = OnUi(() => parent.GetChildAtPoint(new Point(x, y)));
+            Xunit.Assert.True(target != null, "nothing to tap at " + x + "," + y);
+            Form.BeginInvoke(new MethodInvoker(delegate
             {
-                Control target = parent.GetChildAtPoint(new Point(x, y));
-                Xunit.Assert.True(target != null, "nothing to tap at " + x + "," + y);
                 typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(target, new object[] { EventArgs.Empty });
-                return true;
-            });
+            }));
+        }
+
+        /// <summary>Presses a key on the main form.</summary>
+        public void Press(Keys key)
+        {
+            Form.BeginInvoke(new MethodInvoker(delegate
+            {
+                Message message = new Message();
+                typeof(Form).GetMethod("ProcessCmdKey", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Form, new object[] { message, key });
+            }));
+        }
+
+        /// <summary>Clicks the button with the text in any open window (dialogs included).</summary>
+        public void Click(string text)
+        {
+            Button button = null;
+            Xunit.Assert.True(WaitFor(delegate
+            {
+                foreach (System.Windows.Forms.Form open in Application.OpenForms)
+                {
+                    button = button ?? FindButton(open, text);
+                }
+                return button != null;
+            }), "no button " + text);
+            Form.BeginInvoke(new MethodInvoker(button.PerformClick));
+        }
+
+        private static Button FindButton(Control parent, string text)
+        {
+            foreach (Control child in parent.Controls)
+            {
+                Button found = child is Button && child.Text.Replace("&", "") == text ? (Button)child : FindButton(child, text);
+                if (found != null)
+                {
+                    return found;
+                }
+            }
+            return null;
+        }
+
+        /// <summary>Teleports with the debug panel (left soft key) to one of its places.</summary>
+        public void Teleport(string place)
+        {
+            Press(Keys.F1);
+            Click(place);
+            Click("Close");
+            Xunit.Assert.True(WaitFor(() => Find<Cheating>() == null), "the debug panel did not close");
+        }
+
+        /// <summary>Waits for the news and taps "start playing".</summary>
+        public void StartPlaying()
+        {
+            Xunit.Assert.True(WaitFor(() => Find<NewsPopup>() != null && Find<NewsPopup>().GetChildAtPoint(new Point(120, 275)) != null), "no start button on the news");
+            Tap(Find<NewsPopup>(), 120, 275);
+            Xunit.Assert.True(WaitFor(() => Find<NewsPopup>() == null), "the news did not close");
         }
 
         public void Dispose()

@@ -1,0 +1,159 @@
+using System.Drawing;
+using System.Windows.Forms;
+using GPSMissionWM5PPC;
+using Xunit;
+
+namespace CSharpParts.Tests
+{
+    /// <summary>Missions in the running program against the server stand-in.</summary>
+    public class MissionTests
+    {
+        [Fact]
+        public void EnteringAMissionShowsItsRiddle()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = Start())
+                {
+                    EnterKronenplatzTrail(program);
+                    Assert.Contains("What has keys", program.OnUi(() => TextsOf(program.Find<TextRiddleScreen>())));
+                }
+            });
+        }
+
+        [Fact]
+        public void AWrongAndARightAnswerGiveTheirResultPopups()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = Start())
+                {
+                    EnterKronenplatzTrail(program);
+                    Answer(program, "a door");
+                    CloseResult(program, "is not the answer");
+                    Answer(program, "piano");
+                    CloseResult(program, "Right!");
+                    Assert.True(program.WaitFor(() => program.Find<LocationRiddleScreen>() != null), "no location riddle after the right answer");
+                }
+            });
+        }
+
+        [Fact]
+        public void ReachingALocationRiddleGivesTheCheckpoint()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = Start())
+                {
+                    EnterKronenplatzTrail(program);
+                    Answer(program, "piano");
+                    CloseResult(program, "Right!");
+                    Assert.True(program.WaitFor(() => program.Find<LocationRiddleScreen>() != null), "no location riddle");
+                    program.Teleport("Kronenplatz");
+                    CloseResult(program, "You have reached");
+                    Assert.True(program.WaitFor(() => program.Find<TextRiddleScreen>() != null), "no riddle after the checkpoint");
+                }
+            });
+        }
+
+        [Fact]
+        public void TheLastRiddleGivesTheMissionEndWithTheGold()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = Start())
+                {
+                    EnterKronenplatzTrail(program);
+                    Answer(program, "piano");
+                    CloseResult(program, "Right!");
+                    Assert.True(program.WaitFor(() => program.Find<LocationRiddleScreen>() != null), "no location riddle");
+                    program.Teleport("Kronenplatz");
+                    CloseResult(program, "You have reached");
+                    Assert.True(program.WaitFor(() => program.Find<TextRiddleScreen>() != null), "no last riddle");
+                    Answer(program, "footsteps");
+                    CloseResult(program, "Right!");
+                    Assert.True(program.WaitFor(() => program.Find<EOQPopup>() != null), "no mission end");
+                    Assert.Equal(100, program.OnUi(() => AWEClientLibrary.Client.CommandQueueClient.GetConfigurationInstance().GetInventoryModel().GoldCount));
+                    program.Tap(program.Find<EOQPopup>(), 120, 285);
+                    Assert.True(program.WaitFor(() => program.Find<EOQPopup>() == null && program.Find<MissionSelection>().Visible), "not back at the mission list");
+                }
+            });
+        }
+
+        [Fact]
+        public void LeavingAMissionReturnsToTheList()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = Start())
+                {
+                    EnterKronenplatzTrail(program);
+                    program.Tap(program.Find<NavigationBar>(), 225, 43);
+                    Assert.True(program.WaitFor(() => program.Find<StatusScreen>().Visible), "no status screen");
+                    program.Tap(program.Find<StatusScreen>(), 60, 229);
+                    program.Click("Yes");
+                    Assert.True(program.WaitFor(() => program.Find<MissionSelection>().Visible && program.Find<CustomListView>().Items.Items.Count == 3), "not back at the mission list");
+                }
+            });
+        }
+
+        private static ProgramUnderTest Start()
+        {
+            ProgramUnderTest program = new ProgramUnderTest("cheating", "True");
+            program.StartPlaying();
+            return program;
+        }
+
+        /// <summary>From Buero, accept the nearest mission and start it.</summary>
+        private static void EnterKronenplatzTrail(ProgramUnderTest program)
+        {
+            program.Teleport("Buero");
+            CustomListView list = program.Find<CustomListView>();
+            Assert.True(program.WaitFor(() => list.Items.Items.Count > 0 && list.Items[0].Name == "Kronenplatz Trail"), "the mission is not listed first");
+            program.Tap(program.Find<MissionSelection>(), 120, 229);
+            Assert.True(program.WaitFor(() => program.Find("MissionDetailPopup") != null), "no mission detail");
+            program.Tap(program.Find("MissionDetailPopup"), 170, 285);
+            Assert.True(program.WaitFor(() => program.Find("MissionDetailPopup") == null && program.Find<TextRiddleScreen>() != null
+                && program.Find<RiddleScreen>().Visible), "no riddle screen");
+        }
+
+        private static void Answer(ProgramUnderTest program, string answer)
+        {
+            Assert.True(program.WaitFor(() => program.Find<TextRiddleScreen>() != null && program.Find<TextRiddleScreen>().GetChildAtPoint(new Point(178, 230)).Enabled), "no riddle to answer");
+            TextRiddleScreen riddle = program.Find<TextRiddleScreen>();
+            program.OnUi(delegate
+            {
+                foreach (Control child in riddle.Controls)
+                {
+                    if (child is TextBox)
+                    {
+                        child.Text = answer;
+                    }
+                }
+                return true;
+            });
+            program.Tap(riddle, 178, 230);
+        }
+
+        /// <summary>Waits for the result popup with the text and closes it.</summary>
+        private static void CloseResult(ProgramUnderTest program, string text)
+        {
+            Assert.True(program.WaitFor(() => program.Find<RiddleResultPopup>() != null), "no result popup");
+            RiddleResultPopup result = program.Find<RiddleResultPopup>();
+            Assert.Contains(text, program.OnUi(() => TextsOf(result)));
+            program.Tap(result, 120, 285);
+            Assert.True(program.WaitFor(() => result.IsDisposed), "the result popup did not close");
+        }
+
+        /// <summary>The texts of the control's children, joined.</summary>
+        private static string TextsOf(Control control)
+        {
+            string texts = "";
+            foreach (Control child in control.Controls)
+            {
+                texts += child.Text + "|";
+            }
+            return texts;
+        }
+    }
+}
