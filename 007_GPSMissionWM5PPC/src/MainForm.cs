@@ -105,7 +105,8 @@ namespace GPSMissionWM5PPC
 			missionSelection = new MissionSelection(gpsMission, resolution);
 			riddleScreen = new RiddleScreen(gpsMission, resolution);
 			statusScreen = new StatusScreen(gpsMission, resolution);
-			foreach (BaseScreen screenControl in new BaseScreen[] { missionSelection, riddleScreen, statusScreen })
+			MapScreen mapScreen = new MapScreen(gpsMission, resolution);
+			foreach (BaseScreen screenControl in new BaseScreen[] { missionSelection, riddleScreen, statusScreen, mapScreen })
 			{
 				screenControl.Bounds = screenArea;
 				screenControl.Visible = false;
@@ -120,6 +121,7 @@ namespace GPSMissionWM5PPC
 			navigationBar.SelectedIndexChanged += new NavigationBarChangedHandler(navigationBar_SelectedIndexChanged);
 			navigationBar.AddItem(Tab(MissionsTab, missionSelection, "tab_missions"));
 			navigationBar.AddItem(Tab(StatusTab, statusScreen, "tab_status"));
+			navigationBar.AddItem(Tab("Map", mapScreen, "tab_map"));
 			navigationBar.SetIndex(MissionsTab);
 
 			mediaTimer = new Timer();

@@ -572,6 +572,8 @@ namespace Radar
 			// Passing true keeps the selected id, so the echo with that id is reselected when it
 			// is created again.
 			echoes.ClearEchoes(true);
+			// The new echoes are measured from the current position: no earlier move is pending.
+			translation = new ScreenPosition(specification);
 			EnvironmentModel environment = serviceProvider.GetCommandQueueClientWorldServer().GetEnvironmentModel();
 			if (environment != null)
 			{
