@@ -15,8 +15,8 @@ namespace GPSMissionWM5PPC
 	/// <summary>
 	/// The map tab: the radar around the player with the selected echo's name. Heading-up on the
 	/// parchment, or north-up over the tiles of the map service in the config (without one, the
-	/// parchment). Up and Down step the range, Enter selects the next echo, F1 switches between
-	/// parchment and map.
+	/// parchment). Up and Down step the range, Enter selects the next echo, F2 (the right soft
+	/// key) switches between parchment and map.
 	/// </summary>
 	public sealed class MapScreen : BaseScreen, IRadarDescriptor
 	{
@@ -146,7 +146,7 @@ namespace GPSMissionWM5PPC
 				case Keys.Up: radar.SelectNextRange(); break;
 				case Keys.Down: radar.SelectPreviousRange(); break;
 				case Keys.Return: radar.SelectNextEcho(); break;
-				case Keys.F1: radar.SetMode(radar.GetMode() == RadarSystem.BackgroundMode.MAP ? RadarSystem.BackgroundMode.WHITE : RadarSystem.BackgroundMode.MAP); break;
+				case Keys.F2: radar.SetMode(radar.GetMode() == RadarSystem.BackgroundMode.MAP ? RadarSystem.BackgroundMode.WHITE : RadarSystem.BackgroundMode.MAP); break;
 			}
 			Invalidate();
 		}
