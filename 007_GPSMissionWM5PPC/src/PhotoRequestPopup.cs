@@ -197,7 +197,7 @@ namespace GPSMissionWM5PPC
                 Waiting = false;
                 Cursor.Current = Cursors.Default;
             }
-            ((MainForm)this.Parent).DoErrorDialog(status.Type.ToString() + ": " + status.Message, true);
+            ((MainForm)this.Parent).DoErrorDialog(status.Type.ToString() + ": " + status.Message, false);
             
         }
         void AcceptButton_Click(object sender, EventArgs e)

@@ -303,7 +303,7 @@ namespace GPSMissionWM5PPC
                 this.Waiting = false;
                 Cursor.Current = Cursors.Default;
             }
-            ((MainForm)this.Parent).DoErrorDialog(status.Type.ToString() + ": " + status.Message, true);
+            ((MainForm)this.Parent).DoErrorDialog(status.Type.ToString() + ": " + status.Message, false);
         }
         public void OpenCam()
         { 
