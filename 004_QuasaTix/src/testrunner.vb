@@ -125,6 +125,7 @@ Public Class Testrunner
 		Config.GetInstance.SetConfig(Config.KEY_OFFLINE_TEST, OldOfflineSettings.ToString)
 		CommandQueueClient.GetConfigurationInstance.DeleteObserver("TESTRUNNER")
 		CommandQueueClient.GetConfigurationInstance.AirnoteClient(Nothing)
+		CommandQueueClient.GetConfigurationInstance.ChangeTestfile("")
 		CommandQueueClient.GetConfigurationInstance.ForgetSession()
 		CommandQueueClient.GetConfigurationInstance.ResetModel()
 		Me.Close()

@@ -39,6 +39,11 @@ namespace GPSMission
         void DoErrorDialog(string message, bool fatal);
         void RedoLogin();
         void Close();
+        /// <summary>
+        /// Shows the Testrunner as a dialog; the client is wired and its server started, and the
+        /// game does not observe it yet.
+        /// </summary>
+        void DoTestrunnerDialog();
     }
 
     /// <summary>
@@ -119,7 +124,7 @@ namespace GPSMission
 
         /// <summary>
         /// Starts the lower parts in the order they need: type system, config, images and sounds,
-        /// the server client, the login and the GPS.
+        /// the server client, the Testrunner when the config says cheating, the login and the GPS.
         /// </summary>
         public void Start()
         {
@@ -150,6 +155,11 @@ namespace GPSMission
             CommandQueueInterpreter interpreter = new CommandQueueInterpreter(this);
             interpreter.ServerContentEvent += new CommandQueueInterpreter.ServerContentEventEventHandler(gui.HandleServerEvents);
             cqc = CommandQueueClient.GetConfigurationInstance(this, interpreter);
+            if (config.GetConfig(Config.KEY_CHEATING) == bool.TrueString)
+            {
+                cqc.StartServer(VersionInfo, "", "");
+                gui.DoTestrunnerDialog();
+            }
             cqc.AddObserver(this, "GPSMission");
             cqc.AirnoteClient(this);
             automated = new AutomatedInteraction(new AWEServiceProvider());

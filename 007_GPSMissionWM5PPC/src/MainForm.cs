@@ -502,6 +502,15 @@ namespace GPSMissionWM5PPC
 
 		private delegate void ErrorDialogDelegate(string message, bool fatal);
 
+		/// <summary>The Testrunner comes up before the game; Run or Skip closes it.</summary>
+		public void DoTestrunnerDialog()
+		{
+			using (QuasaTix.Testrunner testrunner = new QuasaTix.Testrunner())
+			{
+				testrunner.ShowDialog(this);
+			}
+		}
+
 		/// <summary>The server does not know the player: the login comes back.</summary>
 		public void RedoLogin()
 		{

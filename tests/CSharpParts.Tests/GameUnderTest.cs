@@ -224,6 +224,10 @@ namespace CSharpParts.Tests
         {
         }
 
+        public void DoTestrunnerDialog()
+        {
+        }
+
         public void Dispose()
         {
             Mission.Shutdown();

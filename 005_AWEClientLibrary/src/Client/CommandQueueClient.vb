@@ -112,9 +112,15 @@ Public Class CommandQueueClient
     '
     Public Sub ResetModel() Implements ICommandQueueClient.ResetModel
 
-        ' Only World is replaced; the other models keep their last values, and no observer is
-        ' notified.
+        ' Every model starts as after construction, and no observer is notified.
         World = New WorldModelObj()
+        Capabilities = Nothing
+        Skills = Nothing
+        PC = Nothing
+        Quests = Nothing
+        AirNotes = Nothing
+        News = Nothing
+        MsgHistory = New MessageHistory(30)
     End Sub
 
     ' Add a WorldServerObserver that will get to request playeractions
