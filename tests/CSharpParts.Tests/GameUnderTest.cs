@@ -227,6 +227,10 @@ namespace CSharpParts.Tests
         {
         }
 
+        public void DoTestrunnerDialog()
+        {
+        }
+
         public void Dispose()
         {
             Mission.Shutdown();
