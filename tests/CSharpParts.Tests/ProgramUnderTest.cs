@@ -29,6 +29,12 @@ namespace CSharpParts.Tests
             });
             ui.SetApartmentState(ApartmentState.STA);
             ui.Start();
+            if (Array.IndexOf(settings, "cheating") >= 0)
+            {
+                // With cheating the Testrunner comes first; the tests here go on to the game.
+                Xunit.Assert.True(Game.WaitFor(() => Form != null && Form.IsHandleCreated, 30000), "the main form was not made");
+                Click("Skip");
+            }
             Xunit.Assert.True(shown.WaitOne(30000), "the main form did not come up");
         }
 
