@@ -8,4 +8,5 @@ mono stubs/AWEServer/bin/Debug/net48/AWEServer.exe 8080 &
 server=$!
 trap 'kill $server' EXIT
 sleep 1
-MONO_IOMAP=all mono 007_GPSMissionWM5PPC/src/bin/Debug/net48/GPSMissionWM5PPC.exe "$@"
+cd 007_GPSMissionWM5PPC/src/bin/Debug/net48
+MONO_IOMAP=all mono GPSMissionWM5PPC.exe "$@"

@@ -40,7 +40,8 @@ namespace GPSMissionWM5PPC
 		private LoginPopup loginPopup;
 		private Timer mediaTimer;
 		private bool photoMode;
-		private bool wayMarkMode;
+		private WayMarking wayMarking;
+		private CustomMessageHandler recordKey;
 		private bool waiting;
 
 		public static MainForm getInstance()
@@ -147,6 +148,9 @@ namespace GPSMissionWM5PPC
 				// The riddle screen posts its riddles with BeginInvoke, which needs its window even
 				// while the screen is hidden.
 				IntPtr riddleWindow = riddleScreen.Handle;
+				// The hardware record key opens way marking with the camera.
+				recordKey = new CustomMessageHandler(new HotkeyButtonCallBack(RecordKeyPressed));
+				RegisterHKeys.RegisterRecordKey(recordKey.Hwnd);
 				startupPopup = new StartupPopup(gpsMission, resolution);
 				ShowScreenAsPopup(startupPopup, false);
 				mediaTimer.Enabled = true;
@@ -306,8 +310,10 @@ namespace GPSMissionWM5PPC
 		{
 			if (args.LoginMissing)
 			{
+				// First start: the login, then the tutorial.
 				CloseStartupPopup();
 				ShowLoginPopup();
+				ShowScreenAsPopup(new TutorialPopup(resolution), false);
 			}
 		}
 
@@ -427,16 +433,36 @@ namespace GPSMissionWM5PPC
 
 		public void OpenWayMarkPopup()
 		{
-			if (!wayMarkMode)
+			if (wayMarking == null)
 			{
-				wayMarkMode = true;
-				ShowScreenAsPopup(new WayMarking(gpsMission, false, resolution), false);
+				wayMarking = new WayMarking(gpsMission, false, resolution);
+				ShowScreenAsPopup(wayMarking, false);
 			}
 		}
 
 		public void LeaveWayMarkPopup()
 		{
-			wayMarkMode = false;
+			wayMarking = null;
+		}
+
+		/// <summary>
+		/// The record key opens way marking with the camera, or the camera of the open one.
+		/// </summary>
+		private void RecordKeyPressed(int buttonId)
+		{
+			if (buttonId != (int)KeysHardware.Hardware4)
+			{
+				return;
+			}
+			if (wayMarking != null)
+			{
+				wayMarking.OpenCam();
+			}
+			else
+			{
+				wayMarking = new WayMarking(gpsMission, true, resolution);
+				ShowScreenAsPopup(wayMarking, false);
+			}
 		}
 
 		public void LeavePhotoPopupMode()

@@ -23,7 +23,7 @@ int QueryPerformanceCounter(int64_t *count)
     return 1;
 }
 
-/* Soft input panel: a docked keyboard at the bottom of a 240x320 screen. */
+/* Soft input panel: an 80 pixel keyboard docked above the menu bar of a 240x320 screen. */
 typedef struct { int32_t left, top, right, bottom; } RECT;
 typedef struct
 {
@@ -51,8 +51,8 @@ void SipShowIM(int flag)
 
 int SipGetInfo(SIP_INFO *info)
 {
-    RECT desktop = { 0, 0, 240, 320 };
-    RECT sip = { 0, 240, 240, 320 };
+    RECT desktop = { 0, 0, 240, 294 };
+    RECT sip = { 0, 214, 240, 294 };
     info->fdwFlags = sipFlags;
     if (sipFlags & SIPF_ON)
     {

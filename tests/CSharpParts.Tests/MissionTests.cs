@@ -97,6 +97,33 @@ namespace CSharpParts.Tests
             });
         }
 
+        [Fact]
+        public void TheKeyboardMovesTheAnswerAboveItAndHidesTheStatusBar()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = Start())
+                {
+                    EnterKronenplatzTrail(program);
+                    TextRiddleScreen riddle = program.Find<TextRiddleScreen>();
+                    program.Tap(riddle, 60, 230);
+                    Assert.True(program.WaitFor(() => !program.Find<StatusBarControl>().Visible), "no keyboard mode");
+                    // The stand-in's keyboard starts at y 214 of the screen; the riddle screen is at y 59.
+                    Assert.True(program.OnUi(delegate
+                    {
+                        foreach (Control child in riddle.Controls)
+                        {
+                            if (child is TextBox)
+                            {
+                                return child.Bottom + 59 <= 214;
+                            }
+                        }
+                        return false;
+                    }), "the answer is under the keyboard");
+                }
+            });
+        }
+
         private static ProgramUnderTest Start()
         {
             ProgramUnderTest program = new ProgramUnderTest("cheating", "True");

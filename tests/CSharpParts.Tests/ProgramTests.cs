@@ -27,7 +27,7 @@ namespace CSharpParts.Tests
         }
 
         [Fact]
-        public void WithoutAPlayerTheLoginLogsInAndClosesWhenTheServerIsAvailable()
+        public void WithoutAPlayerTheLoginLogsInAndTheTutorialFollows()
         {
             Isolated.Run(delegate
             {
@@ -44,7 +44,9 @@ namespace CSharpParts.Tests
                     program.Tap(login, 125, 280);
                     Assert.True(program.WaitFor(() => program.Find<LoginPopup>() == null), "the login did not close");
                     Assert.Equal("alice", program.OnUi(() => ZalleRex.Config.GetInstance().GetConfig("player")));
-                    Assert.True(program.WaitFor(() => program.Find<NewsPopup>() != null), "no news after the login");
+                    Assert.True(program.WaitFor(() => program.Find("TutorialPopup") != null), "no tutorial after the login");
+                    program.Tap(program.Find("TutorialPopup"), 120, 150);
+                    Assert.True(program.WaitFor(() => program.Find("TutorialPopup") == null && program.Find<NewsPopup>() != null), "no news after the tutorial");
                 }
             });
         }

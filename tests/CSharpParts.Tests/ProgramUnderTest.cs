@@ -1,9 +1,11 @@
 using System;
 using System.Drawing;
+using System.IO;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using GPSMissionWM5PPC;
+using ZalleRex;
 
 namespace CSharpParts.Tests
 {
@@ -17,25 +19,49 @@ namespace CSharpParts.Tests
         public MainForm Form;
         private readonly Thread ui;
 
-        public ProgramUnderTest(params string[] settings)
+        public ProgramUnderTest(params string[] settings) : this(true, null, settings)
         {
-            Game.WriteConfig(Server, settings);
-            ManualResetEvent shown = new ManualResetEvent(false);
+        }
+
+        /// <summary>
+        /// Starts the program with the configuration written (or with none), and runs
+        /// beforeShown while the start-up dialogs are up.
+        /// </summary>
+        public ProgramUnderTest(bool writeConfig, Action<ProgramUnderTest> beforeShown, params string[] settings)
+        {
+            if (writeConfig)
+            {
+                Game.WriteConfig(Server, settings);
+            }
+            else
+            {
+                File.Delete(Path.Combine(LocalDirectoryManager.EnsureDirectory("Config"), GPSMission.GPSMission.ConfigFile));
+            }
+            bool shown = false;
             ui = new Thread(delegate()
             {
                 Form = new MainForm(new Size(240, 320));
-                Form.Shown += delegate { shown.Set(); };
+                Form.Shown += delegate { shown = true; };
                 Application.Run(Form);
             });
             ui.SetApartmentState(ApartmentState.STA);
             ui.Start();
+            Xunit.Assert.True(Game.WaitFor(() => Form != null && Form.IsHandleCreated, 30000), "the main form was not made");
             if (Array.IndexOf(settings, "cheating") >= 0)
             {
                 // With cheating the Testrunner comes first; the tests here go on to the game.
-                Xunit.Assert.True(Game.WaitFor(() => Form != null && Form.IsHandleCreated, 30000), "the main form was not made");
                 Click("Skip");
             }
-            Xunit.Assert.True(shown.WaitOne(30000), "the main form did not come up");
+            if (beforeShown != null)
+            {
+                beforeShown(this);
+            }
+            Xunit.Assert.True(Game.WaitFor(() => shown || !ui.IsAlive, 30000), "the main form did not come up");
+        }
+
+        public bool Closed
+        {
+            get { return !ui.IsAlive; }
         }
 
         public T OnUi<T>(Func<T> function)
@@ -87,13 +113,12 @@ namespace CSharpParts.Tests
         }
 
         /// <summary>
-        /// Taps the child of the control at the point, as the player would; the tap runs on the
+        /// Taps the control (or its child) at the point, as the player would; the tap runs on the
         /// UI thread without waiting for it, since it may open a dialog.
         /// </summary>
         public void Tap(Control parent, int x, int y)
         {
-            Control target = OnUi(() => parent.GetChildAtPoint(new Point(x, y)));
-            Xunit.Assert.True(target != null, "nothing to tap at " + x + "," + y);
+            Control target = OnUi(() => parent.GetChildAtPoint(new Point(x, y)) ?? parent);
             Form.BeginInvoke(new MethodInvoker(delegate
             {
                 typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(target, new object[] { EventArgs.Empty });
@@ -157,12 +182,15 @@ namespace CSharpParts.Tests
 
         public void Dispose()
         {
-            OnUi(delegate
+            if (ui.IsAlive)
             {
-                Form.Close();
-                return true;
-            });
-            ui.Join(10000);
+                OnUi(delegate
+                {
+                    Form.Close();
+                    return true;
+                });
+                ui.Join(10000);
+            }
             Server.Dispose();
         }
     }
