@@ -16,7 +16,7 @@ namespace CSharpParts.Tests
                 using (ProgramUnderTest program = Start())
                 {
                     EnterKronenplatzTrail(program);
-                    Assert.Contains("What has keys", program.OnUi(() => TextsOf(program.Find<TextRiddleScreen>())));
+                    Assert.Contains("What has keys", program.TextsOf(program.Find<TextRiddleScreen>()));
                 }
             });
         }
@@ -45,10 +45,7 @@ namespace CSharpParts.Tests
             {
                 using (ProgramUnderTest program = Start())
                 {
-                    EnterKronenplatzTrail(program);
-                    Answer(program, "piano");
-                    CloseResult(program, "Right!");
-                    Assert.True(program.WaitFor(() => program.Find<LocationRiddleScreen>() != null), "no location riddle");
+                    SolveTheFirstRiddle(program);
                     program.Teleport("Kronenplatz");
                     CloseResult(program, "You have reached");
                     Assert.True(program.WaitFor(() => program.Find<TextRiddleScreen>() != null), "no riddle after the checkpoint");
@@ -63,10 +60,7 @@ namespace CSharpParts.Tests
             {
                 using (ProgramUnderTest program = Start())
                 {
-                    EnterKronenplatzTrail(program);
-                    Answer(program, "piano");
-                    CloseResult(program, "Right!");
-                    Assert.True(program.WaitFor(() => program.Find<LocationRiddleScreen>() != null), "no location riddle");
+                    SolveTheFirstRiddle(program);
                     program.Teleport("Kronenplatz");
                     CloseResult(program, "You have reached");
                     Assert.True(program.WaitFor(() => program.Find<TextRiddleScreen>() != null), "no last riddle");
@@ -144,21 +138,20 @@ namespace CSharpParts.Tests
                 && program.Find<RiddleScreen>().Visible), "no riddle screen");
         }
 
+        /// <summary>Enters the mission and answers its text riddle; the location riddle follows.</summary>
+        private static void SolveTheFirstRiddle(ProgramUnderTest program)
+        {
+            EnterKronenplatzTrail(program);
+            Answer(program, "piano");
+            CloseResult(program, "Right!");
+            Assert.True(program.WaitFor(() => program.Find<LocationRiddleScreen>() != null), "no location riddle");
+        }
+
         private static void Answer(ProgramUnderTest program, string answer)
         {
             Assert.True(program.WaitFor(() => program.Find<TextRiddleScreen>() != null && program.Find<TextRiddleScreen>().GetChildAtPoint(new Point(178, 230)).Enabled), "no riddle to answer");
             TextRiddleScreen riddle = program.Find<TextRiddleScreen>();
-            program.OnUi(delegate
-            {
-                foreach (Control child in riddle.Controls)
-                {
-                    if (child is TextBox)
-                    {
-                        child.Text = answer;
-                    }
-                }
-                return true;
-            });
+            program.SetText(riddle, answer);
             program.Tap(riddle, 178, 230);
         }
 
@@ -167,20 +160,9 @@ namespace CSharpParts.Tests
         {
             Assert.True(program.WaitFor(() => program.Find<RiddleResultPopup>() != null), "no result popup");
             RiddleResultPopup result = program.Find<RiddleResultPopup>();
-            Assert.Contains(text, program.OnUi(() => TextsOf(result)));
+            Assert.Contains(text, program.TextsOf(result));
             program.Tap(result, 120, 285);
             Assert.True(program.WaitFor(() => result.IsDisposed), "the result popup did not close");
-        }
-
-        /// <summary>The texts of the control's children, joined.</summary>
-        private static string TextsOf(Control control)
-        {
-            string texts = "";
-            foreach (Control child in control.Controls)
-            {
-                texts += child.Text + "|";
-            }
-            return texts;
         }
     }
 }

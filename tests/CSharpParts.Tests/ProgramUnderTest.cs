@@ -125,6 +125,36 @@ namespace CSharpParts.Tests
             }));
         }
 
+        /// <summary>Types the text into the control's text box.</summary>
+        public void SetText(Control parent, string text)
+        {
+            OnUi(delegate
+            {
+                foreach (Control child in parent.Controls)
+                {
+                    if (child is TextBox)
+                    {
+                        child.Text = text;
+                    }
+                }
+                return true;
+            });
+        }
+
+        /// <summary>The texts of the control's children, joined.</summary>
+        public string TextsOf(Control control)
+        {
+            return OnUi(delegate
+            {
+                string texts = "";
+                foreach (Control child in control.Controls)
+                {
+                    texts += child.Text + "|";
+                }
+                return texts;
+            });
+        }
+
         /// <summary>Presses a key on the main form.</summary>
         public void Press(Keys key)
         {

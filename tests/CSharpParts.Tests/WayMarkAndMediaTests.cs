@@ -21,7 +21,7 @@ namespace CSharpParts.Tests
                 {
                     program.Teleport("Buero");
                     Control wayMarking = OpenWayMarking(program);
-                    SetText(program, wayMarking, "Meet here");
+                    program.SetText(wayMarking, "Meet here");
                     program.Tap(wayMarking, 120, 285);
                     Assert.True(program.WaitFor(() => ((PictureBox)wayMarking.GetChildAtPoint(new System.Drawing.Point(120, 130))).Image != null), "no photo taken");
                     program.Tap(wayMarking, 197, 285);
@@ -81,7 +81,7 @@ namespace CSharpParts.Tests
                     program.Teleport("Mathebau");
                     Assert.True(program.WaitFor(() => program.Find<PickedUpPopup>() != null), "no gold picked up");
                     Assert.Equal(15, program.OnUi(() => CommandQueueClient.GetConfigurationInstance().GetInventoryModel().GoldCount));
-                    Assert.Contains("15", program.OnUi(() => TextOf(program.Find<PickedUpPopup>())));
+                    Assert.Contains("15", program.TextsOf(program.Find<PickedUpPopup>()));
                 }
             });
         }
@@ -98,7 +98,7 @@ namespace CSharpParts.Tests
                     program.Tap(wayMarking, 197, 285);
                     program.Click("Yes");
                     Assert.True(program.WaitFor(() => program.Find<NormalPopup>() != null), "no message popup");
-                    Assert.Contains("position", program.OnUi(() => TextOf(program.Find<NormalPopup>())));
+                    Assert.Contains("position", program.TextsOf(program.Find<NormalPopup>()));
                 }
             });
         }
@@ -152,31 +152,6 @@ namespace CSharpParts.Tests
             program.Tap(program.Find<StatusScreen>(), 120, 208);
             Assert.True(program.WaitFor(() => program.Find("WayMarking") != null), "no way marking");
             return program.Find("WayMarking");
-        }
-
-        private static void SetText(ProgramUnderTest program, Control parent, string text)
-        {
-            program.OnUi(delegate
-            {
-                foreach (Control child in parent.Controls)
-                {
-                    if (child is TextBox)
-                    {
-                        child.Text = text;
-                    }
-                }
-                return true;
-            });
-        }
-
-        private static string TextOf(Control control)
-        {
-            string texts = "";
-            foreach (Control child in control.Controls)
-            {
-                texts += child.Text + "|";
-            }
-            return texts;
         }
 
         private static bool HasAirnote(string text, string image)
