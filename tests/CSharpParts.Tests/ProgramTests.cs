@@ -52,6 +52,23 @@ namespace CSharpParts.Tests
         }
 
         [Fact]
+        public void QuitGameClosesTheProgramAfterConfirmation()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = new ProgramUnderTest("cheating", "True"))
+                {
+                    program.StartPlaying();
+                    program.Tap(program.Find<NavigationBar>(), 225, 43);
+                    Assert.True(program.WaitFor(() => program.Find<StatusScreen>().Visible), "no status screen");
+                    program.Tap(program.Find<StatusScreen>(), 120, 229);
+                    program.Click("Yes");
+                    Assert.True(Game.WaitFor(() => program.Closed, 10000), "the program did not end");
+                }
+            });
+        }
+
+        [Fact]
         public void AnUnsupportedScreenSizeShowsTheFallback()
         {
             Isolated.Run(delegate
