@@ -28,13 +28,24 @@ namespace GeoFramework.IO
 
     /// <summary>Stream from the machine's GPS device. There is none here: every read raises
     /// Devices.DeviceFailure and throws an IOException.</summary>
-    public class GpsStream : Stream
+    public class GpsStream : ReadOnlyStream
     {
         /// <summary>Never throws; the missing device shows on the first read.</summary>
         public GpsStream()
         {
         }
 
+        /// <summary>Reports the missing device and throws.</summary>
+        public override int Read(byte[] buffer, int offset, int count)
+        {
+            Devices.OnDeviceFailure(this);
+            throw new IOException("No GPS device was found on this machine.");
+        }
+    }
+
+    /// <summary>A stream that is only read, from start to end: the device and replay streams.</summary>
+    public abstract class ReadOnlyStream : Stream
+    {
         public override bool CanRead => true;
         public override bool CanSeek => false;
         public override bool CanWrite => false;
@@ -44,12 +55,5 @@ namespace GeoFramework.IO
         public override long Seek(long offset, SeekOrigin origin) => throw new NotSupportedException();
         public override void SetLength(long value) => throw new NotSupportedException();
         public override void Write(byte[] buffer, int offset, int count) => throw new NotSupportedException();
-
-        /// <summary>Reports the missing device and throws.</summary>
-        public override int Read(byte[] buffer, int offset, int count)
-        {
-            Devices.OnDeviceFailure(this);
-            throw new IOException("No GPS device was found on this machine.");
-        }
     }
 }

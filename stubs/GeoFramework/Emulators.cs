@@ -8,7 +8,7 @@ namespace GeoFramework.Gps.Emulators
 {
     /// <summary>A read-only stream replaying a text file one line (plus CRLF) per ReadInterval, looping at
     /// the end. The file is opened lazily; file errors are reported and retried, never thrown.</summary>
-    public class TextFileEmulator : Stream
+    public class TextFileEmulator : GeoFramework.IO.ReadOnlyStream
     {
         private readonly string file;
         private readonly object readLock = new object();
@@ -31,14 +31,6 @@ namespace GeoFramework.Gps.Emulators
         public TimeSpan ReadInterval { get; set; } = TimeSpan.FromSeconds(1);
 
         public override bool CanRead => !closed.WaitOne(0);
-        public override bool CanSeek => false;
-        public override bool CanWrite => false;
-        public override long Length => throw new NotSupportedException();
-        public override long Position { get => throw new NotSupportedException(); set => throw new NotSupportedException(); }
-        public override void Flush() { }
-        public override long Seek(long offset, SeekOrigin origin) => throw new NotSupportedException();
-        public override void SetLength(long value) => throw new NotSupportedException();
-        public override void Write(byte[] buffer, int offset, int count) => throw new NotSupportedException();
 
         /// <summary>Blocks until the next line is due, then returns (part of) it; returns 0 if closed meanwhile.</summary>
         public override int Read(byte[] buffer, int offset, int count)

@@ -133,7 +133,7 @@ namespace CSharpParts.Tests
                     game.Mission.SendWayMark("Here", picture, true, delegate(Status status) { result = status; });
                     Assert.True(game.WaitFor(() => result.HasValue), "no way mark result");
                     Assert.Equal(StatusType.OK, result.Value.Type);
-                    Assert.True(game.WaitFor(() => HasAirnoteWithPicture()), "the way mark did not come back with its picture");
+                    Assert.True(game.WaitFor(() => Game.HasAirnote("Here", ".JPG")), "the way mark did not come back with its picture");
                     File.Delete(picture);
                 }
             });
@@ -167,22 +167,6 @@ namespace CSharpParts.Tests
         private static MessageModel Riddle(Game game)
         {
             return (MessageModel)game.Mission.CurrentRiddle.Messages[0];
-        }
-
-        private static bool HasAirnoteWithPicture()
-        {
-            AirnotesModel notes = CommandQueueClient.GetConfigurationInstance().GetAirnotes();
-            if (notes != null)
-            {
-                foreach (MessageModel note in notes.AirNotes)
-                {
-                    if (note.MessageText == "Here" && note.ImageId.EndsWith(".JPG"))
-                    {
-                        return true;
-                    }
-                }
-            }
-            return false;
         }
     }
 }

@@ -7,6 +7,7 @@ using System.Net.Sockets;
 using System.Threading;
 using AWEClientLibrary.Client;
 using AWEClientLibrary.Protocol;
+using AWEClientLibrary.WorldModel;
 using GPSMission;
 using ZalleRex;
 
@@ -192,6 +193,23 @@ namespace CSharpParts.Tests
             {
                 return Messages.Exists(m => m.Type == type);
             }
+        }
+
+        /// <summary>Whether an airnote with the text and a picture id ending so has come back.</summary>
+        public static bool HasAirnote(string text, string image)
+        {
+            AirnotesModel notes = CommandQueueClient.GetConfigurationInstance().GetAirnotes();
+            if (notes != null)
+            {
+                foreach (MessageModel note in notes.AirNotes)
+                {
+                    if (note.MessageText == text && note.ImageId.EndsWith(image))
+                    {
+                        return true;
+                    }
+                }
+            }
+            return false;
         }
 
         /// <summary>Teleports to a place (the Cheating screen's call).</summary>

@@ -22,12 +22,11 @@ namespace CSharpParts.Tests
                     program.Teleport("Buero");
                     Control wayMarking = OpenWayMarking(program);
                     program.SetText(wayMarking, "Meet here");
-                    program.Tap(wayMarking, 120, 285);
-                    Assert.True(program.WaitFor(() => ((PictureBox)wayMarking.GetChildAtPoint(new System.Drawing.Point(120, 130))).Image != null), "no photo taken");
+                    TakePhoto(program, wayMarking);
                     program.Tap(wayMarking, 197, 285);
                     program.Click("Yes");
                     Assert.True(program.WaitFor(() => program.Find("WayMarking") == null && program.Find<OKPopup>() != null), "no \"Waymark uploaded\"");
-                    Assert.True(program.WaitFor(() => HasAirnote("Meet here", ".JPG")), "the way mark did not come back with its photo");
+                    Assert.True(program.WaitFor(() => Game.HasAirnote("Meet here", ".JPG")), "the way mark did not come back with its photo");
                 }
             });
         }
@@ -41,8 +40,7 @@ namespace CSharpParts.Tests
                 {
                     program.Teleport("Buero");
                     Control wayMarking = OpenWayMarking(program);
-                    program.Tap(wayMarking, 120, 285);
-                    Assert.True(program.WaitFor(() => ((PictureBox)wayMarking.GetChildAtPoint(new System.Drawing.Point(120, 130))).Image != null), "no photo taken");
+                    TakePhoto(program, wayMarking);
                     program.Server.Dispose();
                     program.Tap(wayMarking, 197, 285);
                     program.Click("Yes");
@@ -66,7 +64,7 @@ namespace CSharpParts.Tests
                     Assert.True(program.WaitFor(() => task.GetChildAtPoint(new System.Drawing.Point(197, 285)) != null), "no share button after the photo");
                     program.Tap(task, 197, 285);
                     Assert.True(program.WaitFor(() => task.IsDisposed && program.Find<OKPopup>() != null), "no \"Photo uploaded\"");
-                    Assert.True(program.WaitFor(() => HasAirnote("", ".JPG")), "the photo did not arrive");
+                    Assert.True(program.WaitFor(() => Game.HasAirnote("", ".JPG")), "the photo did not arrive");
                 }
             });
         }
@@ -144,6 +142,13 @@ namespace CSharpParts.Tests
             return program;
         }
 
+        /// <summary>Takes a photo with way marking's camera button.</summary>
+        private static void TakePhoto(ProgramUnderTest program, Control wayMarking)
+        {
+            program.Tap(wayMarking, 120, 285);
+            Assert.True(program.WaitFor(() => ((PictureBox)wayMarking.GetChildAtPoint(new System.Drawing.Point(120, 130))).Image != null), "no photo taken");
+        }
+
         /// <summary>Opens way marking with the status screen's photo button.</summary>
         private static Control OpenWayMarking(ProgramUnderTest program)
         {
@@ -152,22 +157,6 @@ namespace CSharpParts.Tests
             program.Tap(program.Find<StatusScreen>(), 120, 208);
             Assert.True(program.WaitFor(() => program.Find("WayMarking") != null), "no way marking");
             return program.Find("WayMarking");
-        }
-
-        private static bool HasAirnote(string text, string image)
-        {
-            AirnotesModel notes = CommandQueueClient.GetConfigurationInstance().GetAirnotes();
-            if (notes != null)
-            {
-                foreach (MessageModel note in notes.AirNotes)
-                {
-                    if (note.MessageText == text && note.ImageId.EndsWith(image))
-                    {
-                        return true;
-                    }
-                }
-            }
-            return false;
         }
     }
 }
