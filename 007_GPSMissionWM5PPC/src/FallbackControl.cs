@@ -19,6 +19,7 @@ namespace GPSMissionWM5PPC
 
             simpleMessage = new Label();
             simpleMessage.Font = GlobalDrawingObjects.fontLargeBold;
+            simpleMessage.ForeColor = GlobalDrawingObjects.TextColor;
             simpleMessage.Text = "Resolution not supported.";
             Controls.Add(simpleMessage);
         }

@@ -78,6 +78,7 @@ namespace CSharpParts.Tests
                     Assert.Equal(SeldeTor.Resolution.UNSUPPORTED, form.DefaultResolution);
                     Assert.IsType<FallbackControl>(form.Controls[0]);
                     Assert.Equal("Resolution not supported.", form.Controls[0].Controls[0].Text);
+                    Assert.NotEqual(form.Controls[0].Controls[0].BackColor.ToArgb(), form.Controls[0].Controls[0].ForeColor.ToArgb());
                 }
             });
         }
