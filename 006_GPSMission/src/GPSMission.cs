@@ -96,6 +96,7 @@ namespace GPSMission
         private Hashtable announcedPhotoTasks = new Hashtable();
         private string wayMarkText;
         private WayMarkDropedDelegate wayMarkDone;
+        private bool loginRefused;
 
         public GPSMission(IGPSMissionGUI gui)
         {
@@ -201,6 +202,7 @@ namespace GPSMission
             string player = Config.GetInstance().GetConfig(Config.KEY_PLAYER);
             string password = Config.GetInstance().GetConfig(Config.KEY_PASSWORD) ?? "";
             userName = player;
+            loginRefused = false;
             if (cqc.BackgroundIsRunning)
             {
                 cqc.ChangeUser(player, password);
@@ -577,15 +579,19 @@ namespace GPSMission
             }
         }
 
-        /// <summary>An unknown user brings the login back; a lost session logs in again.</summary>
+        /// <summary>
+        /// An unknown user brings the login back, and the refused name waits for the player's
+        /// next Login; a lost session logs in again.
+        /// </summary>
         public void NotifyNotLoggedIn(bool unknownLoginHandle)
         {
             if (unknownLoginHandle)
             {
+                loginRefused = true;
                 SetServerStatus(StatusType.NotConnected);
                 gui.RedoLogin();
             }
-            else
+            else if (!loginRefused)
             {
                 cqc.Login();
             }

@@ -2,6 +2,7 @@ using System.Collections;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using System.Threading;
 using AlvaLin;
 using AWEClientLibrary.Client;
 using AWEClientLibrary.WorldModel;
@@ -38,6 +39,11 @@ namespace CSharpParts.Tests
                 {
                     Assert.True(game.WaitFor(() => game.RedoLogins > 0), "no RedoLogin");
                     Assert.Equal(StatusType.NotConnected, game.Mission.ServerStatus.Type);
+                    // Until the player confirms the popup, the refused name is not sent again
+                    // (the queue sends a command each 5 s, a heartbeat when it is idle).
+                    Thread.Sleep(20000);
+                    Assert.Equal(1, game.RedoLogins);
+                    Assert.Equal(1, game.Server.Requests("action=login"));
                 }
             });
         }

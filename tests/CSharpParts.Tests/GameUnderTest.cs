@@ -60,6 +60,8 @@ namespace CSharpParts.Tests
     {
         private readonly Process process;
         public readonly int Port;
+        /// <summary>The lines the server printed, one for each request.</summary>
+        public readonly List<string> Log = new List<string>();
 
         public StandInServer()
         {
@@ -73,7 +75,13 @@ namespace CSharpParts.Tests
                 UseShellExecute = false,
                 RedirectStandardOutput = true,
             });
-            process.OutputDataReceived += delegate { };
+            process.OutputDataReceived += delegate(object sender, DataReceivedEventArgs line)
+            {
+                lock (Log)
+                {
+                    Log.Add(line.Data);
+                }
+            };
             process.BeginOutputReadLine();
             Assert(Game.WaitFor(delegate
             {
@@ -92,6 +100,15 @@ namespace CSharpParts.Tests
         public string Url
         {
             get { return "http://127.0.0.1:" + Port; }
+        }
+
+        /// <summary>How many requests so far contained the text.</summary>
+        public int Requests(string text)
+        {
+            lock (Log)
+            {
+                return Log.FindAll(line => line != null && line.Contains(text)).Count;
+            }
         }
 
         private static void Assert(bool condition, string message)
