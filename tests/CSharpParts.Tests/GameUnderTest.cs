@@ -60,8 +60,8 @@ namespace CSharpParts.Tests
     {
         private readonly Process process;
         public readonly int Port;
-        /// <summary>The lines the server printed, one for each request.</summary>
-        public readonly List<string> Log = new List<string>();
+        /// <summary>The lines the server printed: its banner, then one for each request.</summary>
+        private readonly List<string> Log = new List<string>();
 
         public StandInServer()
         {
