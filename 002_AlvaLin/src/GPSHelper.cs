@@ -259,8 +259,7 @@ namespace AlvaLin
         #region Initialization
 
         /// <summary>
-        /// StartGps runs before the watches are created, so events arriving during start must not
-        /// touch them yet.
+        /// The watches are created before StartGps, so events arriving during start can use them.
         /// </summary>
         public void Initialize(DeviceRules gpsDevice)
         {
@@ -270,9 +269,9 @@ namespace AlvaLin
             
             Devices.DeviceDetectionExceptionOccurred += new ExceptionEventHandler(GPS_ExceptionOccurred);
             Devices.DeviceFailure += new DeviceEventHandler(GPS_DeviceFailure);
-            this.StartGps(gpsDevice);
             this.watch = new HighResolutionClock();
             this.sentenceWatch = new HighResolutionClock();
+            this.StartGps(gpsDevice);
             // Checks every 10 seconds for a silent receiver; the helper passes itself as the timer
             // state.
             sanityCheck = new Timer(new TimerCallback(this.sanityCheck_Tick), this, 10000, 10000);
@@ -543,7 +542,7 @@ namespace AlvaLin
         {
             if (this.gpsDevice.TimeDeltaStable())
             {
-                if (Math.Abs(e.Azimuth.DecimalDegrees - this.lastBearing.DecimalDegrees) < bearingWindow)
+                if (Math.Abs(Math.IEEERemainder(e.Azimuth.DecimalDegrees - this.lastBearing.DecimalDegrees, 360)) < bearingWindow)
                 {
                     this.stableBearingsCount += 1;
                     if (this.stableBearingsCount >= 3)
@@ -628,6 +627,7 @@ namespace AlvaLin
                 this.currentPosition = loc.Position as Position;
                 this.currentMethod = loc.Method;
                 this.currentBearing = loc.Azimuth;
+                this.validPositionCache = null;
 
                 if (this.gpsPositionUpdate != null)
                 {

@@ -1,6 +1,8 @@
+using System;
 using System.IO;
 using System.Threading;
 using AlvaLin;
+using GeoFramework;
 using Xunit;
 using ZalleRex;
 
@@ -11,15 +13,10 @@ namespace CSharpParts.Tests
         [Fact]
         public void AReplayFileGivesItsPositionAndStateOK()
         {
-            File.WriteAllLines(Path.Combine(LocalDirectoryManager.InstallationDirectory, "test.nmea"), new[]
-            {
+            GPSHelper gps = Replay(
                 "$GPGSA,A,3,04,05,09,12,24,,,,,,,,2.5,1.3,2.1*39",
                 "$GPRMC,120000.00,A,4900.4800,N,00824.6000,E,14.6,44.0,161206,,,A*55",
-                "$GPGGA,120000.00,4900.4800,N,00824.6000,E,1,05,1.3,115.0,M,47.9,M,,*6E",
-            });
-            Config.GetInstance().SetConfig(Config.KEY_NMEA_REPLAY_FILE, "test.nmea");
-
-            GPSHelper gps = new GPSHelper();
+                "$GPGGA,120000.00,4900.4800,N,00824.6000,E,1,05,1.3,115.0,M,47.9,M,,*6E");
             GPSHelperEventArgs update = null;
             ManualResetEvent updated = new ManualResetEvent(false);
             gps.GpsPositionUpdate += delegate(GPSHelperEventArgs args) { update = args; updated.Set(); };
@@ -35,6 +32,43 @@ namespace CSharpParts.Tests
             {
                 gps.KillGps();
             }
+        }
+
+        [Fact]
+        public void ACourseSwingingAcrossNorthIsASteadyBearing()
+        {
+            GPSHelper gps = Replay(
+                "$GPRMC,120000.00,A,4900.4800,N,00824.6000,E,14.6,359.0,161206,,,A*6A",
+                "$GPRMC,120002.00,A,4900.4857,N,00824.6087,E,14.6,1.0,161206,,,A*6B",
+                "$GPRMC,120004.00,A,4900.4914,N,00824.6175,E,14.6,359.0,161206,,,A*69",
+                "$GPRMC,120006.00,A,4900.4972,N,00824.6262,E,14.6,1.0,161206,,,A*60");
+            gps.Initialize(new MockDeviceRules());
+            try
+            {
+                Assert.True(SpinWait.SpinUntil(() => gps.GetBearing().DecimalDegrees == 359, 10000), "bearing " + gps.GetBearing().DecimalDegrees);
+            }
+            finally
+            {
+                gps.KillGps();
+            }
+        }
+
+        [Fact]
+        public void ASecondWirelessLocationReplacesTheFirst()
+        {
+            GPSHelper gps = new GPSHelper();
+            gps.AlternativeLocation(new GPSHelperEventArgs(new Azimuth(0), new TemporaryPosition("8.41", "49.008"), Method.Wifi, null));
+            Assert.Equal(49.008, gps.GetPosition().Position.Latitude.DecimalDegrees, 4);
+            gps.AlternativeLocation(new GPSHelperEventArgs(new Azimuth(0), new TemporaryPosition("8.42", "49.009"), Method.Wifi, null));
+            Assert.Equal(49.009, gps.GetPosition().Position.Latitude.DecimalDegrees, 4);
+        }
+
+        /// <summary>A helper that will replay the lines (MockDeviceRules) once initialized.</summary>
+        private static GPSHelper Replay(params string[] lines)
+        {
+            File.WriteAllLines(Path.Combine(LocalDirectoryManager.InstallationDirectory, "test.nmea"), lines);
+            Config.GetInstance().SetConfig(Config.KEY_NMEA_REPLAY_FILE, "test.nmea");
+            return new GPSHelper();
         }
     }
 }
