@@ -125,8 +125,12 @@ namespace AlvaLin
                 // take the sentence into account it if it does not differ more than 1 sec from the last one
                 if (Math.Abs(delta.Subtract(D0SatLocal).TotalMilliseconds) < 1000)
                 {
-                    // Unstable fixes do not reset the count; they only replace the stored offset.
                     this.StableQueueFixes += 1;
+                }
+                else
+                {
+                    // An unstable fix starts the count of consecutive stable fixes again.
+                    this.StableQueueFixes = 0;
                 }
                 D0SatLocal = delta;
             }

@@ -63,6 +63,23 @@ namespace CSharpParts.Tests
             Assert.Equal(49.009, gps.GetPosition().Position.Latitude.DecimalDegrees, 4);
         }
 
+        [Fact]
+        public void AnHTCReceiverTrustsItsClockOnlyAfterConsecutiveAgreeingFixes()
+        {
+            HTCDeviceRules rules = new HTCDeviceRules();
+            Position here = new Position(new Latitude(49.008), new Longitude(8.41));
+            // Satellite time ahead of the device by offsets that agree with the one before, then
+            // jump by 2 seconds, in turn.
+            foreach (int ms in new[] { 5000, 5100, 7100, 7200, 9200, 9300, 11300, 11400 })
+            {
+                rules.FixFoundCallback(new PositionEventArgs(here, DateTime.Now.AddMilliseconds(ms)));
+            }
+            Assert.False(rules.TimeDeltaStable());
+            rules.FixFoundCallback(new PositionEventArgs(here, DateTime.Now.AddMilliseconds(11500)));
+            rules.FixFoundCallback(new PositionEventArgs(here, DateTime.Now.AddMilliseconds(11600)));
+            Assert.True(rules.TimeDeltaStable());
+        }
+
         /// <summary>A helper that will replay the lines (MockDeviceRules) once initialized.</summary>
         private static GPSHelper Replay(params string[] lines)
         {
