@@ -80,6 +80,14 @@ namespace CSharpParts.Tests
             Assert.True(rules.TimeDeltaStable());
         }
 
+        [Fact]
+        public void TheTourStopsWhenTheGameEnds()
+        {
+            GPSHelper gps = new GPSHelper();
+            gps.Initialize(new TourDeviceRules());
+            gps.KillGps();
+        }
+
         /// <summary>A helper that will replay the lines (MockDeviceRules) once initialized.</summary>
         private static GPSHelper Replay(params string[] lines)
         {
