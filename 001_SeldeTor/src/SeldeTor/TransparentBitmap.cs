@@ -98,16 +98,16 @@ namespace SeldeTor
             ImageDC = GDIPlus.CreateCompatibleDC(screenDC);
             AlphaDC = GDIPlus.CreateCompatibleDC(screenDC);
             AlphaBitmap = GDIPlus.CreateCompatibleBitmap(screenDC, width, height);
-            // SelectObject returns the object that was selected before, so AlphaBitmap ends up
-            // holding the DC's previous bitmap, not the new one.
-            AlphaBitmap = GDIPlus.SelectObject(AlphaDC, AlphaBitmap);
+            // SelectObject returns the object that was selected before; AlphaBitmap keeps the new
+            // bitmap, which Dispose frees after deleting the DC.
+            GDIPlus.SelectObject(AlphaDC, AlphaBitmap);
 
             
             // A 1 bpp bitmap: blitting a colour DC into it turns pixels equal to the source
             // background colour white and all other pixels black.
             IntPtr hbitmap =  GDIPlus.CreateBitmap(width, height, 1, 1, IntPtr.Zero);
             IntPtr monoDC = GDIPlus.CreateCompatibleDC(IntPtr.Zero);
-            hbitmap = GDIPlus.SelectObject(monoDC, hbitmap);
+            GDIPlus.SelectObject(monoDC, hbitmap);
 
             // COLORREF layout is 0x00BBGGRR. For example, magenta (R=255, G=0, B=255) gives
             // 0x00FF00FF.
@@ -121,7 +121,7 @@ namespace SeldeTor
             MaskBitmap =  GDIPlus.CreateCompatibleBitmap(screenDC, width, height);
             // The mask is copied into a colour-compatible bitmap so it can later be ANDed against
             // colour DCs without mono conversion.
-            MaskBitmap = GDIPlus.SelectObject(MaskDC, MaskBitmap);
+            GDIPlus.SelectObject(MaskDC, MaskBitmap);
 
             
 
@@ -135,13 +135,13 @@ namespace SeldeTor
             IntPtr maskInvDC =  GDIPlus.CreateCompatibleDC(IntPtr.Zero);
             IntPtr maskInverted =  GDIPlus.CreateCompatibleBitmap(ImageDC, width, height);
 
-            maskInverted = GDIPlus.SelectObject(maskInvDC, maskInverted);
+            GDIPlus.SelectObject(maskInvDC, maskInverted);
             // The inverted mask is black where the key colour was and white elsewhere.
             GDIPlus.BitBlt(maskInvDC, 0, 0, width, height, MaskDC, 0, 0, GDIPlus.NOTSRCCOPY);
 
 
             ImageBitmap = GDIPlus.CreateCompatibleBitmap(screenDC, width, height);
-            ImageBitmap = GDIPlus.SelectObject(ImageDC, ImageBitmap );
+            GDIPlus.SelectObject(ImageDC, ImageBitmap );
 
             
             GDIPlus.BitBlt(ImageDC, 0, 0, width, height, screenDC, 0, 0, GDIPlus.SRCCOPY);
