@@ -30,7 +30,7 @@ namespace Radar
 
             if (skin.compass != null)
             {
-                compassPos = new ScreenPosition(specification, -(skin.compass.Width() / 2), -(skin.compass.Width() / 2), false);
+                compassPos = new ScreenPosition(specification, -(skin.compass.Width() / 2), -(skin.compass.Height() / 2), false);
             }
 
             radarImage = new Bitmap(specification.getXPixels(), specification.getYPixels());
