@@ -10,7 +10,7 @@ Public Class HighResolutionClock
 
   Shared Function isSupported() As Boolean
       Dim hf As Long = 0
-      Return ((QueryPerformanceFrequency(hf)) = 0)
+      Return ((QueryPerformanceFrequency(hf)) <> 0)
   End Function
 
   Shared Function getFrequency() As Long
