@@ -44,8 +44,12 @@ Public Class JobQueue
             End SyncLock
 
             If (job IsNot Nothing) Then
-                ' Runs outside the lock so that a long job does not block EnqueueJob.
-                job.Execute()
+                ' Runs outside the lock so that a long job does not block EnqueueJob. A job that
+                ' throws must not end the worker, or the state stays RUNNING and no job runs again.
+                Try
+                    job.Execute()
+                Catch ex As Exception
+                End Try
             End If
 
             SyncLock queueLock

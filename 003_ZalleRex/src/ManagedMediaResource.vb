@@ -95,8 +95,8 @@ Public MustInherit Class ManagedMediaResource
 
             Dim bufferSize As Integer = 16384
 
-            ' Zero means the size is unknown, so the buffer size is used.
-            If (expectedFileSize = 0) Then
+            ' Zero or less (-1) means the size is unknown, so the buffer size is used.
+            If (expectedFileSize <= 0) Then
                 expectedFileSize = bufferSize
             End If
 
@@ -107,7 +107,7 @@ Public MustInherit Class ManagedMediaResource
             While currentBufferSize > 0
                 fileStream.Write(myBuffer, 0, currentBufferSize)
                 totalBytesWritten += currentBufferSize
-                currentBufferSize = inputFile.Read(myBuffer, 0, bufferSize)
+                currentBufferSize = inputFile.Read(myBuffer, 0, expectedFileSize)
             End While
 
         Catch webException As WebException
