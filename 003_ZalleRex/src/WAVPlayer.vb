@@ -15,6 +15,7 @@ Public Class WAVPlayer
 
     Dim m_fileName As String
     Dim m_soundBytes As Byte()
+    Dim m_soundPin As GCHandle
 
     Public Sub New(ByVal fileName As String)
         m_fileName = fileName
@@ -23,11 +24,18 @@ Public Class WAVPlayer
     Public Sub New(ByVal stream As Stream)
         ReDim m_soundBytes(stream.Length)
         stream.Read(m_soundBytes, 0, stream.Length)
+        m_soundPin = GCHandle.Alloc(m_soundBytes, GCHandleType.Pinned)
+    End Sub
+
+    Protected Overrides Sub Finalize()
+        If m_soundPin.IsAllocated Then m_soundPin.Free()
+        MyBase.Finalize()
     End Sub
 
     ''' <summary>
     ''' A file name takes precedence. Otherwise the buffered bytes are passed with SND_MEMORY.
-    ''' SND_ASYNC lets the call return while the sound is still playing.
+    ''' SND_ASYNC lets the call return while the sound is still playing, so the bytes stay pinned
+    ''' for the player's life.
     ''' </summary>
     Public Sub Play()
         If Not m_fileName Is Nothing Then
@@ -43,7 +51,7 @@ Public Class WAVPlayer
     ''' </summary>
     <DllImport("CoreDll.dll", EntryPoint:="PlaySound", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
       Public Shared Function WCE_PlaySound( _
-      <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szSound As String, _
+      <MarshalAs(UnmanagedType.LPWStr)> ByVal szSound As String, _
       ByVal hMod As IntPtr, _
       ByVal flags As Int32 _
       ) As Int32
