@@ -104,15 +104,15 @@ Public Class ManagedSound
     End Sub
 
     ''' <summary>
-    ''' The resource is marked downloaded even when the download throws. notAvailable then makes
-    ''' Play return without a sound.
+    ''' The resource is marked downloaded even when the download fails or throws. notAvailable then
+    ''' makes Play return without a sound.
     ''' </summary>
     Public Overrides Sub LoadRemote(ByVal filesize As Integer)
         If IO.File.Exists(GetLocalPath()) Then
             downloaded = True
         Else
             Try
-                DownloadFileBinary(URL + ServerDirectory + GetMediaId(), filesize)
+                notAvailable = Not DownloadFileBinary(URL + ServerDirectory + GetMediaId(), filesize)
                 downloaded = True
             Catch ex As Exception
                 downloaded = True

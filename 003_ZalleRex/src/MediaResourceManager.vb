@@ -43,9 +43,11 @@ Public Class MediaResourceManager
         Dim usage As Long = 0
 
         Dim de As DictionaryEntry
-        For Each de In MediaCache
-            usage += CType(de.Value, ManagedMediaResource).GetRAMSize()
-        Next
+        SyncLock CacheLock
+            For Each de In MediaCache
+                usage += CType(de.Value, ManagedMediaResource).GetRAMSize()
+            Next
+        End SyncLock
         Return usage
     End Function
 

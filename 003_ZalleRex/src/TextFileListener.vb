@@ -39,6 +39,7 @@ Public Class TextFileListener
 
     Public Overrides Sub Close()
         MyBase.Close()
+        If logfile.BaseStream Is Nothing Then Return ' already closed
         logfile.Flush()
         logfile.Close()
     End Sub 'Close
