@@ -46,8 +46,11 @@ Public Class NewsTest1
             ' The list is read through an enumerator only; the messages are not checked.
             Dim newslistenum As IEnumerator(Of MessageModel) = news1.NewsList.GetEnumerator()
             Dim msg As MessageModel
+            newslistenum.MoveNext()
             msg = newslistenum.Current
+            newslistenum.MoveNext()
             msg = newslistenum.Current
+            newslistenum.MoveNext()
             msg = newslistenum.Current
         End If
         RunCount += 1
@@ -90,8 +93,11 @@ Public Class NewsTest2
             Dim news1 As NewsModel = CommandQueueClient.GetWorldServer().GetNews()
             Dim newslistenum As IEnumerator(Of MessageModel) = news1.NewsList.GetEnumerator()
             Dim msg As MessageModel
+            newslistenum.MoveNext()
             msg = newslistenum.Current
+            newslistenum.MoveNext()
             msg = newslistenum.Current
+            newslistenum.MoveNext()
             msg = newslistenum.Current
         End If
         RunCount += 1
@@ -152,8 +158,11 @@ Public Class NewsTest3
             n2 = CommandQueueClient.GetWorldServer().GetNews()
             Dim newslistenum As IEnumerator(Of MessageModel) = n2.NewsList.GetEnumerator()
             Dim msg As MessageModel
+            newslistenum.MoveNext()
             msg = newslistenum.Current
+            newslistenum.MoveNext()
             msg = newslistenum.Current
+            newslistenum.MoveNext()
             msg = newslistenum.Current
 
             CommandQueueClient.GetConfigurationInstance().ChangeTestfile("newstest3.xml")

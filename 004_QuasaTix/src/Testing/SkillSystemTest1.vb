@@ -121,8 +121,8 @@ Namespace Testing
 		End Sub
 
 		''' <summary>
-		''' Any read or parse error is swallowed and Nothing is returned, while Cleanup closes the
-		''' stream in every case.
+		''' Any read or parse error is passed on to the caller, while Cleanup closes the stream in every
+		''' case.
 		''' </summary>
 		Private Function ReadSingleSkillTestFile(name As String) As Skill
 			Dim XMLTestReader As XmlReader
@@ -134,7 +134,7 @@ Namespace Testing
 				XMLTestReader.MoveToContent() ' Next Method does currently not support <?XML...>-tags
 				theSkill = SkillSetFactory.condReadSkill(XMLTestReader, ServerEventParserSettings.GetInstance)
 			Catch ex As Exception
-
+				Throw
 			Finally
 				Cleanup()
 			End Try
@@ -142,7 +142,7 @@ Namespace Testing
 		End Function
 
 		''' <summary>
-		''' Returns Nothing on any error, and the stream is always closed by Cleanup.
+		''' Passes any error on to the caller, and the stream is always closed by Cleanup.
 		''' </summary>
 		Private Function ReadSkillsetTestFile(name As String) As SkillSet
 			Dim XMLTestReader As XmlReader
@@ -154,7 +154,7 @@ Namespace Testing
 				XMLTestReader.MoveToContent() ' Next Method does currently not support <?XML...>-tags
 				theSkillSet = SkillSetFactory.condCreateSkillSet(XMLTestReader, ServerEventParserSettings.GetInstance)
 			Catch ex As Exception
-
+				Throw
 			Finally
 				Cleanup()
 			End Try

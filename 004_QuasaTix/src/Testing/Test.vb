@@ -42,6 +42,7 @@ Namespace Testing
 			Try
 				fr = File.OpenRead(LocalDirectoryManager.EnsureDirectory("Testdata_compact") + "\" + testfile)
 			Catch ex As Exception
+				Throw
 			End Try
 			Return XmlReader.Create(fr, parserSettings)
 		End Function

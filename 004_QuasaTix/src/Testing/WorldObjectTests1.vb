@@ -52,7 +52,7 @@ Namespace Testing
 		End Sub
 
 		''' <summary>
-		''' Returns Nothing on any read or parse error, and Cleanup closes the stream in every case.
+		''' Passes any read or parse error on to the caller, and Cleanup closes the stream in every case.
 		''' </summary>
 		Private Function CreateTestWOSet(name As String) As WorldObjectSet
 			Dim XMLTestreader As XmlReader
@@ -69,7 +69,7 @@ Namespace Testing
 
 				theSet = WorldObjectSetFactory.condCreateWOSet(XMLTestreader, ServerEventParserSettings.GetInstance)
 			Catch ex As Exception
-
+				Throw
 			Finally
 				Cleanup()
 			End Try
