@@ -29,10 +29,17 @@ Public Class URLEncoder
                        (n >= 65 AndAlso n <= 90) OrElse _
                        (n >= 97 AndAlso n <= 122) Then
                     sb.Append(ChrW(n))
+                ElseIf n > 255 Then
+                    ' Code points above 255 are sent as their UTF-8 bytes, each as %XX; a surrogate
+                    ' pair is one code point.
+                    Dim len As Integer = If(Char.IsSurrogatePair(s, i), 2, 1)
+                    For Each b As Byte In Encoding.UTF8.GetBytes(s.Substring(i, len))
+                        sb.Append("%" & b.ToString("X2"))
+                    Next
+                    i += len - 1
                 Else
                     sb.Append("%")
-                    ' Pads values up to 15 to two hex digits. Code points above 255 give more than
-                    ' two digits.
+                    ' Pads values up to 15 to two hex digits.
                     If n <= 15 Then
                         sb.Append("0")
                     End If

@@ -31,9 +31,9 @@ Namespace Protocol
                 Me.exc = exc
 
                 If (exc.Status = WebExceptionStatus.ProtocolError) Then
+                    Me.errorType = WebError.HTTP_UNHANDLED
                     If CheckForErrorType(exc, "404") Then Me.errorType = WebError.HTTP_404
                     If CheckForErrorType(exc, "500") Then Me.errorType = WebError.HTTP_500
-                    Me.errorType = WebError.HTTP_UNHANDLED
                 End If
                 ' Status holds one value, so at most one of these branches applies. Any status not
                 ' handled here keeps UNKNOWN, as does a Nothing exception.
@@ -73,17 +73,18 @@ Namespace Protocol
         ''' </summary>
         ''' <param name="ex">The Exception to look for the error code.</param>
         ''' <param name="errorText">The errortext such as "404"</param>
-        ''' <remarks>Recursively examins the type string of the given exception
+        ''' <remarks>Recursively examins the message of the given exception
         ''' and its inner exceptions.</remarks>
         Private Shared Function CheckForErrorType(ByVal ex As Exception, ByVal errorText As String) As Boolean
             Dim found As Boolean = False
             If Not ex Is Nothing Then
-                If ex.GetType().ToString().IndexOf(errorText) > 0 Then
+                If ex.Message.IndexOf(errorText) > 0 Then
                     found = True
                 Else
-                    CheckForErrorType(ex.InnerException, errorText)
+                    found = CheckForErrorType(ex.InnerException, errorText)
                 End If
             End If
+            Return found
         End Function
 
     End Class

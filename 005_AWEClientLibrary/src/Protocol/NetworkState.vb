@@ -106,7 +106,7 @@ Namespace Protocol
                     res = NetworkOpinion.FATAL
                     LastReason = "Too many timeouts."
                 End If
-                If unhandled = 1 Then
+                If unhandled > 0 Then
                     res = NetworkOpinion.FATAL
                     LastReason = "Unknown http errors that probably will not go away."
                 End If

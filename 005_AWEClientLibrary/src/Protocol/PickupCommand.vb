@@ -37,7 +37,7 @@ Namespace Protocol
 
         Public Overrides Function GetQueryString() As String
             Return "action=" & URLEncoder.URLEncode(GetCommandId) & "&item_id=" & URLEncoder.URLEncode(it.GetId) & "&" & _
-                 URLEncoder.URLEncode(ServerCommand.GetPositionQueryString(QueryLocation))
+                 ServerCommand.GetPositionQueryString(QueryLocation)
         End Function
 
         ''' <summary>
