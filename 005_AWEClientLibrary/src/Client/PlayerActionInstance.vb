@@ -21,9 +21,11 @@ Namespace Client
                 For Each Parameter As PlayerActionParameter In doThis.Parameters
                     If Parameter.HasValue Then
                         Dim wo As WorldObject = CommandQueueClient.GetWorldServer.GetWO(Parameter.ParamValue)
-                        ' Keys must be unique, so two valued parameters with the same id make
-                        ' Collection.Add throw.
-                        SavedWOs.Add(wo.ShallowClone, wo.GetId)
+                        ' Keys must be unique, so an object is saved once even when two valued
+                        ' parameters name the same id.
+                        If Not SavedWOs.Contains(wo.GetId) Then
+                            SavedWOs.Add(wo.ShallowClone, wo.GetId)
+                        End If
                     End If
                 Next
             End If

@@ -115,7 +115,8 @@ Namespace WorldModel
 
         Overrides Function ShallowClone() As WorldObject
             Dim tres As Item
-            tres = New Item(GetPosition, Me.GetMessage, Me.GetId, Me.GetNiceName, Me.GetItemType, Me.GetDescription, Me.GetImageId(), Me.HowMany, Me.Slot, Me.GetRenderModifiers())
+            tres = New Item(GetPosition, Me.GetMessage, Me.GetId, MyBase.GetNiceName, Me.GetItemType, Me.GetDescription, Me.GetImageId(), Me.GetActions, Me.HowMany, Me.Slot, Me.GetRenderModifiers())
+            tres.FitsSlot = CType(Me.FitsSlot.Clone(), Boolean())
             Return tres
         End Function
 

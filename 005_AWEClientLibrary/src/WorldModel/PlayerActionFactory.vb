@@ -113,10 +113,10 @@ Namespace WorldModel
                 Dim doubleInText As String = pPreparedTextReader.GetAttribute(sep.attr_range)
                 Dim range As Double
                 ' A missing range means 0, which is unranged. An unparsable range also leaves 0.
-                ' Double.Parse uses the current culture's decimal separator.
+                ' Double.Parse uses the protocol's decimal point, whatever the device culture.
                 If (doubleInText <> "") Then
                     Try
-                        range = Double.Parse(doubleInText)
+                        range = Double.Parse(doubleInText, Protocol.ServerCommand.FormatCulture)
                     Catch ex As Exception
                     End Try
                 Else

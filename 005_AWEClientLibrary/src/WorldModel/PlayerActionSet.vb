@@ -46,11 +46,13 @@ Namespace WorldModel
         Public Sub Append(ByVal other As PlayerActionSet)
             If other Is Nothing = False Then
                 ' Without this, only the actions matching the other set's filter would be copied.
-                ' The other set's filter stays cleared afterwards.
+                ' The other set's filter is set again afterwards.
+                Dim otherFilter As PlayerActionFilter = other.Filter
                 other.ClearFilter()
                 For Each o As PlayerAction In other
                     Me.Add(other.Current)
                 Next
+                other.SetFilter(otherFilter)
             End If
         End Sub
 
@@ -111,11 +113,13 @@ Namespace WorldModel
 
         Public Overrides Function ToString() As String
             Dim res As String = "--- ActionSet ---" + vbCrLf
-            ' The filter is cleared so every action is listed, and it remains cleared afterwards.
+            ' The filter is cleared so every action is listed, and it is set again afterwards.
+            Dim savedFilter As PlayerActionFilter = Filter
             Me.ClearFilter()
             For Each action As PlayerAction In Me
                 res += action.ToString + vbCrLf
             Next
+            Me.SetFilter(savedFilter)
             Return res
         End Function
 

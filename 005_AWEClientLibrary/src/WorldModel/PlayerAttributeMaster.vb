@@ -314,12 +314,12 @@ Namespace WorldModel
         ''' </summary>
         Public Shared Function ParseSchool(ByVal schoolName As String) As Schools
             If (schoolName = "") Then
-                Return Nothing
+                Return Schools.ILLEGAL
             Else
                 Try
                     Return System.Enum.Parse(GetType(Schools), schoolName)
                 Catch ex As Exception
-
+                    Return Schools.ILLEGAL
                 End Try
             End If
         End Function
