@@ -24,6 +24,7 @@ Namespace Protocol
             SyncLock QueueLockObject
                 CommandQueue.Clear()
                 UserCommandQueue.Clear()
+                qObserver.NotifyUserCommands(GetUsrCmndIds())
             End SyncLock
         End Sub
 
