@@ -10,18 +10,17 @@ Public Class OfflineReplyTests
     Implements ICallingView, AWEObserver, QueueObserver
 
     Private ReadOnly newWorld As New ManualResetEvent(False)
+    Private Shared interpreter As CommandQueueInterpreter
 
     <Fact>
     Public Sub AnOfflineReplyReachesTheObserverAndTheWorldModel()
-        TypeSystem.InitializeTypeSystem()
         File.WriteAllText(Path.Combine(LocalDirectoryManager.EnsureDirectory("Testdata_compact"), "world.xml"),
             "<o s=""S1""><e><c i=""npc7"" t=""NPC"" n=""Wolf"" h=""0.5"" p=""49.0090;8.4100""></c>" &
             "<it i=""g9"" t=""GOLD"" n=""Gold heap"" cnt=""25"" p=""49.0091;8.4101""><d>Some gold</d></it></e></o>")
         Config.GetInstance().SetConfig(Config.KEY_OFFLINE_TEST, "True")
         Config.GetInstance().SetConfig(Config.KEY_DEFAULT_TEST_FILE, "world.xml")
 
-        Dim interpreter As New CommandQueueInterpreter(Me)
-        Dim client As CommandQueueClient = CommandQueueClient.GetConfigurationInstance(Me, interpreter)
+        Dim client As CommandQueueClient = GetClient()
         AddHandler interpreter.ServerContentEvent, AddressOf client.HandleServerEvent
         client.AddObserver(Me, "TEST")
         client.StartServer("test", "demo", "secret")
@@ -37,6 +36,31 @@ Public Class OfflineReplyTests
             client.StopServer()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub AnActionWhoseTwoParametersNameOneObjectGivesAnInstance()
+        Dim reply As String = Path.Combine(LocalDirectoryManager.EnsureDirectory("Testdata_compact"), "apple.xml")
+        File.WriteAllText(reply, "<o s=""S1""><e><it i=""a1"" t=""EDIBLE"" n=""Apple"" p=""49.0091;8.4101""><d>An apple</d>" &
+            "<acs><ac i=""feed""><d>Feed</d><pr i=""target"" t=""ITEM""/></ac></acs></it></e></o>")
+        Config.GetInstance().SetConfig(Config.KEY_OFFLINE_TEST, "True")
+        Dim client As CommandQueueClient = GetClient()
+        client.HandleServerEvent(ServerEventParser.DoRequest(reply))
+
+        Dim feed As AWEClientLibrary.WorldModel.PlayerAction = client.GetWO("a1").GetActions().GetAction("feed")
+        feed.GetParameter("target").ParamValue = "a1"
+        Assert.Equal("Feed: Apple, Apple", client.CreateActionInstance(feed).ToString())
+    End Sub
+
+    ''' <summary>The client is one per process and keeps the interpreter it was first made with.</summary>
+    Private Function GetClient() As CommandQueueClient
+        If TypeSystem.GetWOType() Is Nothing Then
+            TypeSystem.InitializeTypeSystem()
+        End If
+        If interpreter Is Nothing Then
+            interpreter = New CommandQueueInterpreter(Me)
+        End If
+        Return CommandQueueClient.GetConfigurationInstance(Me, interpreter)
+    End Function
 
     Public Sub NotifyNewWorld() Implements AWEObserver.NotifyNewWorld
         newWorld.Set()
