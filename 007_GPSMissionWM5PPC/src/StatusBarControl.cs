@@ -44,8 +44,8 @@ public sealed class StatusBarControl : BaseScreen
 		BackBuffer = new Bitmap(Width,Height);
 
 		InitializeComponent();
-		// The layout is resumed here and suspended again once the controls are built and laid out.
-		this.ResumeLayout(); // rebuild layout
+		// The layout is suspended here and resumed once the controls are built and laid out.
+		this.SuspendLayout();
 
 		// The handlers below post through BeginInvoke, which needs a window handle.
 		this.CreateHandle();
@@ -76,7 +76,7 @@ public sealed class StatusBarControl : BaseScreen
 		TimeLabel.Font = GlobalDrawingObjects.defaultFontBold;
 
 		Layout(resolution);
-		this.SuspendLayout();
+		this.ResumeLayout(); // rebuild layout
 		TimeUpdateTimer = new Timer();
 		// The first tick is timed to the next minute boundary. At 12:00:45 the interval is
 		// (60-45)*1000 = 15000 ms, so the clock changes at 12:01:00 rather than up to a minute
@@ -232,6 +232,7 @@ public sealed class StatusBarControl : BaseScreen
 		gr.DrawString(TimeLabel.Text,TimeLabel.Font,
 						GlobalDrawingObjects.blackBrush,
 						TimeLabel.Location.X,TimeLabel.Location.Y);
+		gr.Dispose();
 		
 		e.Graphics.DrawImage(BackBuffer, 0,0);	
 	}
