@@ -353,7 +353,9 @@ namespace GPSMissionWM5PPC
             // is not used for the line.
             if (Legend != null)
             {
-                e.Graphics.DrawLine(new Pen(Color.FromArgb(104,104,104)), 23,162, 216,162 );                
+                Pen linePen = new Pen(Color.FromArgb(104,104,104));
+                e.Graphics.DrawLine(linePen, 23,162, 216,162 );                
+                linePen.Dispose();
             }
 
             // Until a position is found, the legend and GPS hint fill the area where
@@ -387,7 +389,9 @@ namespace GPSMissionWM5PPC
 
             if (Legend != null)
             {
-                e.Graphics.DrawLine(new Pen(Color.FromArgb(104,104,104)), 45,322,434,322 );                
+                Pen linePen = new Pen(Color.FromArgb(104,104,104));
+                e.Graphics.DrawLine(linePen, 45,322,434,322 );                
+                linePen.Dispose();
             }
 
             if (!GPSFound)

@@ -43,8 +43,10 @@ namespace GPSMissionWM5PPC
 			else
 			{
 				bPaintOnce = false;
-				e.Graphics.DrawString(Text,new Font("Arial", 12, FontStyle.Bold),new SolidBrush(System.Drawing.Color.Black), 
+				Font font = new Font("Arial", 12, FontStyle.Bold);
+				e.Graphics.DrawString(Text,font,GlobalDrawingObjects.blackBrush, 
 										        0,0);
+				font.Dispose();
 			}
 		}
 	}

@@ -45,6 +45,7 @@ namespace GPSMissionWM5PPC
                 {
                     components.Dispose();
                 }
+                ia.Dispose();
             }
             base.Dispose( disposing );
         }

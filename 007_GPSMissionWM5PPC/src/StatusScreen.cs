@@ -441,9 +441,11 @@ namespace GPSMissionWM5PPC
 			}
 			// Divider rows between the name, gold, time and distance sections; the label and icon
 			// y positions are placed between these lines.
-			e.Graphics.DrawLine( new Pen( Color.FromArgb( 69,69,69 ) , 1f ) , 3 , 46  , 237, 46  );
-			e.Graphics.DrawLine( new Pen( Color.FromArgb( 69,69,69 ) , 1f ) , 3 , 93  , 237, 93  );
-			e.Graphics.DrawLine( new Pen( Color.FromArgb( 69,69,69 ) , 1f ) , 3 , 143 , 237, 143 );
+			Pen linePen = new Pen( Color.FromArgb( 69,69,69 ) , 1f );
+			e.Graphics.DrawLine( linePen , 3 , 46  , 237, 46  );
+			e.Graphics.DrawLine( linePen , 3 , 93  , 237, 93  );
+			e.Graphics.DrawLine( linePen , 3 , 143 , 237, 143 );
+			linePen.Dispose();
 
 			if( Seperator != null )
 			{
@@ -475,9 +477,11 @@ namespace GPSMissionWM5PPC
 			}
 			// The same layout at double scale, matching the 240x320 coordinates with small pixel
 			// offsets.
-			e.Graphics.DrawLine( new Pen( Color.FromArgb( 69,69,69 ) , 1f ) , 5 , 93  , 475, 93    );
-			e.Graphics.DrawLine( new Pen( Color.FromArgb( 69,69,69 ) , 1f ) , 5 , 187 , 475, 187   );
-			e.Graphics.DrawLine( new Pen( Color.FromArgb( 69,69,69 ) , 1f ) , 5 , 288 , 475, 288   );
+			Pen linePen = new Pen( Color.FromArgb( 69,69,69 ) , 1f );
+			e.Graphics.DrawLine( linePen , 5 , 93  , 475, 93    );
+			e.Graphics.DrawLine( linePen , 5 , 187 , 475, 187   );
+			e.Graphics.DrawLine( linePen , 5 , 288 , 475, 288   );
+			linePen.Dispose();
 
 			if( Seperator != null )
 			{

@@ -440,7 +440,7 @@ namespace GPSMissionWM5PPC
             }
             // The dark strip behind the buttons is 474 wide, which is wider than the 240-pixel
             // screen, so it is clipped at the right edge.
-            e.Graphics.FillRectangle(new SolidBrush(Color.FromArgb(21, 21, 21)), new System.Drawing.Rectangle(3, 249, 474, 53));
+            e.Graphics.FillRectangle(GlobalDrawingObjects.darkGreyBrush, new System.Drawing.Rectangle(3, 249, 474, 53));
             if (this.Seperator != null)
             {
                 e.Graphics.DrawImage(this.Seperator, 0, 249);
@@ -461,7 +461,7 @@ namespace GPSMissionWM5PPC
             {
                 e.Graphics.DrawImage(this.Header, 0, 0);
             }
-            e.Graphics.FillRectangle(new SolidBrush(Color.FromArgb(21, 21, 21)), new System.Drawing.Rectangle(5, 509, 470, 86));
+            e.Graphics.FillRectangle(GlobalDrawingObjects.darkGreyBrush, new System.Drawing.Rectangle(5, 509, 470, 86));
             if (this.Seperator != null)
             {
                 e.Graphics.DrawImage(this.Seperator, 0, 504);
