@@ -495,16 +495,13 @@ namespace GPSMissionWM5PPC
 					string response = "";
 					try
 					{
-						System.Net.WebResponse Response = Request.GetResponse();
-						int bufferSize = (int)Response.ContentLength;
-						Byte[] b = new Byte[bufferSize];
-						System.IO.Stream st = Response.GetResponseStream();
-						st.Read(b, 0, (int)Response.ContentLength);
-						response = System.Text.Encoding.ASCII.GetString(b, 0, (int)Response.ContentLength);
+						using (System.Net.WebResponse Response = Request.GetResponse())
+						{
+							System.IO.StreamReader st = new System.IO.StreamReader(Response.GetResponseStream(), System.Text.Encoding.ASCII);
+							response = st.ReadToEnd();
 
-						response = response.Trim();
-
-						Response.Close();
+							response = response.Trim();
+						}
 					}
 					catch (Exception ex)
 					{
