@@ -331,7 +331,7 @@ namespace GPSMissionWM5PPC
             // Space is still reserved on the right of the title row for this text. The quest name
             // is truncated to the width left after this text and the pin icon.
             string mapInfo = "";
-            int mapInfoWidth = (int)e.Graphics.MeasureString("  " + mapInfo + " ", this.Font).Width;
+            int mapInfoWidth = (int)e.Graphics.MeasureString("  " + mapInfo + " ", GlobalDrawingObjects.defaultFont).Width;
             e.Graphics.DrawString(" " + mapInfo + "  ", GlobalDrawingObjects.defaultFont, GlobalDrawingObjects.textBrush, this.Width - mapInfoWidth, TopMargin);
             if (Quest.GetRenderModifiers() != null && Quest.GetRenderModifiers().Contains(RenderModifier.SUBSCRIBED))
             {
@@ -390,7 +390,7 @@ namespace GPSMissionWM5PPC
             for (int i = 0; i <= charArray.GetUpperBound(0); i++)
             {
                 Result = Result + charArray[i];
-                Measure = Measure + (int)graphics.MeasureString(charArray[i].ToString(), this.Font).Width;
+                Measure = Measure + (int)graphics.MeasureString(charArray[i].ToString(), GlobalDrawingObjects.defaultFont).Width;
                 if (Measure > width)
                 {
                     if (Result.Length > 4)
