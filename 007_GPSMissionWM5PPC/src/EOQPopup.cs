@@ -96,9 +96,9 @@ namespace GPSMissionWM5PPC
 			DistanceAmount = new Label();
 			if(GPSMissionObj.TrackHistory != null)
 			{
-				// The "##.#" format has no zero placeholders. 12.34 km shows as "12.3", 0.4 shows
-				// as ".4", and 0 gives an empty number before " km".
-				DistanceAmount.Text = GPSMissionObj.TrackHistory.GetDistanceCovered().ToKilometers().Value.ToString("##.#") + " km";
+				// The "0.#" format keeps one digit before the point. 12.34 km shows as "12.3", 0.4
+				// shows as "0.4", and 0 shows as "0".
+				DistanceAmount.Text = GPSMissionObj.TrackHistory.GetDistanceCovered().ToKilometers().Value.ToString("0.#") + " km";
 			}
 			else
 			{
