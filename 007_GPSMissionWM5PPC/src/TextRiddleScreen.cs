@@ -239,9 +239,9 @@ namespace GPSMissionWM5PPC
 			Point newLocation = ctrl.Location;
 			// Moves the control only if its bottom edge lies below the top of the keyboard. With
 			// keyboard top 240, height 20 and container Y 26, the new Y is 240-20-26 = 194. The
-			// test compares the local Y with the screen-space keyboard top, without the container
-			// offset.
-			if (newLocation.Y + ctrl.Size.Height > SipInfo.rcSipRect.Top)
+			// test adds the container offset to the local Y, to compare it with the screen-space
+			// keyboard top.
+			if (newLocation.Y + ctrl.Size.Height + containerPosition.Y > SipInfo.rcSipRect.Top)
 			{
 				ctrl.Location = new Point(ctrl.Location.X,
 										   SipInfo.rcSipRect.Top-ctrl.Size.Height-containerPosition.Y);                    
