@@ -469,7 +469,7 @@ namespace GPSMissionWM5PPC
 				}
 
 				if (Seperator != null)
-					e.Graphics.DrawImage(Seperator, 0, 190);
+					e.Graphics.DrawImage(Seperator, 0, 240);
 				p.Dispose();
 			}
 		}
