@@ -30,8 +30,8 @@ namespace GPSMission
             {
                 if (null == lastInvModel)
                 {
-                    // The first snapshot only seeds the baseline; nothing is counted as received.
-                    expectedGold = currentInvModel.GoldCount;
+                    // The first snapshot only seeds the baseline; nothing is counted as received,
+                    // and gold already owned is not expected from pickups.
                 }
                 else
                 {

@@ -47,14 +47,14 @@ namespace GPSMission
 				double d1 = this.getDistance(x);
 				double d2 = this.getDistance(y);
 				
-				// Equal distances return 1, never 0, so tied objects have no defined order.
+				// Equal distances, and an object with itself, return 0.
 				if( d1 < d2 )
 				{
 					return -1;
 				}
 				else
 				{
-					return 1;
+					return d1 > d2 ? 1 : 0;
 				}
 			}
 			// Any pair where either item is not a world object compares as equal.

@@ -122,6 +122,32 @@ namespace CSharpParts.Tests
         }
 
         [Fact]
+        public void GoldOwnedAtTheFirstInventoryIsNotTakenForGoldFromPickups()
+        {
+            Isolated.Run(delegate
+            {
+                using (Game game = new Game())
+                {
+                    AutomatedInteraction automated = new AutomatedInteraction(new AWEServiceProvider());
+                    automated.AutoReceive(Inventory(20), game.Mission);
+                    // No heap was picked up, so 10 more gold are not reported as received.
+                    Assert.Equal(0, automated.AutoReceive(Inventory(30), game.Mission));
+                }
+            });
+        }
+
+        [Fact]
+        public void TheDistanceComparerGivesEqualForTiesAndForItself()
+        {
+            GPSMission.WODistanceComparer comparer = new GPSMission.WODistanceComparer(new TemporaryPosition("8.4100", "49.0080"));
+            Item a = new Item(new TemporaryPosition("8.4105", "49.0085"), "", "a", "a", null, "", "", 1, InventoryModel.WearableSlots.UNEQUIPPED, null);
+            Item b = new Item(new TemporaryPosition("8.4105", "49.0085"), "", "b", "b", null, "", "", 1, InventoryModel.WearableSlots.UNEQUIPPED, null);
+            Assert.Equal(0, comparer.Compare(a, b));
+            Assert.Equal(0, comparer.Compare(b, a));
+            Assert.Equal(0, comparer.Compare(a, a));
+        }
+
+        [Fact]
         public void SendWayMarkWithAPictureUploadsItAndReportsOK()
         {
             Isolated.Run(delegate
@@ -168,6 +194,14 @@ namespace CSharpParts.Tests
             Assert.True(game.WaitFor(() => game.Mission.QuestEntries.Count > 0), "no quest entries");
             game.Mission.EnterQuest((WorldObject)game.Mission.QuestEntries[0]);
             Assert.True(game.WaitFor(() => game.NewRiddles > 0 && game.Mission.CurrentRiddle != null), "no NewRiddle");
+        }
+
+        /// <summary>An inventory that holds the amount of gold and nothing else.</summary>
+        private static InventoryModel Inventory(int gold)
+        {
+            WorldObjectSet carried = new WorldObjectSet();
+            carried.Add(new Item(null, "", "gold", "Gold", AWEClientLibrary.Types.TypeSystem.GetWOType(AWEClientLibrary.Types.TypeSystem.GOLD_ID), "", "", gold, InventoryModel.WearableSlots.UNEQUIPPED, null));
+            return new InventoryModel(carried);
         }
 
         private static MessageModel Riddle(Game game)
