@@ -193,13 +193,17 @@ namespace GPSMissionWM5PPC
 			// enumerating it makes the enumerator throw on the next step.
 			foreach ( NavigationBarItem item in this.Tabs ){
 				if (item.Text == itemname) {
+					// A tab before the selected one moves the selected tab down by one.
+					if (this.Tabs.IndexOf( item ) < selectedIndex)
+						selectedIndex--;
 					this.Tabs.Remove( item );
 					break;
 				}
 			}
 			// The index is wrapped after the removal even if nothing was removed, and the change
-			// event is raised either way. Removing the last tab leaves Count zero, so the modulo
-			// throws.
+			// event is raised either way. With no tab left there is nothing to show or announce.
+			if (this.Tabs.Count == 0)
+				return;
 			selectedIndex %= this.Tabs.Count;
 			selectedIndexChanged();
 		}

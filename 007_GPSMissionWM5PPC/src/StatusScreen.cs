@@ -247,6 +247,7 @@ namespace GPSMissionWM5PPC
 
 				// One decimal place: 1234 m shows "1.2 km".
 				DistanceCoveredText.Text = currentGPSData.History.GetDistanceCovered().ToKilometers().Value.ToString( "0.0" ) + " km";
+				this.Invalidate();
 			}
 		}
 

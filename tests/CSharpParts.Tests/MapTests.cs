@@ -97,7 +97,7 @@ namespace CSharpParts.Tests
             return map;
         }
 
-        private static GPSMission.GPSMission GameOf(ProgramUnderTest program)
+        internal static GPSMission.GPSMission GameOf(ProgramUnderTest program)
         {
             return (GPSMission.GPSMission)typeof(MainForm).GetField("gpsMission", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(program.Form);
         }

@@ -83,6 +83,74 @@ namespace CSharpParts.Tests
             });
         }
 
+        [Fact]
+        public void AGPSUpdateRepaintsTheStatusScreen()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = new ProgramUnderTest("replay_file", "replay.nmea"))
+                {
+                    program.StartPlaying();
+                    program.Tap(program.Find<NavigationBar>(), 225, 43);
+                    StatusScreen status = program.Find<StatusScreen>();
+                    Assert.True(program.WaitFor(() => status.Visible && MapTests.GameOf(program).TrackHistory != null), "no status screen with a track");
+                    int invalidated = -1;
+                    program.OnUi(delegate
+                    {
+                        int count = 0;
+                        InvalidateEventHandler counter = delegate { count++; };
+                        status.Invalidated += counter;
+                        MapTests.GameOf(program).CheatingSetPosition(new ZalleRex.TemporaryPosition("8.4100", "49.0080"));
+                        // Runs right after the status screen has handled the update.
+                        program.Form.BeginInvoke(new MethodInvoker(delegate
+                        {
+                            status.Invalidated -= counter;
+                            invalidated = count;
+                        }));
+                        return true;
+                    });
+                    Assert.True(program.WaitFor(() => invalidated >= 0), "the update was not handled");
+                    Assert.True(invalidated > 0, "the status screen was not repainted");
+                }
+            });
+        }
+
+        [Fact]
+        public void RemovingATabBeforeTheSelectedOneKeepsTheSelectedTab()
+        {
+            using (NavigationBar bar = Bar("Missions", "Status", "Map"))
+            {
+                bar.SetIndex("Map");
+                string shown = null;
+                bar.SelectedIndexChanged += delegate(NavigationBarItem current) { shown = current.Text; };
+                bar.RemoveItem("Missions");
+                Assert.Equal("Map", shown);
+                Assert.Equal(1, bar.SelectedIndex);
+            }
+        }
+
+        [Fact]
+        public void RemovingTheOnlyTabLeavesTheNavigationBarEmpty()
+        {
+            using (NavigationBar bar = Bar("Missions"))
+            {
+                bar.RemoveItem("Missions");
+                bar.AddItem(new NavigationBarItem("Riddle", null, null));
+                bar.SetIndex("Riddle");
+                Assert.Equal(0, bar.SelectedIndex);
+            }
+        }
+
+        private static NavigationBar Bar(params string[] tabs)
+        {
+            NavigationBar bar = new NavigationBar(SeldeTor.Resolution.Low);
+            foreach (string tab in tabs)
+            {
+                bar.AddItem(new NavigationBarItem(tab, null, null));
+            }
+            return bar;
+        }
+
         private static bool AllLightsGreen(ProgramUnderTest program)
         {
             foreach (Control light in program.Find<StatusBarControl>().Controls)
