@@ -405,13 +405,14 @@ namespace GPSMissionWM5PPC
 		{
 			if(e.KeyCode == Keys.Return)
 			{
-				// Return with an empty answer opens the keyboard; with text it sends the answer.
+				// Return with an empty answer opens the keyboard; with text it sends the answer,
+				// unless one is already waiting for its result (the send button is disabled).
 				// Every key, Return included, is then passed on to the question box.
 				if(AnswerTextBox.Text.Equals(""))
 				{
 					KeyboardButton_Click(null,null);
 				}
-				else
+				else if(SendAnswerButton.Enabled)
 				{
 					SendAnswerButton_Click(null,null);
 				}

@@ -39,6 +39,27 @@ namespace CSharpParts.Tests
         }
 
         [Fact]
+        public void ASecondReturnWhileTheAnswerIsPendingSendsNoSecondAnswer()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = Start())
+                {
+                    EnterKronenplatzTrail(program);
+                    program.SetText(program.Find<TextRiddleScreen>(), "a door");
+                    // The photo task at Buero is up first; the keys go to it until it is closed.
+                    Assert.True(program.WaitFor(() => program.Find("PhotoRequestPopup") != null), "no photo task");
+                    program.Tap(program.Find("PhotoRequestPopup"), 60, 285);
+                    Assert.True(program.WaitFor(() => program.Find("PhotoRequestPopup") == null), "the photo task did not close");
+                    program.Press(Keys.Return);
+                    program.Press(Keys.Return);
+                    CloseResult(program, "is not the answer");
+                    Assert.False(Game.WaitFor(() => program.Server.Requests("SolveRiddle") > 1, 10000), "the answer was sent twice");
+                }
+            });
+        }
+
+        [Fact]
         public void ReachingALocationRiddleGivesTheCheckpoint()
         {
             Isolated.Run(delegate
