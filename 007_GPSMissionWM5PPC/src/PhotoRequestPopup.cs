@@ -137,6 +137,11 @@ namespace GPSMissionWM5PPC
 
         void ShareButton_Click(object sender, EventArgs e)
         {
+            // A second tap while the upload is pending sends nothing.
+            if (Waiting)
+            {
+                return;
+            }
             Waiting = true;
             Cursor.Current = Cursors.WaitCursor;
       
@@ -149,9 +154,13 @@ namespace GPSMissionWM5PPC
         {
             
             
-            // The callback marshals its UI work with BeginInvoke, so closing the popup and showing
-            // the error happen on the control's thread. The OKPopup is built and shown straight
-            // from the callback, without that marshalling.
+            // A callback from another thread is queued onto the control's thread first, so the
+            // OKPopup is built there too and the queued close cannot run before it.
+            if (this.InvokeRequired)
+            {
+                this.BeginInvoke(new ShowStatusMessageDelegate(DropWayMarkDone), new Object[] { status });
+                return;
+            }
             if (status.Type == GPSMission.StatusType.Okay)
             {
                 

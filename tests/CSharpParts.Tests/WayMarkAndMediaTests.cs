@@ -57,14 +57,26 @@ namespace CSharpParts.Tests
             {
                 using (ProgramUnderTest program = Start())
                 {
-                    program.Teleport("Buero");
-                    Assert.True(program.WaitFor(() => program.Find("PhotoRequestPopup") != null), "no photo task");
-                    Control task = program.Find("PhotoRequestPopup");
-                    program.Tap(task, 170, 285);
-                    Assert.True(program.WaitFor(() => task.GetChildAtPoint(new System.Drawing.Point(197, 285)) != null), "no share button after the photo");
+                    Control task = TakeTaskPhoto(program);
                     program.Tap(task, 197, 285);
                     Assert.True(program.WaitFor(() => task.IsDisposed && program.Find<OKPopup>() != null), "no \"Photo uploaded\"");
                     Assert.True(program.WaitFor(() => Game.HasAirnote("", ".JPG")), "the photo did not arrive");
+                }
+            });
+        }
+
+        [Fact]
+        public void TappingShareTwiceUploadsThePhotoOnce()
+        {
+            Isolated.Run(delegate
+            {
+                using (ProgramUnderTest program = Start())
+                {
+                    Control task = TakeTaskPhoto(program);
+                    program.Tap(task, 197, 285);
+                    program.Tap(task, 197, 285);
+                    Assert.True(program.WaitFor(() => task.IsDisposed && program.Find<OKPopup>() != null), "no \"Photo uploaded\"");
+                    Assert.False(Game.WaitFor(() => program.Server.Requests("POST") > 1, 10000), "the photo was uploaded twice");
                 }
             });
         }
@@ -140,6 +152,17 @@ namespace CSharpParts.Tests
             ProgramUnderTest program = new ProgramUnderTest("cheating", "True");
             program.StartPlaying();
             return program;
+        }
+
+        /// <summary>Goes to the photo task and takes its photo; Share is then on the popup.</summary>
+        private static Control TakeTaskPhoto(ProgramUnderTest program)
+        {
+            program.Teleport("Buero");
+            Assert.True(program.WaitFor(() => program.Find("PhotoRequestPopup") != null), "no photo task");
+            Control task = program.Find("PhotoRequestPopup");
+            program.Tap(task, 170, 285);
+            Assert.True(program.WaitFor(() => task.GetChildAtPoint(new System.Drawing.Point(197, 285)) != null), "no share button after the photo");
+            return task;
         }
 
         /// <summary>Takes a photo with way marking's camera button.</summary>
