@@ -145,8 +145,13 @@ namespace GPSMissionWM5PPC
 
 		private void gpsmission_NewEnvironment()
 		{
-			// Invalidate here runs on the raising thread without BeginInvoke, unlike the other
-			// handlers.
+			// Like the other handlers, the work is queued onto the UI thread when the event comes
+			// from another thread.
+			if (this.InvokeRequired)
+			{
+				this.BeginInvoke(new UpdateQuestsDelegate(gpsmission_NewEnvironment));
+				return;
+			}
 			loadingContent = false;
 
 			if (this.GPSMissionObj.CloseGold != null)

@@ -138,6 +138,12 @@ namespace GPSMissionWM5PPC
         {
             if (PictureFileName != null && !PictureFileName.Equals(""))
             {
+                // The preview bitmap keeps its file open, so it is let go first.
+                if (WayMarkPicture.Image != null)
+                {
+                    WayMarkPicture.Image.Dispose();
+                    WayMarkPicture.Image = null;
+                }
                 System.IO.File.Delete(PictureFileName);
                 this.PictureFileName = "";
             }
@@ -253,11 +259,16 @@ namespace GPSMissionWM5PPC
             this.GPSMissionObj.SendWayMark(MessageText, PictureFileName, showToOthers, new GPSMission.GPSMission.WayMarkDropedDelegate(this.DropWayMarkDone));
         }
         /// <summary>
-        /// Callback invoked with the send result. The UI work is marshalled through BeginInvoke, so
-        /// this callback may run off the UI thread.
+        /// Callback invoked with the send result. Off the UI thread it is queued onto it first,
+        /// so the popup is built there and the queued close runs after it.
         /// </summary>
         private void DropWayMarkDone(Status status)
         {
+            if (this.InvokeRequired)
+            {
+                this.BeginInvoke(new ShowStatusMessageDelegate(this.DropWayMarkDone), new object[] { status });
+                return;
+            }
             if (status.Type == StatusType.OK)
             {
                 this.BeginInvoke(new SendDoneDelegate(this.SendDone));
