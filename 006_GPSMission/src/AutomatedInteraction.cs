@@ -72,10 +72,9 @@ namespace GPSMission
             if (goldHeap.GetDistanceTo(pos).IsLessThan(new Distance(40.0, DistanceUnit.Meters)))
             {
                 worldServer.Pickup(goldHeap, pos);
+                // Only a heap in range is picked up, so only its gold is expected.
+                expectedGold += goldHeap.Count;
             }
-
-            // Added even when the heap is out of range and no pickup is sent.
-            expectedGold += goldHeap.Count;
         }
     }
 }

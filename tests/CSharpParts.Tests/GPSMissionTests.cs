@@ -122,15 +122,19 @@ namespace CSharpParts.Tests
         }
 
         [Fact]
-        public void GoldOwnedAtTheFirstInventoryIsNotTakenForGoldFromPickups()
+        public void GoldOwnedOrOutOfReachIsNotTakenForGoldFromPickups()
         {
             Isolated.Run(delegate
             {
                 using (Game game = new Game())
                 {
                     AutomatedInteraction automated = new AutomatedInteraction(new AWEServiceProvider());
+                    game.GoTo("8.4100", "49.0080");
+                    Assert.True(game.WaitFor(() => CommandQueueClient.GetWorldServer().GetCurrentPlayerPosition().IsValid()), "no position");
+                    automated.AutoPickupGold(new Item(new TemporaryPosition("8.5000", "49.1000"), "", "far", "Gold", null, "", "", 10, InventoryModel.WearableSlots.UNEQUIPPED, null));
                     automated.AutoReceive(Inventory(20), game.Mission);
-                    // No heap was picked up, so 10 more gold are not reported as received.
+                    // No heap was picked up (the one 12 km away is out of reach), so 10 more gold
+                    // are not reported as received.
                     Assert.Equal(0, automated.AutoReceive(Inventory(30), game.Mission));
                 }
             });
