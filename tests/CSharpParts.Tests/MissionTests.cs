@@ -13,7 +13,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     EnterKronenplatzTrail(program);
                     Assert.Contains("What has keys", program.TextsOf(program.Find<TextRiddleScreen>()));
@@ -26,7 +26,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     EnterKronenplatzTrail(program);
                     Answer(program, "a door");
@@ -43,7 +43,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     EnterKronenplatzTrail(program);
                     program.SetText(program.Find<TextRiddleScreen>(), "a door");
@@ -64,7 +64,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     SolveTheFirstRiddle(program);
                     program.Teleport("Kronenplatz");
@@ -79,7 +79,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     SolveTheFirstRiddle(program);
                     program.Teleport("Kronenplatz");
@@ -100,7 +100,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     EnterKronenplatzTrail(program);
                     program.Tap(program.Find<NavigationBar>(), 225, 43);
@@ -117,7 +117,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     EnterKronenplatzTrail(program);
                     TextRiddleScreen riddle = program.Find<TextRiddleScreen>();
@@ -137,13 +137,6 @@ namespace CSharpParts.Tests
                     }), "the answer is under the keyboard");
                 }
             });
-        }
-
-        private static ProgramUnderTest Start()
-        {
-            ProgramUnderTest program = new ProgramUnderTest("cheating", "True");
-            program.StartPlaying();
-            return program;
         }
 
         /// <summary>From Buero, accept the nearest mission and start it.</summary>

@@ -202,6 +202,14 @@ namespace CSharpParts.Tests
             Xunit.Assert.True(WaitFor(() => Find<Cheating>() == null), "the debug panel did not close");
         }
 
+        /// <summary>Starts the program with cheating on (the Testrunner skipped) and starts playing.</summary>
+        public static ProgramUnderTest Playing()
+        {
+            ProgramUnderTest program = new ProgramUnderTest("cheating", "True");
+            program.StartPlaying();
+            return program;
+        }
+
         /// <summary>Waits for the news and taps "start playing".</summary>
         public void StartPlaying()
         {

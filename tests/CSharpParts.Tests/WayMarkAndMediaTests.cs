@@ -17,7 +17,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     program.Teleport("Buero");
                     Control wayMarking = OpenWayMarking(program);
@@ -36,7 +36,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     program.Teleport("Buero");
                     Control wayMarking = OpenWayMarking(program);
@@ -55,7 +55,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     Control task = TakeTaskPhoto(program);
                     program.Tap(task, 197, 285);
@@ -70,7 +70,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     Control task = TakeTaskPhoto(program);
                     program.Tap(task, 197, 285);
@@ -86,7 +86,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     program.Teleport("Mathebau");
                     Assert.True(program.WaitFor(() => program.Find<PickedUpPopup>() != null), "no gold picked up");
@@ -101,7 +101,7 @@ namespace CSharpParts.Tests
         {
             Isolated.Run(delegate
             {
-                using (ProgramUnderTest program = Start())
+                using (ProgramUnderTest program = ProgramUnderTest.Playing())
                 {
                     // Without a position the server answers the way mark with a message.
                     Control wayMarking = OpenWayMarking(program);
@@ -145,13 +145,6 @@ namespace CSharpParts.Tests
                     Assert.True(program.WaitFor(() => picture.Image != null && picture.Image.Width == 240), "the server image was not swapped in");
                 }
             });
-        }
-
-        private static ProgramUnderTest Start()
-        {
-            ProgramUnderTest program = new ProgramUnderTest("cheating", "True");
-            program.StartPlaying();
-            return program;
         }
 
         /// <summary>Goes to the photo task and takes its photo; Share is then on the popup.</summary>
