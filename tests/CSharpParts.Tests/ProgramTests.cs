@@ -118,27 +118,35 @@ namespace CSharpParts.Tests
         [Fact]
         public void RemovingATabBeforeTheSelectedOneKeepsTheSelectedTab()
         {
-            using (NavigationBar bar = Bar("Missions", "Status", "Map"))
+            // A control made on the test's thread installs the Windows Forms synchronization
+            // context there, which no message loop serves; in its own domain it stays there.
+            Isolated.Run(delegate
             {
-                bar.SetIndex("Map");
-                string shown = null;
-                bar.SelectedIndexChanged += delegate(NavigationBarItem current) { shown = current.Text; };
-                bar.RemoveItem("Missions");
-                Assert.Equal("Map", shown);
-                Assert.Equal(1, bar.SelectedIndex);
-            }
+                using (NavigationBar bar = Bar("Missions", "Status", "Map"))
+                {
+                    bar.SetIndex("Map");
+                    string shown = null;
+                    bar.SelectedIndexChanged += delegate(NavigationBarItem current) { shown = current.Text; };
+                    bar.RemoveItem("Missions");
+                    Assert.Equal("Map", shown);
+                    Assert.Equal(1, bar.SelectedIndex);
+                }
+            });
         }
 
         [Fact]
         public void RemovingTheOnlyTabLeavesTheNavigationBarEmpty()
         {
-            using (NavigationBar bar = Bar("Missions"))
+            Isolated.Run(delegate
             {
-                bar.RemoveItem("Missions");
-                bar.AddItem(new NavigationBarItem("Riddle", null, null));
-                bar.SetIndex("Riddle");
-                Assert.Equal(0, bar.SelectedIndex);
-            }
+                using (NavigationBar bar = Bar("Missions"))
+                {
+                    bar.RemoveItem("Missions");
+                    bar.AddItem(new NavigationBarItem("Riddle", null, null));
+                    bar.SetIndex("Riddle");
+                    Assert.Equal(0, bar.SelectedIndex);
+                }
+            });
         }
 
         private static NavigationBar Bar(params string[] tabs)
