@@ -33,8 +33,34 @@ namespace CSharpParts.Tests
             }
             finally
             {
+                object servers = domain.GetData(Servers);
                 AppDomain.Unload(domain);
+                foreach (string id in ((string)servers ?? "").Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))
+                {
+                    try
+                    {
+                        Process server = Process.GetProcessById(int.Parse(id));
+                        server.Kill();
+                        server.WaitForExit();
+                    }
+                    catch (ArgumentException)
+                    {
+                        // It has already ended.
+                    }
+                }
             }
+        }
+
+        private const string Servers = "servers";
+
+        /// <summary>
+        /// Has the server stand-in stopped once the domain is unloaded. Stopped earlier, it would
+        /// cut off a download of the program, which then retries without end, and the unload
+        /// would wait for that forever.
+        /// </summary>
+        public static void StopAfterUnload(Process server)
+        {
+            AppDomain.CurrentDomain.SetData(Servers, AppDomain.CurrentDomain.GetData(Servers) + " " + server.Id);
         }
 
         /// <summary>Runs the body inside the domain and hands a failure back as text.</summary>
@@ -116,13 +142,19 @@ namespace CSharpParts.Tests
             Xunit.Assert.True(condition, message);
         }
 
-        public void Dispose()
+        /// <summary>Stops the server now, as a lost connection.</summary>
+        public void Stop()
         {
             if (!process.HasExited)
             {
                 process.Kill();
                 process.WaitForExit();
             }
+        }
+
+        public void Dispose()
+        {
+            Isolated.StopAfterUnload(process);
         }
     }
 

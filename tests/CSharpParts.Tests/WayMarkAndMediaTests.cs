@@ -41,7 +41,7 @@ namespace CSharpParts.Tests
                     program.Teleport("Buero");
                     Control wayMarking = OpenWayMarking(program);
                     TakePhoto(program, wayMarking);
-                    program.Server.Dispose();
+                    program.Server.Stop();
                     program.Tap(wayMarking, 197, 285);
                     program.Click("Yes");
                     program.Click("OK");
