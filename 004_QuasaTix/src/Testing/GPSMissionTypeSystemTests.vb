@@ -1,8 +1,4 @@
-Imports System
 Imports AWEClientLibrary.WorldModel
-Imports AWEClientLibrary.Types
-Imports AWEClientLibrary.Client
-Imports ZalleRex
 
 Namespace Testing
 

@@ -1,9 +1,6 @@
-Imports System
 Imports AWEClientLibrary.WorldModel
 Imports AWEClientLibrary.Types
 Imports AWEClientLibrary.Client
-Imports ZalleRex
-Imports System.Xml
 
 Namespace Testing
 

@@ -1,10 +1,6 @@
-Imports System
 Imports System.Collections
 Imports AWEClientLibrary.WorldModel
-Imports AWEClientLibrary.Types
 Imports AWEClientLibrary.Client
-Imports ZalleRex
-Imports System.Xml
 
 Namespace Testing
 

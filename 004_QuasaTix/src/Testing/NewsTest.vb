@@ -1,10 +1,5 @@
-Imports System
-Imports System.Collections
 Imports AWEClientLibrary.Client
 Imports AWEClientLibrary.WorldModel
-Imports AWEClientLibrary.Types
-Imports ZalleRex
-Imports System.Xml
 
 Namespace Testing
 

@@ -1,7 +1,4 @@
-Imports System
 Imports AWEClientLibrary.WorldModel
-Imports AWEClientLibrary.Types
-Imports AWEClientLibrary.Client
 Imports ZalleRex
 Imports System.Xml
 Imports AWEClientLibrary.Protocol

@@ -1,9 +1,6 @@
 Imports System.Xml
-Imports ZalleRex
-Imports AWEClientLibrary
 Imports AWEClientLibrary.Types
 Imports AWEClientLibrary.Protocol
-Imports AWEClientLibrary.Adapter
 Imports AWEClientLibrary.WorldModel
 
 Namespace Testing
