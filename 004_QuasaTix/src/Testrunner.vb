@@ -134,30 +134,30 @@ Public Class Testrunner
 	' WORLD ADAPTER
 
 	Sub NotifyMessages(newCount As Integer) Implements Client.AWEObserver.NotifyMessages
-		TestDispatcher(newCount, "ntfymsg", Nothing, False)
+		TestDispatcher(newCount, Testing.Test.NOTIFYMSG, Nothing, False)
 	End Sub
 	Sub NotifyNewCapabilities() Implements Client.AWEObserver.NotifyNewCapabilities
-		TestDispatcher(0, "capabilities", Nothing, False)
+		TestDispatcher(0, Testing.Test.CAPA, Nothing, False)
 	End Sub
 
 	Sub NotifyNotLoggedIn(ByVal unknownUserHandle As Boolean) Implements Client.AWEObserver.NotifyNotLoggedIn
-		TestDispatcher(0, "notloggedin", Nothing, unknownUserHandle)
+		TestDispatcher(0, Testing.Test.NOTLOGGEDIN, Nothing, unknownUserHandle)
 	End Sub
 
 	Sub NotifyNewCharacter() Implements Client.AWEObserver.NotifyNewCharacter
-		TestDispatcher(0, "pc", CommandQueueClient.GetWorldServer().GetPCModel(), False)
+		TestDispatcher(0, Testing.Test.PC, CommandQueueClient.GetWorldServer().GetPCModel(), False)
 	End Sub
 
 	Sub NotifyQuests() Implements Client.AWEObserver.NotifyQuests
-		TestDispatcher(0, "qsts", Nothing, False)
+		TestDispatcher(0, Testing.Test.QUESTS, Nothing, False)
 	End Sub
 
 	Sub NotifyNewWorld() Implements Client.AWEObserver.NotifyNewWorld
-		TestDispatcher(0, "wrld", Nothing, False)
+		TestDispatcher(0, Testing.Test.WORLD, Nothing, False)
 	End Sub
 
 	Sub NotifyNews() Implements Client.AWEObserver.NotifyNews
-		TestDispatcher(0, "news", Nothing, False)
+		TestDispatcher(0, Testing.Test.NEWS, Nothing, False)
 	End Sub
 
 	''' <summary>
@@ -174,7 +174,7 @@ Public Class Testrunner
 	End Sub
 	'AIRNOTE ADAPTER
 	Sub NotifyAirnotes() Implements Client.AirnoteObserver.NotifyAirnotes
-		TestDispatcher(0, "airnote", Nothing, False)
+		TestDispatcher(0, Testing.Test.AIRNOTE, Nothing, False)
 	End Sub
 
 	Sub UploadFinished(ByVal uploadId As String, ByVal localFile As String) Implements AirnoteObserver.UploadFinished

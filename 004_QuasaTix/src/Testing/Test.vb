@@ -11,8 +11,7 @@ Namespace Testing
 	''' </summary>
 	Public MustInherit Class Test
 		''' <summary>
-		''' These values equal the literal event codes the runner passes to Run, so keep both in
-		''' step.
+		''' The event codes the runner passes to Run.
 		''' </summary>
 		Public Const DEBUGMESSAGE As String = "dbgmsg"
 		Public Const NOTIFYMSG As String = "ntfymsg"
