@@ -32,24 +32,24 @@ Namespace Testing
 			parserSettings = ServerEventParserSettings.GetInstance.GetSettings ' For parsing the testdata
 		End Sub
 
-		Protected fr As FileStream = Nothing
+		Protected testStream As FileStream = Nothing
 		''' <summary>
-		''' The stream is kept in fr so Cleanup can close it, so call Cleanup before opening another
-		''' file.
+		''' The stream is kept in testStream so Cleanup can close it, so call Cleanup before opening
+		''' another file.
 		''' </summary>
 		Protected Function GetTestXMLReader(ByVal testfile As String) As XmlReader
 			Try
-				fr = File.OpenRead(LocalDirectoryManager.EnsureDirectory("Testdata_compact") + "\" + testfile)
+				testStream = File.OpenRead(LocalDirectoryManager.EnsureDirectory("Testdata_compact") + "\" + testfile)
 			Catch ex As Exception
 				Throw
 			End Try
-			Return XmlReader.Create(fr, parserSettings)
+			Return XmlReader.Create(testStream, parserSettings)
 		End Function
 
 		Protected Sub Cleanup()
-			If Not fr Is Nothing Then
-				fr.Close()
-				fr = Nothing
+			If Not testStream Is Nothing Then
+				testStream.Close()
+				testStream = Nothing
 			End If
 		End Sub
 
@@ -58,11 +58,11 @@ Namespace Testing
 		''' distinct objects seen.
 		''' </summary>
 		Protected Shared Function CheckNotTwice(ByVal TestSet As WorldObjectSet) As Microsoft.VisualBasic.Collection
-			Dim Count As New Microsoft.VisualBasic.Collection ' Keyed by ID, so a duplicate ID fails
-			For Each Obj As WorldObject In TestSet
-				Count.Add(Obj, Obj.GetID())
+			Dim objectsById As New Microsoft.VisualBasic.Collection ' Keyed by ID, so a duplicate ID fails
+			For Each wo As WorldObject In TestSet
+				objectsById.Add(wo, wo.GetID())
 			Next
-			Return Count
+			Return objectsById
 		End Function
 	End Class
 End Namespace
