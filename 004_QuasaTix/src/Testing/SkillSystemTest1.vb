@@ -112,11 +112,11 @@ Namespace Testing
 			End If
 		End Sub
 
-		Private Sub AssertString(ByVal x As String, ByVal y As String)
+		Private Sub AssertString(ByVal expected As String, ByVal actual As String)
 
 		End Sub
 
-		Private Sub AssertInt(ByVal testname As String, ByVal x As Integer, ByVal y As Integer)
+		Private Sub AssertInt(ByVal name As String, ByVal expected As Integer, ByVal actual As Integer)
 
 		End Sub
 
