@@ -31,9 +31,9 @@ Public Class InventoryTest1
             inv = CommandQueueClient.GetWorldServer().GetInventoryModel()
 
             ' Check for duplicates
-            Dim dupes1 As Collection
+            Dim carriedById As Collection
             ' Result of the duplicate check on the carried objects.
-            dupes1 = CheckNotTwice(inv.CarriedObjects)
+            carriedById = CheckNotTwice(inv.CarriedObjects)
 
             ' Objects 102 and 107 to 110 must be present in invtest1.xml.
             Dim wo As WorldObject = inv.CarriedObjects.GetWO("102")

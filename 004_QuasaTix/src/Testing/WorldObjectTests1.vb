@@ -35,16 +35,16 @@ Namespace Testing
 
 		Private Sub WOSetIterationTests()
 			Dim TestSet As WorldObjectSet = CreateTestWOSet("testset1.xml")
-			Dim total As Microsoft.VisualBasic.Collection
+			Dim objectsById As Microsoft.VisualBasic.Collection
 
 			' Throws on a duplicate ID, and the second call repeats the check through the ITEM
 			' filter.
-			total = Test.CheckNotTwice(TestSet)
+			objectsById = Test.CheckNotTwice(TestSet)
 
 			Dim ItemFilter As WorldObjectFilter = New WOTypeFilter(TypeSystem.GetWOType("ITEM"))
 			TestSet.SetFilter(ItemFilter)
 
-			total = Test.CheckNotTwice(TestSet)
+			objectsById = Test.CheckNotTwice(TestSet)
 
 		End Sub
 
