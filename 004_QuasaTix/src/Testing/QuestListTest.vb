@@ -21,16 +21,16 @@ Namespace Testing
 			If RunCount = 1 Then
 
 				Dim qm As QuestsModel = CommandQueueClient.GetWorldServer().GetQuestsModel()
-				Dim clone_container As ArrayList = qm.QuestList
+				Dim questList As ArrayList = qm.QuestList
 
 				' Needs at least two quests, each with at least two messages, or ArrayList.Item
 				' throws.
-				Dim quest1 As Quest = clone_container.Item(0)
+				Dim quest1 As Quest = questList.Item(0)
 				Dim msgs As ArrayList = quest1.Messages
 				Dim msg1 As MessageModel = msgs.Item(0)
 				Dim msg2 As MessageModel = msgs.Item(1)
 
-				Dim quest2 As Quest = clone_container.Item(1)
+				Dim quest2 As Quest = questList.Item(1)
 				Dim msgs2 As ArrayList = quest2.Messages
 				Dim msg21 As MessageModel = msgs2.Item(0)
 				Dim msg22 As MessageModel = msgs2.Item(1)
