@@ -43,26 +43,26 @@ Public Class ParserPerformanceTest
 
     Private Sub MeasuredParse()
 
-        Dim numberOfRuns As Integer
-        Dim msgs As ServerEventList
+        Dim runNumber As Integer
+        Dim events As ServerEventList
         ' Holds 21 slots; index 0 is unused and runs 1 to 20 fill 1 to 20.
         Dim times(20) As Long
         Dim total As Long
         Dim reader As XmlReader = Nothing
-        For numberOfRuns = 1 To 20 Step 1
+        For runNumber = 1 To 20 Step 1
             watch.StartWatch()
             ' A new reader is needed on every run because an XmlReader is forward-only and is used
             ' up by one parse. Opening the file counts toward the timed span.
             reader = GetTestXMLReader("long_answer.xml")
-            msgs = ServerEventParser.ParseRequest(reader)
-            times(numberOfRuns) = watch.ReadWatch()
+            events = ServerEventParser.ParseRequest(reader)
+            times(runNumber) = watch.ReadWatch()
             ' Cleanup runs after the watch is read, so its time is not counted.
             Cleanup()
         Next
 
         total = 0
-        For numberOfRuns = 1 To 20 Step 1
-            total = total + times(numberOfRuns)
+        For runNumber = 1 To 20 Step 1
+            total = total + times(runNumber)
         Next
 
     End Sub
