@@ -28,16 +28,16 @@ Public Class GetClosestTest
             Dim ringType As WorldObjectType = TypeSystem.GetWOType("RING")
 
             ' All three lookups use the same position, given as strings.
-            Dim tmp As New ZalleRex.TemporaryPosition("9.0", "57.0")
-            Dim woPtr As WorldObject = CommandQueueClient.GetWorldServer().GetEnvironmentModel.GetClosestOfType(worldObjType, tmp, True)
-            Dim woTrouserPtr As WorldObject = CommandQueueClient.GetWorldServer().GetEnvironmentModel.GetClosestOfType(trouserType, tmp, True)
-            Dim woRingPtr As WorldObject = CommandQueueClient.GetWorldServer().GetEnvironmentModel.GetClosestOfType(ringType, tmp, True)
+            Dim position As New ZalleRex.TemporaryPosition("9.0", "57.0")
+            Dim woPtr As WorldObject = CommandQueueClient.GetWorldServer().GetEnvironmentModel.GetClosestOfType(worldObjType, position, True)
+            Dim woTrouserPtr As WorldObject = CommandQueueClient.GetWorldServer().GetEnvironmentModel.GetClosestOfType(trouserType, position, True)
+            Dim woRingPtr As WorldObject = CommandQueueClient.GetWorldServer().GetEnvironmentModel.GetClosestOfType(ringType, position, True)
 
             Dim count As Integer = 0
-            Dim woPtr2 As WorldObject
+            Dim wo As WorldObject
 
             ' Counts the objects by iterating the collection.
-            For Each woPtr2 In CommandQueueClient.GetWorldServer().GetEnvironmentModel.WorldObjects
+            For Each wo In CommandQueueClient.GetWorldServer().GetEnvironmentModel.WorldObjects
                 count += 1
             Next
 
