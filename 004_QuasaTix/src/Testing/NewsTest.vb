@@ -116,8 +116,8 @@ Public Class NewsTest3
     ''' <summary>
     ''' Fields keep the news models across Run calls, since each stage runs in a separate call.
     ''' </summary>
-    Private n1 As NewsModel
-    Private n2 As NewsModel
+    Private news1 As NewsModel
+    Private news2 As NewsModel
 
     Public Overrides ReadOnly Property Done() As Boolean
         Get
@@ -141,7 +141,7 @@ Public Class NewsTest3
         If (RunCount = 1) Then
             ' STAGE 2
 
-            n1 = CommandQueueClient.GetWorldServer().GetNews()
+            news1 = CommandQueueClient.GetWorldServer().GetNews()
 
             ' load and parse file2
             CommandQueueClient.GetConfigurationInstance().ChangeTestfile("newstest2.xml")
@@ -150,8 +150,8 @@ Public Class NewsTest3
         End If
         If (RunCount = 2) Then
             ' STAGE 3
-            n2 = CommandQueueClient.GetWorldServer().GetNews()
-            Dim newslistenum As IEnumerator(Of MessageModel) = n2.NewsList.GetEnumerator()
+            news2 = CommandQueueClient.GetWorldServer().GetNews()
+            Dim newslistenum As IEnumerator(Of MessageModel) = news2.NewsList.GetEnumerator()
             Dim msg As MessageModel
             newslistenum.MoveNext()
             msg = newslistenum.Current
