@@ -36,13 +36,13 @@ Public Class MessageHistoryTest
             Dim history As ArrayList
             history = CommandQueueClient.GetWorldServer().GetMsgHistory().GetHistory()
             ' History must hold at least three entries after msgtest1.xml.
-            For num As Integer = 0 To 2
-                Dim msg As MessageModel = history(num)
-                If num = 2 Then
+            For index As Integer = 0 To 2
+                Dim msg As MessageModel = history(index)
+                If index = 2 Then
                 End If
-                If num = 1 Then
+                If index = 1 Then
                 End If
-                If num = 0 Then
+                If index = 0 Then
                 End If
             Next
             CommandQueueClient.GetConfigurationInstance().ChangeTestfile("msgtest2.xml")
@@ -67,22 +67,22 @@ Public Class MessageHistoryTest
             Dim history As ArrayList
             history = CommandQueueClient.GetWorldServer().GetMsgHistory().GetHistory()
             ' At least six entries are needed after msgtest3.xml.
-            For num As Integer = 0 To 5
-                Dim msg As MessageModel = history(num)
-                If num = 0 Then
+            For index As Integer = 0 To 5
+                Dim msg As MessageModel = history(index)
+                If index = 0 Then
                 End If
-                If num = 1 Then
+                If index = 1 Then
                 End If
-                If num = 2 Then
+                If index = 2 Then
                 End If
-                If num = 3 Then
+                If index = 3 Then
                     ' Entry 3 must carry a SolveRiddle action with an answer parameter.
                     Dim action As PlayerAction = msg.Actions.GetAction("SolveRiddle")
                     Dim param As PlayerActionParameter = action.GetParameter("answer")
                 End If
-                If num = 4 Then
+                If index = 4 Then
                 End If
-                If num = 5 Then
+                If index = 5 Then
                 End If
             Next
 
