@@ -1,6 +1,5 @@
 Imports System
 Imports System.Net
-Imports System.Threading
 Imports System.IO
 
 Public Class FileUploader

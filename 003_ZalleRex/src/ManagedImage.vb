@@ -1,7 +1,6 @@
 Imports System.Drawing
 Imports System.Diagnostics
 Imports System.IO
-Imports System.Drawing.Imaging
 
 ''' <summary>
 ''' Keeps the bitmap only through a WeakReference, so memory pressure can reclaim it. It is reloaded

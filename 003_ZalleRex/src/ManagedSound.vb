@@ -1,5 +1,4 @@
 Imports System
-Imports System.Windows.Forms.MessageBox
 Imports Microsoft.VisualBasic
 
 ''' <summary>

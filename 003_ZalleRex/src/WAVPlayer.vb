@@ -1,5 +1,4 @@
 Imports System
-Imports System.Security.Permissions
 Imports System.Runtime.InteropServices
 Imports System.IO
 
