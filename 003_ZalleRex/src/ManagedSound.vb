@@ -12,7 +12,7 @@ Public Class ManagedSound
 
 #Region "Init"
 
-    Private Shared fmodInitialized As Boolean = False
+    Private Shared soundsystemInitialized As Boolean = False
     Private m_Sample As CSound = New CSound()
 
     ''' <summary>
@@ -22,7 +22,7 @@ Public Class ManagedSound
     Public Shared Function EnsureSoundsystem() As Boolean
 
         'check if init has already been perfomed or not
-        If fmodInitialized = False Then
+        If soundsystemInitialized = False Then
             If mediaPlayer Is Nothing Then
                 Try
                     mediaPlayer = New AxWMPLib.AxWindowsMediaPlayer
@@ -31,12 +31,12 @@ Public Class ManagedSound
 
                 End Try
             End If
-            fmodInitialized = True
+            soundsystemInitialized = True
         End If
     End Function
 
     ''' <summary>
-    ''' fmodInitialized stays set after this, so EnsureSoundsystem will not create a new player.
+    ''' soundsystemInitialized stays set after this, so EnsureSoundsystem will not create a new player.
     ''' </summary>
     Public Shared Sub KillSoundsystem()
         If Not mediaPlayer Is Nothing Then
@@ -60,7 +60,7 @@ Public Class ManagedSound
     ''' playing is set when a file is handed to the player, and reallyPlaying only once the player
     ''' reports Playing. Both are cleared only on a Stopped state that follows real playback.
     ''' </summary>
-    Public Shared Sub GetMPEvents(ByVal sender As Object, ByVal ex As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles mediaPlayer.PlayStateChange
+    Public Shared Sub mediaPlayer_PlayStateChange(ByVal sender As Object, ByVal e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles mediaPlayer.PlayStateChange
         Dim state As WMPLib.WMPPlayState
         state = mediaPlayer.playState
 
@@ -75,7 +75,7 @@ Public Class ManagedSound
         End If
     End Sub
 
-    Public Shared Sub GetMPError(ByVal sender As Object, ByVal e As System.EventArgs) Handles mediaPlayer.ErrorEvent
+    Public Shared Sub mediaPlayer_ErrorEvent(ByVal sender As Object, ByVal e As System.EventArgs) Handles mediaPlayer.ErrorEvent
         If mediaPlayer.Error.errorCount > 0 Then
         End If
     End Sub
