@@ -66,18 +66,18 @@ Public Class ManagedImage
     End Sub
 
     Public Overrides Sub LoadRemote(ByVal filesize As Integer)
-        Dim bResult As Boolean = False
+        Dim downloadFailed As Boolean = False
 
-        ' An already cached file is not downloaded again. bResult is True only on failure.
+        ' An already cached file is not downloaded again.
         If Not File.Exists(Me.GetLocalPath) Then
             Try
-                bResult = Not DownloadFileBinary(Me.GetDownloadURL, 0)
+                downloadFailed = Not DownloadFileBinary(Me.GetDownloadURL, 0)
             Catch ex As Exception
-                bResult = True
+                downloadFailed = True
             End Try
         End If
 
-        If Not bResult Then
+        If Not downloadFailed Then
             Me.RestoreFromFile()
         Else
             Retry()
