@@ -34,14 +34,14 @@ Public Class LocalDirectoryManager
 
         ' Bytes to free. For example, 5,000,000 on disk with a 3,000,000 limit gives 2,000,000. At
         ' zero or below, nothing is deleted.
-        Dim TotalSizeBytes As Long = SizeBytes - byteLimit
+        Dim BytesToFree As Long = SizeBytes - byteLimit
 
         Dim DeletedBytes As Long = 0,obsoleteFile As FileInfo
         Dim fileEnumerator As IEnumerator = Files.GetEnumerator()
 
         ' Files are taken oldest first. The loop stops once enough bytes are
         ' freed or the list ends.
-        While fileEnumerator.MoveNext() And DeletedBytes < TotalSizeBytes
+        While fileEnumerator.MoveNext() And DeletedBytes < BytesToFree
             obsoleteFile = CType(fileEnumerator.Current, FileInfo)
             ' dontDelete is matched against bare file names and must not be Nothing.
             If (obsoleteFile.LastWriteTime < onlyIfOlder) AndAlso Not dontDelete.Contains(obsoleteFile.Name) Then
