@@ -15,7 +15,7 @@ Public Class FileUploader
             Dim httpRequest As HttpWebRequest = Nothing
             Dim httpResponse As HttpWebResponse = Nothing
             Dim fileStream As FileStream = Nothing
-            Dim outputFile As Stream = Nothing
+            Dim requestStream As Stream = Nothing
 
             Try
                 httpRequest = CType(HttpWebRequest.Create(uploadUrl), HttpWebRequest)
@@ -28,7 +28,7 @@ Public Class FileUploader
                 httpRequest.AllowWriteStreamBuffering = True
                 httpRequest.ContentType = "multipart/form-data"
 
-                outputFile = httpRequest.GetRequestStream()
+                requestStream = httpRequest.GetRequestStream()
                 fileStream = New FileStream(localFile, FileMode.Open)
                 Dim fileSize As Long = fileStream.Length
 
@@ -41,14 +41,14 @@ Public Class FileUploader
                 Dim numBytesWritten As Int64 = 0
                 While currentBufferSize > 0
                     numBytesWritten += currentBufferSize
-                    outputFile.Write(myBuffer, 0, currentBufferSize)
+                    requestStream.Write(myBuffer, 0, currentBufferSize)
                     currentBufferSize = fileStream.Read(myBuffer, 0, myBuffer.Length)
                 End While
 
                 ' The request stream must be closed before GetResponse sends the body. The Finally
                 ' block closes both streams again for the error paths.
                 fileStream.Close()
-                outputFile.Close()
+                requestStream.Close()
 
                 httpResponse = CType(httpRequest.GetResponse(), HttpWebResponse)
                 serverResponse = (New StreamReader(httpResponse.GetResponseStream()).ReadToEnd())
@@ -64,8 +64,8 @@ Public Class FileUploader
                 If (Not fileStream Is Nothing) Then
                     fileStream.Close()
                 End If
-                If (Not outputFile Is Nothing) Then
-                    outputFile.Close()
+                If (Not requestStream Is Nothing) Then
+                    requestStream.Close()
                 End If
                 If ((Not httpResponse Is Nothing) AndAlso (Not httpResponse.GetResponseStream() Is Nothing)) Then
                     httpResponse.Close()

@@ -81,7 +81,7 @@ Public MustInherit Class ManagedMediaResource
     Protected Function DownloadFileBinary(ByVal downloadUrl As String, Optional ByVal expectedFileSize As Integer = 0) As Boolean
         Dim totalBytesWritten As Long = 0
         Dim response As HttpWebResponse = Nothing
-        Dim inputFile As Stream = Nothing
+        Dim responseStream As Stream = Nothing
         Dim successful As Boolean = True
         Dim fileStream As FileStream = Nothing
 
@@ -90,7 +90,7 @@ Public MustInherit Class ManagedMediaResource
             request.Proxy = GlobalProxySelection.GetEmptyWebProxy()
             request.Method = "GET"
             response = CType(request.GetResponse(), HttpWebResponse)
-            inputFile = response.GetResponseStream()
+            responseStream = response.GetResponseStream()
             fileStream = New FileStream(GetLocalPath(), FileMode.Create)
 
             Dim bufferSize As Integer = 16384
@@ -103,11 +103,11 @@ Public MustInherit Class ManagedMediaResource
             ' For the default, the VB bound gives 16385 bytes.
             Dim myBuffer(expectedFileSize) As [Byte]
 
-            Dim currentBufferSize As Integer = inputFile.Read(myBuffer, 0, expectedFileSize)
+            Dim currentBufferSize As Integer = responseStream.Read(myBuffer, 0, expectedFileSize)
             While currentBufferSize > 0
                 fileStream.Write(myBuffer, 0, currentBufferSize)
                 totalBytesWritten += currentBufferSize
-                currentBufferSize = inputFile.Read(myBuffer, 0, expectedFileSize)
+                currentBufferSize = responseStream.Read(myBuffer, 0, expectedFileSize)
             End While
 
         Catch webException As WebException
@@ -125,8 +125,8 @@ Public MustInherit Class ManagedMediaResource
             If fileStream IsNot Nothing Then
                 fileStream.Close()
             End If
-            If inputFile IsNot Nothing Then
-                inputFile.Close()
+            If responseStream IsNot Nothing Then
+                responseStream.Close()
             End If
             If (Not response Is Nothing) Then
                 response.Close()
