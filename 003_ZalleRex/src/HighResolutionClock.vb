@@ -9,24 +9,24 @@ Public Class HighResolutionClock
   Private StopWatchT0 As Long = 0
 
   Shared Function isSupported() As Boolean
-      Dim hf As Long = 0
-      Return ((QueryPerformanceFrequency(hf)) <> 0)
+      Dim frequency As Long = 0
+      Return ((QueryPerformanceFrequency(frequency)) <> 0)
   End Function
 
   Shared Function getFrequency() As Long
-      Dim prf As Long = 0
-      QueryPerformanceFrequency(prf)
-      Return prf
+      Dim frequency As Long = 0
+      QueryPerformanceFrequency(frequency)
+      Return frequency
   End Function
 
   Shared Function getUptimeMsecs() As Long
-      Dim res As Long = 0
-      Dim prf As Long = 0
-      QueryPerformanceFrequency(prf)
-      QueryPerformanceCounter(res)
+      Dim counter As Long = 0
+      Dim frequency As Long = 0
+      QueryPerformanceFrequency(frequency)
+      QueryPerformanceCounter(counter)
       ' "/" divides as Double before CLng rounds. For example, a counter of 3,000,000 at 1,000,000
       ' Hz gives 3000 ms.
-      Return CLng(res * 1000 / prf)
+      Return CLng(counter * 1000 / frequency)
   End Function
 
   Sub New()
