@@ -64,7 +64,7 @@ Public Class MediaResourceManager
             TheResource = MediaCache(MediaId)
         End SyncLock
 
-        If TheResource Is Nothing = False Then
+        If TheResource IsNot Nothing Then
             If TheResource.IsQueuedForDownloading = False Then
                 If TheResource.IsLoaded = False Then
                     TheResource.LoadFile()
@@ -89,7 +89,7 @@ Public Class MediaResourceManager
     ''' Callers hold CacheLock.
     ''' </summary>
     Private Function IsDeclared(ByVal MediaId As String) As Boolean
-        Return (MediaCache(MediaId) Is Nothing = False)
+        Return (MediaCache(MediaId) IsNot Nothing)
     End Function
 
     Public Sub DeclareLocalResource(ByVal MediaId As String)

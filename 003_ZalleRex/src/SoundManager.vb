@@ -24,7 +24,7 @@ Public Class SoundManager
     ''' </summary>
     Public Sub PlaySound(ByVal MediaId As String)
         Dim snd As ManagedSound = Manager.GetMediaResource(MediaId)
-        If snd Is Nothing = False Then
+        If snd IsNot Nothing Then
             snd.Play()
         End If
     End Sub

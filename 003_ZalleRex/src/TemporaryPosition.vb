@@ -86,7 +86,7 @@ Public Class TemporaryPosition
     ''' Delegates to pWhere, so the result is -1 unless both positions are valid and pWhere is set.
     ''' </summary>
     Public Overloads Function GetValidDistanceInMeters(ByVal pWhere As TemporaryPosition) As Double
-        If (IsValid() And pWhere Is Nothing = False) Then
+        If (IsValid() And pWhere IsNot Nothing) Then
             Return (pWhere.GetValidDistanceInMeters(CType(Me, Position)))
         End If
         Return SE_UNKNOWN_DISTANCE
