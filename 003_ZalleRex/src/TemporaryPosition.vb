@@ -94,8 +94,7 @@ Public Class TemporaryPosition
 
     Public Overloads Function GetValidDistanceInMeters(ByVal pWhere As Position) As Double
         If (Me.IsValid()) Then
-            Dim d As Distance = DistanceTo(pWhere)
-            Return d.ToMeters().Value
+            Return DistanceTo(pWhere).ToMeters().Value
         End If
         Return SE_UNKNOWN_DISTANCE
     End Function
