@@ -140,9 +140,9 @@ Public Class Config
     ''' </summary>
     Private Function CheckComplete() As Boolean
         Dim check As Boolean = True
-        Dim request As String
-        For Each request In Me.requiredArguments
-            check = check And Not (tuples(request) Is Nothing)
+        Dim requiredKey As String
+        For Each requiredKey In Me.requiredArguments
+            check = check And Not (tuples(requiredKey) Is Nothing)
         Next
         Return check
     End Function
