@@ -1,8 +1,6 @@
 using System;
 using System.IO;
-using GeoFramework.Gps.Emulators;
 using GeoFramework;
-using ZalleRex;
 using GeoFramework.IO;
 
 namespace AlvaLin

@@ -1,7 +1,6 @@
 using System;
 using System.Threading;
 using GeoFramework;
-using GeoFramework.Gps.Emulators;
 using GeoFramework.Gps.Nmea;
 using GeoFramework.IO;
 using ZalleRex;

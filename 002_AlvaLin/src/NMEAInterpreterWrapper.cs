@@ -1,9 +1,7 @@
-using System;
 using System.IO;
 using GeoFramework;
 using GeoFramework.Gps;
 using GeoFramework.Gps.Nmea;
-using ZalleRex;
 
 namespace AlvaLin
 {

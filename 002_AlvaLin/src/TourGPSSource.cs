@@ -2,7 +2,6 @@ using System.Collections.Generic;
 using System.Threading;
 using GeoFramework;
 using GeoFramework.Gps.Nmea;
-using ZalleRex;
 
 namespace AlvaLin
 {
