@@ -16,11 +16,11 @@ namespace AlvaLin
         /// <summary>
         /// Offset of satellite time minus device time, used when judging fix age.
         /// </summary>
-        protected TimeSpan D0SatLocal = TimeSpan.Zero;
+        protected TimeSpan timeDelta = TimeSpan.Zero;
 
         public virtual void ResetDevice()
         {
-            this.D0SatLocal = TimeSpan.Zero;
+            this.timeDelta = TimeSpan.Zero;
         }
 
         public virtual bool TimeDeltaStable()
@@ -47,7 +47,7 @@ namespace AlvaLin
 
         public TimeSpan GetTimeDelta()
         {
-            return D0SatLocal;
+            return timeDelta;
         }
 
         /// <summary>
@@ -114,14 +114,14 @@ namespace AlvaLin
             TimeSpan delta = gpsTime.Subtract(deviceTime);
 
             // A zero offset means no fix has been seen yet since the last reset.
-            if (D0SatLocal.CompareTo(TimeSpan.Zero) == 0)
+            if (timeDelta.CompareTo(TimeSpan.Zero) == 0)
             {
-                D0SatLocal = delta; // first sentence ?
+                timeDelta = delta; // first sentence ?
             }
             else
             {
                 // take the sentence into account it if it does not differ more than 1 sec from the last one
-                if (Math.Abs(delta.Subtract(D0SatLocal).TotalMilliseconds) < 1000)
+                if (Math.Abs(delta.Subtract(timeDelta).TotalMilliseconds) < 1000)
                 {
                     this.StableQueueFixes += 1;
                 }
@@ -130,7 +130,7 @@ namespace AlvaLin
                     // An unstable fix starts the count of consecutive stable fixes again.
                     this.StableQueueFixes = 0;
                 }
-                D0SatLocal = delta;
+                timeDelta = delta;
             }
         }
 
