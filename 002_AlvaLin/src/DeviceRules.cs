@@ -92,7 +92,7 @@ namespace AlvaLin
     /// </summary>
     public class HTCDeviceRules : DeviceRules
     {
-        private int StableQueueFixes;
+        private int StableFixes;
         private int RequiredStableFixes;
 
         public HTCDeviceRules()
@@ -103,7 +103,7 @@ namespace AlvaLin
         public override void ResetDevice()
         {
             base.ResetDevice();
-            this.StableQueueFixes = 0;
+            this.StableFixes = 0;
             this.RequiredStableFixes = 2;
         }
 
@@ -123,12 +123,12 @@ namespace AlvaLin
                 // take the sentence into account it if it does not differ more than 1 sec from the last one
                 if (Math.Abs(delta.Subtract(timeDelta).TotalMilliseconds) < 1000)
                 {
-                    this.StableQueueFixes += 1;
+                    this.StableFixes += 1;
                 }
                 else
                 {
                     // An unstable fix starts the count of consecutive stable fixes again.
-                    this.StableQueueFixes = 0;
+                    this.StableFixes = 0;
                 }
                 timeDelta = delta;
             }
@@ -136,7 +136,7 @@ namespace AlvaLin
 
         public override bool TimeDeltaStable()
         {
-            return this.StableQueueFixes > this.RequiredStableFixes;
+            return this.StableFixes > this.RequiredStableFixes;
         }
     }
     #endregion
