@@ -67,13 +67,13 @@ namespace AlvaLin
             // The fixed sentence only keeps the helper's silence timer running; its coordinates
             // are not used.
             NmeaSentence sentence = new NmeaSentence("$GPGGA,184624.377,5143.7441,N,00028.2575,E,1,04,3,1.0,M,0.0,M,000,0000*40");
-            NmeaSentenceEventArgs ee = new NmeaSentenceEventArgs(sentence);
-            listener.GPS_SentenceReceived(this, ee);
+            NmeaSentenceEventArgs sentenceArgs = new NmeaSentenceEventArgs(sentence);
+            listener.GPS_SentenceReceived(this, sentenceArgs);
 
             this.Move();
 
-            PositionEventArgs pe = new PositionEventArgs(this.currentPosition);
-            this.listener.GPS_PositionChanged(this, pe);
+            PositionEventArgs positionArgs = new PositionEventArgs(this.currentPosition);
+            this.listener.GPS_PositionChanged(this, positionArgs);
         }
 
         /// <summary>
