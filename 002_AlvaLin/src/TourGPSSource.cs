@@ -47,7 +47,7 @@ namespace AlvaLin
         /// </summary>
         public void Stop()
         {
-            this.workerThreadTimer.Change(-1, -1);
+            this.workerThreadTimer.Change(Timeout.Infinite, Timeout.Infinite);
             this.workerThreadTimer.Dispose();
         }
 
