@@ -31,25 +31,25 @@ namespace AlvaLin
             }
         }
 
-        public void RecordPosition(TemporaryPosition p)
+        public void RecordPosition(TemporaryPosition position)
         {
             lock (this.mutexLock)
             {
                 if (this.lastPosition != null)
                 {
-                    Distance d = p.DistanceTo(this.lastPosition);
+                    Distance distance = position.DistanceTo(this.lastPosition);
                     // Movements of 100 m or less are ignored and the reference point stays, so
                     // small jitter is not summed, but slow movement still adds up once it exceeds
                     // 100 m.
-                    if (d.IsGreaterThan(this.thresholdDistance))
+                    if (distance.IsGreaterThan(this.thresholdDistance))
                     {
-                        this.distanceCovered = this.distanceCovered.Add(d);
-                        this.lastPosition = p;
+                        this.distanceCovered = this.distanceCovered.Add(distance);
+                        this.lastPosition = position;
                     }
                 }
                 else
                 {
-                    this.lastPosition = p;
+                    this.lastPosition = position;
                 }
             }
         }
