@@ -397,7 +397,7 @@ namespace AlvaLin
         {
             // This exception message still proves the receiver is sending data, so it resets the
             // silence timer.
-            if (e.Exception.Message.ToString().StartsWith("A $GPGGA"))
+            if (e.Exception.Message.StartsWith("A $GPGGA"))
             {
                 this.ResetSentenceWatch();
             }
@@ -523,7 +523,7 @@ namespace AlvaLin
         /// </summary>
         private bool DiscardPosition(PositionEventArgs e)
         {
-        	double dt = 0.0f;
+        	double dt = 0.0;
         	
 			if (this.gpsDevice.HasValidTimestamps()) {
                 TimeSpan timestampAge = e.PositionTimeStamp.Subtract(DateTime.Now);
