@@ -480,8 +480,7 @@ namespace AlvaLin
                                 // new fix.
                                 this.validPositionCache = null;
 
-                                TemporaryPosition p = this.GetPosition().Position;
-                                this.trackHistory.RecordPosition(p);
+                                this.trackHistory.RecordPosition(this.GetPosition().Position);
 
                                 if (this.gpsPositionUpdate != null)
                                 {
