@@ -1,8 +1,6 @@
 using System;
 using System.IO;
-using GeoFramework.Gps.Emulators;
 using GeoFramework;
-using ZalleRex;
 using GeoFramework.IO;
 
 namespace AlvaLin
@@ -18,11 +16,11 @@ namespace AlvaLin
         /// <summary>
         /// Offset of satellite time minus device time, used when judging fix age.
         /// </summary>
-        protected TimeSpan D0SatLocal = TimeSpan.Zero;
+        protected TimeSpan timeDelta = TimeSpan.Zero;
 
         public virtual void ResetDevice()
         {
-            this.D0SatLocal = TimeSpan.Zero;
+            this.timeDelta = TimeSpan.Zero;
         }
 
         public virtual bool TimeDeltaStable()
@@ -49,7 +47,7 @@ namespace AlvaLin
 
         public TimeSpan GetTimeDelta()
         {
-            return D0SatLocal;
+            return timeDelta;
         }
 
         /// <summary>
@@ -94,7 +92,7 @@ namespace AlvaLin
     /// </summary>
     public class HTCDeviceRules : DeviceRules
     {
-        private int StableQueueFixes;
+        private int StableFixes;
         private int RequiredStableFixes;
 
         public HTCDeviceRules()
@@ -105,7 +103,7 @@ namespace AlvaLin
         public override void ResetDevice()
         {
             base.ResetDevice();
-            this.StableQueueFixes = 0;
+            this.StableFixes = 0;
             this.RequiredStableFixes = 2;
         }
 
@@ -116,29 +114,29 @@ namespace AlvaLin
             TimeSpan delta = gpsTime.Subtract(deviceTime);
 
             // A zero offset means no fix has been seen yet since the last reset.
-            if (D0SatLocal.CompareTo(TimeSpan.Zero) == 0)
+            if (timeDelta.CompareTo(TimeSpan.Zero) == 0)
             {
-                D0SatLocal = delta; // first sentence ?
+                timeDelta = delta; // first sentence ?
             }
             else
             {
                 // take the sentence into account it if it does not differ more than 1 sec from the last one
-                if (Math.Abs(delta.Subtract(D0SatLocal).TotalMilliseconds) < 1000)
+                if (Math.Abs(delta.Subtract(timeDelta).TotalMilliseconds) < 1000)
                 {
-                    this.StableQueueFixes += 1;
+                    this.StableFixes += 1;
                 }
                 else
                 {
                     // An unstable fix starts the count of consecutive stable fixes again.
-                    this.StableQueueFixes = 0;
+                    this.StableFixes = 0;
                 }
-                D0SatLocal = delta;
+                timeDelta = delta;
             }
         }
 
         public override bool TimeDeltaStable()
         {
-            return this.StableQueueFixes > this.RequiredStableFixes;
+            return this.StableFixes > this.RequiredStableFixes;
         }
     }
     #endregion

@@ -1,7 +1,6 @@
 using System;
 using System.Threading;
 using GeoFramework;
-using GeoFramework.Gps.Emulators;
 using GeoFramework.Gps.Nmea;
 using GeoFramework.IO;
 using ZalleRex;
@@ -398,7 +397,7 @@ namespace AlvaLin
         {
             // This exception message still proves the receiver is sending data, so it resets the
             // silence timer.
-            if (e.Exception.Message.ToString().StartsWith("A $GPGGA"))
+            if (e.Exception.Message.StartsWith("A $GPGGA"))
             {
                 this.ResetSentenceWatch();
             }
@@ -481,8 +480,7 @@ namespace AlvaLin
                                 // new fix.
                                 this.validPositionCache = null;
 
-                                TemporaryPosition p = this.GetPosition().Position;
-                                this.trackHistory.RecordPosition(p);
+                                this.trackHistory.RecordPosition(this.GetPosition().Position);
 
                                 if (this.gpsPositionUpdate != null)
                                 {
@@ -524,7 +522,7 @@ namespace AlvaLin
         /// </summary>
         private bool DiscardPosition(PositionEventArgs e)
         {
-        	double dt = 0.0f;
+        	double dt = 0.0;
         	
 			if (this.gpsDevice.HasValidTimestamps()) {
                 TimeSpan timestampAge = e.PositionTimeStamp.Subtract(DateTime.Now);
