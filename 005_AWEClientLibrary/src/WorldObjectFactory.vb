@@ -1,7 +1,6 @@
 Imports System.Xml
 Imports AWEClientLibrary.WorldModel
 Imports AWEClientLibrary.Protocol
-Imports GeoFramework.Geometry
 Imports ZalleRex
 
 Public Class WorldObjectFactory

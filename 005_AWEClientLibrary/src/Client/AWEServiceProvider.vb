@@ -1,5 +1,3 @@
-Imports AWEClientLibrary.Protocol.CommandQueueInterpreter
-
 Namespace Client
 Public Class AWEServiceProvider
   Implements IAWEServiceProvider

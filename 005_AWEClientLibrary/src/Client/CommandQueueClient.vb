@@ -1,4 +1,3 @@
-Imports System.Xml
 Imports AWEClientLibrary.Protocol
 Imports AWEClientLibrary.WorldModel
 Imports ZalleRex

@@ -1,7 +1,5 @@
-Imports AWEClientLibrary.WorldModel.MessageModel
 Imports AWEClientLibrary.WorldModel
 Imports AWEClientLibrary.Protocol
-Imports ZalleRex
 
 Namespace Client
 

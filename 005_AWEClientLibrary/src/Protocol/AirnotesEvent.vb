@@ -1,7 +1,4 @@
-Imports AWEClientLibrary.Protocol
-
 Imports AWEClientLibrary.WorldModel
-Imports System.Xml
 
 Namespace Protocol
 Public Class AirnotesEvent

@@ -1,5 +1,4 @@
 Imports AWEClientLibrary.WorldModel
-Imports System.Xml
 Namespace Protocol
 Public Class CapabilitiesEvent
   Inherits ServerEvent

@@ -1,8 +1,3 @@
-Imports ZalleRex
-Imports AWEClientLibrary.WorldModel
-
-
-
 Namespace Protocol
 ''' <summary>
 ''' Drops a message at queryLocation. The style, image id and audio id are sent along with it.

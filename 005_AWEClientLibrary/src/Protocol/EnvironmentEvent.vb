@@ -1,6 +1,3 @@
-Imports System.Xml
-Imports AWEClientLibrary.Types
-Imports ZalleRex
 Imports AWEClientLibrary.WorldModel
 
 

@@ -1,4 +1,3 @@
-Imports System.Xml
 Imports AWEClientLibrary.WorldModel
 
 Namespace Protocol

@@ -1,5 +1,3 @@
-Imports System.Xml
-Imports ZalleRex
 Imports AWEClientLibrary.WorldModel
 
 Namespace Protocol

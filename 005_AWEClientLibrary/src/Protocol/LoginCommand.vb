@@ -1,6 +1,5 @@
 Option Strict On 
 Option Explicit On 
-Imports ZalleRex
 
 Namespace Protocol
 

@@ -1,8 +1,6 @@
 Option Strict On 
 Option Explicit On
 
-Imports AWEClientLibrary.WorldModel
-
 
 Namespace Protocol
 

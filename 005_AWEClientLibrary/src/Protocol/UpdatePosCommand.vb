@@ -1,5 +1,3 @@
-Imports ZalleRex
-
 Namespace Protocol
     Public Class UpdatePosCommand
         Inherits ServerCommand

@@ -1,4 +1,3 @@
-Imports AWEClientLibrary.Types
 Imports System.Xml
 
 Namespace Protocol

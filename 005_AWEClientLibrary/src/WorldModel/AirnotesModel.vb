@@ -1,7 +1,3 @@
-Imports AWEClientLibrary.Protocol
-Imports AWEClientLibrary.WorldModel
-Imports System.Xml
-
 Namespace WorldModel
 Public Class AirnotesModel
 

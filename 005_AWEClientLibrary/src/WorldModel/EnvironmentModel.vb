@@ -1,7 +1,6 @@
 Imports AWEClientLibrary.Types
 Imports ZalleRex
 Imports System.Collections
-Imports System.Xml
 Imports AWEClientLibrary.Client
 
 Namespace WorldModel

@@ -1,6 +1,3 @@
-Imports AWEClientLibrary.Types
-
-
 Namespace WorldModel
 Public Class FixedParameterFilter
     Implements PlayerActionFilter

@@ -1,7 +1,4 @@
 Imports AWEClientLibrary.Types
-Imports ZalleRex
-Imports System.Xml
-Imports AWEClientLibrary.Client
 
 Namespace WorldModel
 Public Class InventoryModel

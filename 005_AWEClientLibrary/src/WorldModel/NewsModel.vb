@@ -1,6 +1,5 @@
 Option Strict On 
 Option Explicit On
-Imports System.IO
 
 Namespace WorldModel
 

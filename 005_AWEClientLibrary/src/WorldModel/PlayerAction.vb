@@ -1,5 +1,3 @@
-Imports AWEClientLibrary.Client
-
 Namespace WorldModel
 
     ''' -----------------------------------------------------------------------------
