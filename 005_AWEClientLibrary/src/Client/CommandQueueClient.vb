@@ -568,7 +568,7 @@ Public Class CommandQueueClient
 
                     ' Environment and Inventory are applied together,
                     ' the world update follows at the end (declared by "updateWorldAtEnd = true")
-                Case CommandQueueInterpreter.SE_ENIVRONMENT
+                Case CommandQueueInterpreter.SE_ENVIRONMENT
                     ' Setting only the flag here means an environment and an inventory in the same
                     ' batch produce a single NotifyNewWorld. It comes after the online status and
                     ' login notifications, once both parts of World are in place.

@@ -14,7 +14,7 @@ Public Class CommandQueueInterpreter
     Public Shared ReadOnly SE_PLAYER_CHARACTER As Integer = 1
     Public Shared ReadOnly SE_CAPABILITIES As Integer = 2
     Public Shared ReadOnly SE_MESSAGE As Integer = 3
-    Public Shared ReadOnly SE_ENIVRONMENT As Integer = 4
+    Public Shared ReadOnly SE_ENVIRONMENT As Integer = 4
     Public Shared ReadOnly SE_INVENTORY As Integer = 5
     Public Shared ReadOnly SE_SKILLS As Integer = 6
     Public Shared ReadOnly SE_QUESTS As Integer = 7

@@ -22,7 +22,7 @@ Public Class EnvironmentEvent
     End Property
 
 	Public Overrides Function GetEventCode() As Integer
-		Return CommandQueueInterpreter.SE_ENIVRONMENT
+		Return CommandQueueInterpreter.SE_ENVIRONMENT
 	End Function
 
     Public Overrides Sub ParseInnerXML(ByRef pPreparedReader As System.Xml.XmlReader)
