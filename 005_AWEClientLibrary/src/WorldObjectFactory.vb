@@ -56,7 +56,7 @@ Public Class WorldObjectFactory
                     Catch ex As Exception
                     End Try
                 Else
-                    itemcount = -1
+                    itemcount = Item.NOT_COUNTED
                 End If
 
                 renderModifiers = parseRenderModifiers(pPreparedTextReader.GetAttribute(sep.attr_render))

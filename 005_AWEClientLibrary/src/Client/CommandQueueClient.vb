@@ -622,7 +622,7 @@ Public Class CommandQueueClient
             Dim errorText As String = lastError.Message?.MessageText
             ' Only error code 2 counts as refused access. Any other code still leads to the
             ' not-logged-in notice with the flag False.
-            serverRefusedAccess = (lastError.Code = 2)
+            serverRefusedAccess = (lastError.Code = ErrorEvent.UNKNOWN_LOGIN_HANDLE)
         End If
 
         ' Request a new Login ONLY if there is no valid session anymore

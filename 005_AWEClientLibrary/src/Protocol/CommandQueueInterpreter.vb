@@ -345,7 +345,7 @@ Public Class CommandQueueInterpreter
         Else
             'no sever call needed, create empty reply
             res = New ServerEventList
-            If pCurrentCommand.GetCommandId() = "upload" Then
+            If pCurrentCommand.GetCommandId() = UploadCommand.COM_ID Then
                 Dim ul_cmd As UploadCommand = CType(pCurrentCommand, UploadCommand)
                 ' The upload runs inside this tick, so later commands wait until it finishes.
                 Dim upload_event As UploadFinishedEvent = ul_cmd.Upload()

@@ -40,9 +40,9 @@ Namespace Types
             RootType = Types.WorldObjectType.DeclareType("OBJECT")
 
             ' make sure that the type ids are unique
-            Dim CHAR_TYPE As WorldObjectType = WorldObjectType.DeclareType("CHARACTER") ' so in most cases char and iten shall remain at the top of the hierarchy
+            Dim CHAR_TYPE As WorldObjectType = WorldObjectType.DeclareType(CHAR_ID) ' so in most cases char and iten shall remain at the top of the hierarchy
             Dim BUILDING_TYPE As WorldObjectType = WorldObjectType.DeclareType("BUILDING")
-            Dim ITEM_TYPE As WorldObjectType = WorldObjectType.DeclareType("ITEM") ' so in most cases char and iten shall remain at the top of the hierarchy
+            Dim ITEM_TYPE As WorldObjectType = WorldObjectType.DeclareType(ITEM_ID) ' so in most cases char and iten shall remain at the top of the hierarchy
 
             Dim PC_TYPE As WorldObjectType = WorldObjectType.DeclareType("PC") ' the player character
             Dim NPC_TYPE As WorldObjectType = WorldObjectType.DeclareType("NPC") ' the non-player-character
@@ -79,8 +79,8 @@ Namespace Types
             Dim ARROWS_TYPE As WorldObjectType = WorldObjectType.DeclareType("ARROWS")
             Dim BOLTS_TYPE As WorldObjectType = WorldObjectType.DeclareType("BOLTS")
 
-            ' Unlike CHARACTER and ITEM, the gold type takes its id from GOLD_ID, so changing that
-            ' constant changes the id the server must send.
+            ' Like CHARACTER and ITEM, the gold type takes its id from its constant, so changing
+            ' GOLD_ID changes the id the server must send.
             Dim MONEY_TYPE As WorldObjectType = WorldObjectType.DeclareType(GOLD_ID)
             Dim ARROW_TYPE As WorldObjectType = WorldObjectType.DeclareType("LOCKPICK")
             Dim SIGN_TYPE As WorldObjectType = WorldObjectType.DeclareType("SIGN")

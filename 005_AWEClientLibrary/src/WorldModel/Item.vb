@@ -21,7 +21,7 @@ Namespace WorldModel
         ''' Indices 0 to 14. AllowForSlot and Fits index this with CInt(slot), so slot values
         ''' outside that range raise IndexOutOfRangeException.
         ''' </summary>
-        Private FitsSlot(14) As Boolean
+        Private FitsSlot(InventoryModel.MAX_VALID_SLOT_INDEX) As Boolean
         Private Slot As InventoryModel.WearableSlots
         Private HowMany As Integer
 
@@ -66,7 +66,7 @@ Namespace WorldModel
         End Sub
 
         Private Sub ResetSlotList()
-            For i = 0 To 14
+            For i = 0 To InventoryModel.MAX_VALID_SLOT_INDEX
                 Me.FitsSlot(i) = False
             Next
         End Sub
@@ -83,7 +83,7 @@ Namespace WorldModel
         ''' </summary>
         Function CanBeEquipped() As Boolean
             Dim tres As Boolean = False
-            For i = 0 To 14
+            For i = 0 To InventoryModel.MAX_VALID_SLOT_INDEX
                 tres = tres Or FitsSlot(i)
             Next
             Return tres
