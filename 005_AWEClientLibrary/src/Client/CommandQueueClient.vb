@@ -455,9 +455,7 @@ Public Class CommandQueueClient
     End Function
 
     Public Function CreateActionInstance(ByVal pa As PlayerAction) As PlayerActionInstance Implements WorldServer.CreateActionInstance
-        Dim ai As PlayerActionInstance
-        ai = New PlayerActionInstance(pa)
-        Return ai
+        Return New PlayerActionInstance(pa)
     End Function
 
 
@@ -619,7 +617,6 @@ Public Class CommandQueueClient
         ' After applying the NetworkStatus, determine whether the server denied access
         '
         If Not lastError Is Nothing Then
-            Dim errorText As String = lastError.Message?.MessageText
             ' Only error code 2 counts as refused access. Any other code still leads to the
             ' not-logged-in notice with the flag False.
             serverRefusedAccess = (lastError.Code = ErrorEvent.UNKNOWN_LOGIN_HANDLE)

@@ -95,12 +95,6 @@ Public Class ServerEventParser
                 Console.WriteLine(e.Message)
             End Try
 
-            Dim content() As Byte
-            content = ms.ToArray()
-
-            Dim str As String
-            str = System.Text.Encoding.Default.GetString(content, 0, content.Length)
-
             ' Writing left the position at the end. Without rewinding, the reader would see no
             ' content.
             ms.Seek(0, SeekOrigin.Begin)

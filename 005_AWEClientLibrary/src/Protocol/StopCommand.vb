@@ -11,8 +11,7 @@ Namespace Protocol
         ''' affects the client side.
         ''' </summary>
         Public Overrides Function discontinueServer() As Boolean
-            Dim result As Boolean = True
-            Return result
+            Return True
         End Function
 
         Public Overrides Function sendRequest() As Boolean
@@ -28,9 +27,7 @@ Namespace Protocol
         ''' The query string is still built, even though sendRequest keeps it from being sent.
         ''' </summary>
         Public Overrides Function GetQueryString() As String
-            Dim result As String
-            result = "action=" + URLEncoder.URLEncode(Me.GetCommandId())
-            Return result
+            Return "action=" + URLEncoder.URLEncode(Me.GetCommandId())
         End Function
 
         ''' <summary>

@@ -14,10 +14,8 @@ Namespace Protocol
         End Function
 
         Public Overrides Function GetQueryString() As String
-            Dim result As String
-            result = "action=" + URLEncoder.URLEncode(Me.GetCommandId()) + _
+            Return "action=" + URLEncoder.URLEncode(Me.GetCommandId()) + _
                      "&slot_id=" + URLEncoder.URLEncode(Me.equipSlot.ToString())
-            Return result
         End Function
 
         ''' <summary>

@@ -17,9 +17,7 @@ Namespace Protocol
         ''' from the stored position.
         ''' </summary>
         Public Overrides Function GetQueryString() As String
-            Dim result As String
-            result = "action=" + URLEncoder.URLEncode(Me.GetCommandId()) + "&" + GetPositionQueryString(QueryLocation)
-            Return result
+            Return "action=" + URLEncoder.URLEncode(Me.GetCommandId()) + "&" + GetPositionQueryString(QueryLocation)
         End Function
 
         ''' <summary>

@@ -42,7 +42,6 @@ Namespace Protocol
 
         Public Function Upload() As Protocol.UploadFinishedEvent
             Dim answer As String = ""
-            Dim result As Protocol.UploadFinishedEvent = Nothing
             ' Empty when the suffix is not allowed. Then no upload happens, answer stays empty,
             ' and the event carries an empty id.
             Dim filetype As String = UploadCommand.GetFiletypeName(localFile, allowedSuffices)
@@ -76,9 +75,7 @@ Namespace Protocol
                 answer = ""
             End If
 
-            result = New UploadFinishedEvent(answer, localFile)
-
-            Return result
+            Return New UploadFinishedEvent(answer, localFile)
         End Function
 
         Private Shared Function GetFiletypeName(ByVal filename As String, ByVal allowedSuffices() As String) As String

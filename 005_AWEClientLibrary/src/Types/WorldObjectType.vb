@@ -18,10 +18,8 @@ Namespace Types
         End Function
 
         Public Shared Function GetWOType(ByVal TypeId As String) As WorldObjectType
-            Dim newWOT As WorldObjectType
             ' An unknown id gives Nothing.
-            newWOT = CType(TypeRepository.Item(TypeId), WorldObjectType)
-            Return newWOT
+            Return CType(TypeRepository.Item(TypeId), WorldObjectType)
         End Function
 
         Private Sub New(ByVal TypeId As String)

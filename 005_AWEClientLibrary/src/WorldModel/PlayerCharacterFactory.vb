@@ -18,7 +18,6 @@ Public Class PlayerCharacterFactory
         Dim pos As ZalleRex.TemporaryPosition
         Dim race As String
         Dim imgId As ZalleRex.TypedMediaId
-        Dim r As PlayerCharacterModel
         Dim chara As Character
         Dim [type] As Types.WorldObjectType
 
@@ -60,9 +59,7 @@ Public Class PlayerCharacterFactory
         End If
 
         chara = New Character(ID, name, 0.0, [type], race, pos, "This is you. You will have to live with it.", img, Nothing)
-        r = New PlayerCharacterModel(chara, attributes, life, mana)
-
-        Return r
+        Return New PlayerCharacterModel(chara, attributes, life, mana)
     End Function
 
 

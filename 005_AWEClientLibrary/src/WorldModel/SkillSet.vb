@@ -84,13 +84,10 @@ Public Class SkillSet
     End Property
 
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-        Dim r As IEnumerator
-
         ' Important!
         Me.EEnum = Me.Skills.GetEnumerator()
 
-        r = Me
-        Return r
+        Return Me
     End Function
 #End Region
 
