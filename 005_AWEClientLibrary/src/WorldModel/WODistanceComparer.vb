@@ -26,8 +26,8 @@ Namespace WorldModel
 
             ' Both distances are recomputed on every comparison. Equal distances return 0, and a
             ' larger first distance returns 1.
-            Dim dist1 As Double = CType(obj1.GetPosition(), GeoFramework.Position).DistanceTo(CType(bo, GeoFramework.Position)).ToMeters().Value
-            Dim dist2 As Double = CType(obj2.GetPosition(), GeoFramework.Position).DistanceTo(CType(bo, GeoFramework.Position)).ToMeters().Value
+            Dim dist1 As Double = obj1.GetPosition().DistanceTo(bo).ToMeters().Value
+            Dim dist2 As Double = obj2.GetPosition().DistanceTo(bo).ToMeters().Value
             Dim result As Integer = 1
 
             If dist1 < dist2 Then
