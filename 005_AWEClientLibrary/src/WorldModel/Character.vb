@@ -2,7 +2,7 @@ Namespace WorldModel
 Public Class Character
   Inherits WorldObject
 
-  Public Sub New(ByVal ID As String, ByVal Name As String, ByVal relHealth As Double, ByRef type As Types.WorldObjectType, ByVal charRace As String, ByVal Position As ZalleRex.TemporaryPosition, ByVal Description As String, ByVal ImageId As String, Optional ByVal Actions As PlayerActionSet = Nothing)
+  Public Sub New(ByVal ID As String, ByVal Name As String, ByVal relHealth As Double, ByVal type As Types.WorldObjectType, ByVal charRace As String, ByVal Position As ZalleRex.TemporaryPosition, ByVal Description As String, ByVal ImageId As String, Optional ByVal Actions As PlayerActionSet = Nothing)
 
     MyBase.New(Position, ID, Name, type, Description, ImageId, Nothing, Actions)
 
