@@ -56,11 +56,11 @@ Namespace WorldModel
                 Dim empty As Boolean = pPreparedTextReader.IsEmptyElement
 
                 Dim actionId As String = pPreparedTextReader.GetAttribute(sep.attr_id)
-                Dim mana As String = pPreparedTextReader.GetAttribute(sep.attr_mana)
-                Dim manatext As Integer = 0
+                Dim manaText As String = pPreparedTextReader.GetAttribute(sep.attr_mana)
+                Dim mana As Integer = 0
                 ' A missing or empty mana attribute means 0. A non-numeric value makes
                 ' Integer.Parse throw.
-                If mana <> "" Then manatext = Integer.Parse(mana)
+                If manaText <> "" Then mana = Integer.Parse(manaText)
                 pPreparedTextReader.Read() 'skip opening tag '
                 pPreparedTextReader.MoveToContent() 'and to WO data
                 'Collection 1: Description
@@ -69,8 +69,8 @@ Namespace WorldModel
                 Dim audio As String
                 ' The reader only moves forward, so the description must come before the sound,
                 ' and the sound before the parameters.
-                Dim type As ZalleRex.TypedMediaId = Protocol.MediaParser.condCreateSoundFromXML(pPreparedTextReader, sep)
-                audio = type.MediaId
+                Dim sound As ZalleRex.TypedMediaId = Protocol.MediaParser.condCreateSoundFromXML(pPreparedTextReader, sep)
+                audio = sound.MediaId
                 'Collection 4: Parameters
 
                 Dim EndOfParameters As Boolean = False
@@ -89,7 +89,7 @@ Namespace WorldModel
                 End If
 
                 ' Create the Action
-                res = New PlayerAction(actionId, "NOT IMPLEMENTED", manatext, description, Params, audio)
+                res = New PlayerAction(actionId, "NOT IMPLEMENTED", mana, description, Params, audio)
 
                 If empty = False Then
                     pPreparedTextReader.Read()
@@ -106,17 +106,17 @@ Namespace WorldModel
             ' Returns Nothing without moving the reader unless it is on a param element, which
             ' ends the parameter loop in condCreateAction.
             If (pPreparedTextReader.LocalName Is sep.element_param) Then
-                Dim actionId As String = pPreparedTextReader.GetAttribute(sep.attr_id)
+                Dim paramId As String = pPreparedTextReader.GetAttribute(sep.attr_id)
                 Dim type As Types.WorldObjectType = Types.TypeSystem.GetWOType(pPreparedTextReader.GetAttribute(sep.attr_type))
                 Dim empty As Boolean = pPreparedTextReader.IsEmptyElement
                 Dim [set] As PlayerActionParameter.SetRestriction = PlayerActionParameter.ParseSetRestriction(pPreparedTextReader.GetAttribute(sep.attr_set))
-                Dim doubleInText As String = pPreparedTextReader.GetAttribute(sep.attr_range)
+                Dim rangeText As String = pPreparedTextReader.GetAttribute(sep.attr_range)
                 Dim range As Double
                 ' A missing range means 0, which is unranged. An unparsable range also leaves 0.
                 ' Double.Parse uses the protocol's decimal point, whatever the device culture.
-                If (doubleInText <> "") Then
+                If (rangeText <> "") Then
                     Try
-                        range = Double.Parse(doubleInText, Protocol.ServerCommand.FormatCulture)
+                        range = Double.Parse(rangeText, Protocol.ServerCommand.FormatCulture)
                     Catch ex As Exception
                     End Try
                 Else
@@ -124,7 +124,7 @@ Namespace WorldModel
                 End If
 
 
-                res = New PlayerActionParameter(actionId, type, range, [set])
+                res = New PlayerActionParameter(paramId, type, range, [set])
 
                 If Not empty Then
                     pPreparedTextReader.Read() 'skip opening tag '
