@@ -13,7 +13,7 @@ Public Class PlayerCharacterFactory
         Dim ID As String = pPreparedReader.GetAttribute(sep.attr_id)
         Dim name, img As String
         Dim life, mana As Integer
-        Dim tenerx As String
+        Dim typeId As String
         Dim attributes As PlayerAttributeMaster
         Dim pos As ZalleRex.TemporaryPosition
         Dim race As String
@@ -22,15 +22,15 @@ Public Class PlayerCharacterFactory
         Dim [type] As Types.WorldObjectType
 
         ' Parse character element =>
-        tenerx = pPreparedReader.GetAttribute(sep.attr_type)
+        typeId = pPreparedReader.GetAttribute(sep.attr_type)
         race = pPreparedReader.GetAttribute(sep.attr_race)
 
         pos = Protocol.PositionParser.parsePosition(pPreparedReader, sep)
 
         name = pPreparedReader.GetAttribute(sep.attr_name)
 
-        Dim mmm As New PlayerAttributeMasterFactory()
-        attributes = mmm.readAttributeBlock(pPreparedReader)
+        Dim attributeFactory As New PlayerAttributeMasterFactory()
+        attributes = attributeFactory.readAttributeBlock(pPreparedReader)
 
         life = 0
         mana = 0
@@ -42,7 +42,7 @@ Public Class PlayerCharacterFactory
         Catch ex As Exception
 
         End Try
-        [type] = Types.TypeSystem.GetWOType(tenerx)
+        [type] = Types.TypeSystem.GetWOType(typeId)
 
 
         pPreparedReader.Read()

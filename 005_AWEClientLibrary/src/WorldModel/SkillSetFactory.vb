@@ -17,12 +17,12 @@ Namespace WorldModel
                 Dim name As String = pPreparedReader.GetAttribute(sep.attr_name)
                 Dim strSchool As String = pPreparedReader.GetAttribute(sep.attr_school)
                 Dim attributes As PlayerAttributeMaster
-                Dim skillFactory As PlayerAttributeMasterFactory
+                Dim attributeFactory As PlayerAttributeMasterFactory
                 Dim intPoints As Integer
                 Dim strPoints As String = pPreparedReader.GetAttribute(sep.attr_points)
 
-                skillFactory = New PlayerAttributeMasterFactory
-                attributes = skillFactory.readAttributeBlock(pPreparedReader)
+                attributeFactory = New PlayerAttributeMasterFactory
+                attributes = attributeFactory.readAttributeBlock(pPreparedReader)
 
                 intPoints = 0
                 ' Missing points give 0, and a non-numeric value makes Integer.Parse throw.
