@@ -10,7 +10,7 @@ Namespace Protocol
         ''' </summary>
         Private CommandQueue As Queue
         Private UserCommandQueue As Queue
-        Private lhc As UpdatePosCommand
+        Private heartbeatCommand As UpdatePosCommand
         Private peeked As Boolean = False
         Private qObserver As QueueObserver
 
@@ -34,12 +34,12 @@ Namespace Protocol
         Public Property SyncHeartbeatCmnd() As UpdatePosCommand
             Get
                 SyncLock QueueLockObject
-                    Return lhc
+                    Return heartbeatCommand
                 End SyncLock
             End Get
             Set(ByVal Value As UpdatePosCommand)
                 SyncLock QueueLockObject
-                    lhc = Value
+                    heartbeatCommand = Value
                 End SyncLock
             End Set
         End Property
@@ -101,11 +101,11 @@ Namespace Protocol
         Public Function SyncEnqueueHeartbeat() As Boolean
             Dim enqueued As Boolean = False
             SyncLock QueueLockObject
-                If Not lhc Is Nothing Then
+                If Not heartbeatCommand Is Nothing Then
                     ' The same heartbeat object is appended on every call, so several references
                     ' to it can sit in the queue at once. UpdatePosCommand reports itself as not
                     ' user triggered, so it never counts toward the cap.
-                    CommandQueue.Enqueue(lhc)
+                    CommandQueue.Enqueue(heartbeatCommand)
                     enqueued = True
                 End If
             End SyncLock

@@ -47,7 +47,7 @@ Namespace Types
             Dim PC_TYPE As WorldObjectType = WorldObjectType.DeclareType("PC") ' the player character
             Dim NPC_TYPE As WorldObjectType = WorldObjectType.DeclareType("NPC") ' the non-player-character
 
-            Dim LITERARY_TYPE As WorldObjectType = WorldObjectType.DeclareType("CONSUMABLE")
+            Dim CONSUMABLE_TYPE As WorldObjectType = WorldObjectType.DeclareType("CONSUMABLE")
             Dim HANDABLE_TYPE As WorldObjectType = WorldObjectType.DeclareType("HANDABLE")
             Dim WEARABLE_TYPE As WorldObjectType = WorldObjectType.DeclareType("WEARABLE")
             Dim AMMUNITION_TYPE As WorldObjectType = WorldObjectType.DeclareType("AMMUNITION")
@@ -82,7 +82,7 @@ Namespace Types
             ' Like CHARACTER and ITEM, the gold type takes its id from its constant, so changing
             ' GOLD_ID changes the id the server must send.
             Dim MONEY_TYPE As WorldObjectType = WorldObjectType.DeclareType(GOLD_ID)
-            Dim ARROW_TYPE As WorldObjectType = WorldObjectType.DeclareType("LOCKPICK")
+            Dim LOCKPICK_TYPE As WorldObjectType = WorldObjectType.DeclareType("LOCKPICK")
             Dim SIGN_TYPE As WorldObjectType = WorldObjectType.DeclareType("SIGN")
 
             Dim QUEST_ENTRY As WorldObjectType = WorldObjectType.DeclareType("QUESTENTRY")
@@ -115,7 +115,7 @@ Namespace Types
 
 
             ' create item type hierarchy
-            ITEM_TYPE.AddChild(LITERARY_TYPE)
+            ITEM_TYPE.AddChild(CONSUMABLE_TYPE)
             ITEM_TYPE.AddChild(HANDABLE_TYPE)
             ITEM_TYPE.AddChild(WEARABLE_TYPE)
 
@@ -124,13 +124,13 @@ Namespace Types
             ' GOLD sits directly under ITEM, so money is an item in the hierarchy.
             ITEM_TYPE.AddChild(MONEY_TYPE)
 
-            ITEM_TYPE.AddChild(ARROW_TYPE)
+            ITEM_TYPE.AddChild(LOCKPICK_TYPE)
             ITEM_TYPE.AddChild(SIGN_TYPE)
 
             ' CONSUMABLE splits into ORAL and RECTAL. Only ORAL has further children, EDIBLE and
             ' QUAFFABLE.
-            LITERARY_TYPE.AddChild(ORAL_ADMIN_TYPE)
-            LITERARY_TYPE.AddChild(RECTAL_ADMIN_TYPE)
+            CONSUMABLE_TYPE.AddChild(ORAL_ADMIN_TYPE)
+            CONSUMABLE_TYPE.AddChild(RECTAL_ADMIN_TYPE)
 
             ORAL_ADMIN_TYPE.AddChild(EDIBLE_TYPE)
             ORAL_ADMIN_TYPE.AddChild(QUAFFABLE_TYPE)

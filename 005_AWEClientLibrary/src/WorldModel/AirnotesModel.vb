@@ -12,8 +12,8 @@ Public Class AirnotesModel
   End Property
 
   Public Shared Function hardReadAirnotes(ByVal reader As System.Xml.XmlReader, ByVal sep As AWEClientLibrary.Protocol.ServerEventParserSettings) As AirnotesModel
-    Dim uam As New AirnotesModel
-    Dim mzg As MessageModel
+    Dim result As New AirnotesModel
+    Dim note As MessageModel
 
     ' Moves off the airnotes start element onto its first content node.
     reader.Read()
@@ -23,9 +23,9 @@ Public Class AirnotesModel
     ' as names from one shared XmlNameTable. hardCreateMessage must advance the reader, or this
     ' loop never ends.
     While reader.LocalName Is sep.element_message
-      mzg = MessageModel.hardCreateMessage(reader, sep)
-      mzg.LocatableType = ILocatable.LocatableType.Airnote
-      uam.ans.Add(mzg)
+      note = MessageModel.hardCreateMessage(reader, sep)
+      note.LocatableType = ILocatable.LocatableType.Airnote
+      result.ans.Add(note)
     End While
     ' Consumes the closing airnotes element, but only when the reader is on it.
     If reader.LocalName Is sep.element_airnotes Then
@@ -33,7 +33,7 @@ Public Class AirnotesModel
       reader.MoveToContent()
     End If
 
-    Return uam
+    Return result
 
   End Function
 

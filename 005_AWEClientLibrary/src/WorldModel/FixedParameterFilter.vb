@@ -3,28 +3,28 @@ Public Class FixedParameterFilter
     Implements PlayerActionFilter
 
     Private Class LightParameter
-        Public PT As String
-        Public PV As String
+        Public ParamType As String
+        Public ParamValue As String
     End Class
 
     Private DemandedParameters As New Collection
 
     Public Sub DemandThisParameterValue(ByVal ParameterValue As String)
-        Dim pPV As New LightParameter
+        Dim demanded As New LightParameter
 
-        pPV.PV = ParameterValue
-        DemandedParameters.Add(pPV)
+        demanded.ParamValue = ParameterValue
+        DemandedParameters.Add(demanded)
     End Sub
 
     ''' <summary>
     ''' All demanded values must be present. With none demanded, every action matches.
     ''' </summary>
     Public Function Match(ByVal action As WorldModel.PlayerAction) As Boolean Implements WorldModel.PlayerActionFilter.Match
-        Dim pPV As LightParameter
+        Dim demanded As LightParameter
         Dim res As Boolean = True
 
-        For Each pPV In DemandedParameters
-            res = res And action.HasParameterWithValue(pPV.PV)
+        For Each demanded In DemandedParameters
+            res = res And action.HasParameterWithValue(demanded.ParamValue)
         Next
         Return res
     End Function

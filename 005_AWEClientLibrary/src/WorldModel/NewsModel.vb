@@ -43,11 +43,11 @@ Namespace WorldModel
             If other.news.Count <> news.Count Then Return True
 
             res = True
-            Dim st As IEnumerator(Of MessageModel) = news.GetEnumerator
-            Dim so As IEnumerator(Of MessageModel) = other.news.GetEnumerator
-            While st.MoveNext()
-                so.MoveNext()
-                res = res And st.Current.MessageText = so.Current.MessageText
+            Dim ownNews As IEnumerator(Of MessageModel) = news.GetEnumerator
+            Dim otherNews As IEnumerator(Of MessageModel) = other.news.GetEnumerator
+            While ownNews.MoveNext()
+                otherNews.MoveNext()
+                res = res And ownNews.Current.MessageText = otherNews.Current.MessageText
             End While
 
             Return Not res
@@ -60,7 +60,7 @@ Namespace WorldModel
         ''' <remarks>Works on assumption that outer xml of "news" was read before entering this method.</remarks>
         Public Shared Function hardCreateNews(ByVal reader As Xml.XmlReader, ByVal sep As Protocol.ServerEventParserSettings) As NewsModel
             Dim res As New NewsModel
-            Dim szMessage As MessageModel
+            Dim message As MessageModel
 
             ' Steps into the news children. Each hardCreateMessage call consumes one message
             ' element, so the loop ends when the reader reaches anything else.
@@ -68,10 +68,10 @@ Namespace WorldModel
             reader.MoveToContent()
             Do While reader.LocalName Is sep.element_message
                 'Create message instance.
-                szMessage = MessageModel.hardCreateMessage(reader, sep)
+                message = MessageModel.hardCreateMessage(reader, sep)
                 ' Marks the message as news so GetTypeInfo reports News instead of Message.
-                szMessage.LocatableType = ILocatable.LocatableType.News
-                res.news.AddLast(szMessage)
+                message.LocatableType = ILocatable.LocatableType.News
+                res.news.AddLast(message)
             Loop
             ' Consumes the closing news tag when the reader stands on it.
             If reader.LocalName Is sep.element_news Then

@@ -33,22 +33,22 @@ Namespace WorldModel
             lastParam = Nothing
             param = Nothing
 
-            Dim nonCall As Integer = 0
-            Dim [call] As Integer = 0
+            Dim setCount As Integer = 0
+            Dim unsetCount As Integer = 0
             For Each param In action.Parameters
                 ' An empty value marks a parameter that is still to be supplied.
                 If param.ParamValue = "" Then
-                    [call] += 1
+                    unsetCount += 1
                     lastParam = param
                 Else
-                    nonCall += 1
+                    setCount += 1
                 End If
             Next
 
             ' With no unset parameter, only filled values remain, so the action matches.
-            If [call] = 0 Then
+            If unsetCount = 0 Then
                 res = True
-            ElseIf [call] > 1 Then
+            ElseIf unsetCount > 1 Then
                 res = False
             Else
                 If filterType.HasType(lastParam.ParamType) Then

@@ -8,10 +8,10 @@ Namespace WorldModel
     Public Class WODistanceComparer
         Implements IComparer
 
-        Private bo As ZalleRex.TemporaryPosition
+        Private basePosition As ZalleRex.TemporaryPosition
 
         Public Sub New(ByVal base As ZalleRex.TemporaryPosition)
-            Me.bo = base
+            Me.basePosition = base
         End Sub
 
         Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
@@ -26,8 +26,8 @@ Namespace WorldModel
 
             ' Both distances are recomputed on every comparison. Equal distances return 0, and a
             ' larger first distance returns 1.
-            Dim dist1 As Double = obj1.GetPosition().DistanceTo(bo).ToMeters().Value
-            Dim dist2 As Double = obj2.GetPosition().DistanceTo(bo).ToMeters().Value
+            Dim dist1 As Double = obj1.GetPosition().DistanceTo(basePosition).ToMeters().Value
+            Dim dist2 As Double = obj2.GetPosition().DistanceTo(basePosition).ToMeters().Value
             Dim result As Integer = 1
 
             If dist1 < dist2 Then
