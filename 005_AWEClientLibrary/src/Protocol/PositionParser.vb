@@ -15,10 +15,7 @@ Public Class PositionParser
         If Not tempX Is Nothing Then
             If tempX <> "" Then
                 Dim fraction() As String
-                Dim c() As Char
-                ReDim c(0)
-                c(0) = ";"c
-                fraction = tempX.Split(c)
+                fraction = tempX.Split(";"c)
                 If fraction.GetLength(0) = 2 Then
                     Try
                         pos = New ZalleRex.TemporaryPosition(fraction(1), fraction(0))
