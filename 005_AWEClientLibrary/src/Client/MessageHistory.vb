@@ -40,13 +40,13 @@ Namespace Client
         ''' without interfering with remembered objects. The newest message
         ''' comes first in the list.</returns>
         Public Function GetHistory() As System.Collections.ArrayList
-            Dim tres As System.Collections.ArrayList
+            Dim copy As System.Collections.ArrayList
             ' The copy is shallow. The list can be changed freely, but the MessageModel objects
             ' are shared with the history.
-            tres = CType(history.Clone(), System.Collections.ArrayList)
+            copy = CType(history.Clone(), System.Collections.ArrayList)
             ' Storage is oldest first. Reversing the copy gives newest first.
-            tres.Reverse()
-            Return tres
+            copy.Reverse()
+            Return copy
         End Function
 
         ''' <summary>Describes how many elements are in the history.</summary>

@@ -13,7 +13,7 @@ Namespace Protocol
     Public Class MediaParser
 
         Public Shared Function condCreateSoundFromXML(ByRef pPreparedTextReader As Xml.XmlReader, ByVal sep As ServerEventParserSettings) As TypedMediaId
-            Dim tres As New TypedMediaId
+            Dim result As New TypedMediaId
 
             ' Is compares string references, not contents. sep.element_sound must therefore be the
             ' same string instance the reader reports, for example from its name table; an equal
@@ -22,16 +22,16 @@ Namespace Protocol
                 ' Only ogg, wav and mp3 are accepted. Any other type leaves the result fields at
                 ' their defaults, but the element is still consumed below.
                 If pPreparedTextReader.GetAttribute(sep.attr_type) = "audio/ogg" Or pPreparedTextReader.GetAttribute(sep.attr_type) = "audio/wav" Or pPreparedTextReader.GetAttribute(sep.attr_type) = "audio/mp3" Then
-                    tres.MediaType = pPreparedTextReader.GetAttribute(sep.attr_type)
-                    tres.MediaId = pPreparedTextReader.GetAttribute(sep.attr_id)
+                    result.MediaType = pPreparedTextReader.GetAttribute(sep.attr_type)
+                    result.MediaId = pPreparedTextReader.GetAttribute(sep.attr_id)
 
                     If Config.GetInstance.GetConfig(Config.KEY_LOAD_REMOTE_MEDIA) = Boolean.TrueString Then
-                        If tres.MediaId <> "" Then
+                        If result.MediaId <> "" Then
                             Dim tfilesize As String
                             tfilesize = pPreparedTextReader.GetAttribute(sep.attr_filesize)
                         End If
                     Else
-                        If tres.MediaId <> "" Then
+                        If result.MediaId <> "" Then
                             Dim tfilesize As String
                             tfilesize = pPreparedTextReader.GetAttribute(sep.attr_filesize)
                         End If
@@ -48,7 +48,7 @@ Namespace Protocol
                     pPreparedTextReader.MoveToContent()
                 End If
             End If
-            Return tres
+            Return result
         End Function
 
         ''' <summary>
@@ -56,29 +56,29 @@ Namespace Protocol
         ''' </summary><param name="pPreparedTextReader">A given xml stuff about images that might get registered.</param>
         ''' <returns>Returns id and type of an application wide image reference.</returns>
         Public Shared Function condCreateImageFromXML(ByVal pPreparedTextReader As Xml.XmlReader, ByVal sep As ServerEventParserSettings) As TypedMediaId
-            Dim tres As New TypedMediaId
+            Dim result As New TypedMediaId
 
             If pPreparedTextReader.LocalName Is sep.element_image Then
                 ' Only bmp, png and jpeg are accepted. Other types still have their element
                 ' consumed.
                 If pPreparedTextReader.GetAttribute(sep.attr_type) = "image/bmp" Or pPreparedTextReader.GetAttribute(sep.attr_type) = "image/png" Or pPreparedTextReader.GetAttribute(sep.attr_type) = "image/jpeg" Then
-                    tres.MediaType = pPreparedTextReader.GetAttribute(sep.attr_type)
-                    tres.MediaId = "nopicture.png"
-                    tres.MediaId = pPreparedTextReader.GetAttribute(sep.attr_id)
+                    result.MediaType = pPreparedTextReader.GetAttribute(sep.attr_type)
+                    result.MediaId = "nopicture.png"
+                    result.MediaId = pPreparedTextReader.GetAttribute(sep.attr_id)
 
                     ' With remote loading on, the id is declared as a remote bitmap, otherwise as
                     ' a local one. An empty id declares nothing.
                     If Config.GetInstance.GetConfig(Config.KEY_LOAD_REMOTE_MEDIA) = Boolean.TrueString Then
                         'If an media id is specified:
-                        If tres.MediaId <> "" Then
+                        If result.MediaId <> "" Then
                             'Register the miror image ...
-                            ImageManager.GetInstance().DeclareRemoteBitmap(tres.MediaId)
+                            ImageManager.GetInstance().DeclareRemoteBitmap(result.MediaId)
                         End If
                     Else
                         'If an media id is specified:
-                        If tres.MediaId <> "" Then
+                        If result.MediaId <> "" Then
                             'Register the miror image ...
-                            ImageManager.GetInstance().DeclareLocalBitmap(tres.MediaId)
+                            ImageManager.GetInstance().DeclareLocalBitmap(result.MediaId)
                         End If
                     End If
                 End If
@@ -90,7 +90,7 @@ Namespace Protocol
                     pPreparedTextReader.MoveToContent()
                 End If
             End If
-            Return tres
+            Return result
         End Function
 
         ''' <summary>

@@ -9,16 +9,16 @@ Public Class PositionParser
     ''' </summary>
     Public Shared Function parsePosition(ByVal pPreparedReader As XmlReader, ByVal sep As ServerEventParserSettings) As ZalleRex.TemporaryPosition
         Dim pos As ZalleRex.TemporaryPosition = Nothing
-        Dim tempX As String
+        Dim positionText As String
 
-        tempX = pPreparedReader.GetAttribute(sep.attr_position)
-        If Not tempX Is Nothing Then
-            If tempX <> "" Then
-                Dim fraction() As String
-                fraction = tempX.Split(";"c)
-                If fraction.GetLength(0) = 2 Then
+        positionText = pPreparedReader.GetAttribute(sep.attr_position)
+        If Not positionText Is Nothing Then
+            If positionText <> "" Then
+                Dim parts() As String
+                parts = positionText.Split(";"c)
+                If parts.GetLength(0) = 2 Then
                     Try
-                        pos = New ZalleRex.TemporaryPosition(fraction(1), fraction(0))
+                        pos = New ZalleRex.TemporaryPosition(parts(1), parts(0))
                     Catch ex As Exception
                     End Try
                 End If

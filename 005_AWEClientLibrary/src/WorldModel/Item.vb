@@ -53,12 +53,12 @@ Namespace WorldModel
         ''' "Apple (3)".
         ''' </summary>
         Overrides Function GetNiceName() As String
-            Dim tres As String
-            tres = MyBase.GetNiceName()
+            Dim name As String
+            name = MyBase.GetNiceName()
             If Me.IsCounted Then
-                tres += " (" + Me.Count.ToString() + ")"
+                name += " (" + Me.Count.ToString() + ")"
             End If
-            Return tres
+            Return name
         End Function
 
         Public Sub AllowForSlot(ByVal slot As InventoryModel.WearableSlots)
@@ -82,11 +82,11 @@ Namespace WorldModel
         ''' True as soon as any slot has been allowed through AllowForSlot.
         ''' </summary>
         Function CanBeEquipped() As Boolean
-            Dim tres As Boolean = False
+            Dim anySlot As Boolean = False
             For i = 0 To InventoryModel.MAX_VALID_SLOT_INDEX
-                tres = tres Or FitsSlot(i)
+                anySlot = anySlot Or FitsSlot(i)
             Next
-            Return tres
+            Return anySlot
         End Function
 
         ReadOnly Property IsCounted() As Boolean
@@ -114,10 +114,10 @@ Namespace WorldModel
         End Function
 
         Overrides Function ShallowClone() As WorldObject
-            Dim tres As Item
-            tres = New Item(GetPosition, Me.GetMessage, Me.GetId, MyBase.GetNiceName, Me.GetItemType, Me.GetDescription, Me.GetImageId(), Me.GetActions, Me.HowMany, Me.Slot, Me.GetRenderModifiers())
-            tres.FitsSlot = CType(Me.FitsSlot.Clone(), Boolean())
-            Return tres
+            Dim copy As Item
+            copy = New Item(GetPosition, Me.GetMessage, Me.GetId, MyBase.GetNiceName, Me.GetItemType, Me.GetDescription, Me.GetImageId(), Me.GetActions, Me.HowMany, Me.Slot, Me.GetRenderModifiers())
+            copy.FitsSlot = CType(Me.FitsSlot.Clone(), Boolean())
+            Return copy
         End Function
 
         Public Overrides Function ToString() As String
