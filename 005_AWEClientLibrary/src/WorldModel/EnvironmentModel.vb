@@ -22,12 +22,12 @@ Public Class EnvironmentModel
     ''' </summary>
     Public Function GetClosestOfType(ByVal type As WorldObjectType, ByVal base As TemporaryPosition, ByVal includeMe As Boolean) As WorldObject
         Dim res As WorldObject = Nothing
-        Dim wdc As New WODistanceComparer(base)
+        Dim distanceComparer As New WODistanceComparer(base)
         Dim it As IEnumerator
 
 		' Sorting by distance first makes the first object that passes the filter the closest
 		' match.
-		wos.Sort(wdc)
+		wos.Sort(distanceComparer)
 
         wos.PushLoopContext()
 		wos.SetFilter(New WOTypeFilter(type))
@@ -53,13 +53,13 @@ Public Class EnvironmentModel
     End Function
 
     Public Shared Function condReadEnvironment(ByVal pPreparedReader As System.Xml.XmlReader, ByVal sep As Protocol.ServerEventParserSettings) As EnvironmentModel
-        Dim e As EnvironmentModel = Nothing
+        Dim result As EnvironmentModel = Nothing
         Dim environment As WorldObjectSet = WorldObjectSetFactory.condCreateWOSet(pPreparedReader, sep.element_environment, sep)
 
         If Not environment Is Nothing Then
-            e = New EnvironmentModel(environment)
+            result = New EnvironmentModel(environment)
         End If
-        Return e
+        Return result
     End Function
 
 End Class

@@ -32,7 +32,7 @@ Public Class InventoryModel
     Public Const MAX_VALID_SLOT_INDEX As Integer = 14
 
     Private wos As WorldObjectSet
-    Private gp As Integer
+    Private goldPieces As Integer
     Private goldStash As Item
     ''' <summary>
     ''' The array has 16 elements (0 to 15), one for every WearableSlots value, so indexing by any
@@ -106,7 +106,7 @@ Public Class InventoryModel
 
     Public Sub New(ByVal WorldObjects As WorldObjectSet)
         wos = WorldObjects
-        gp = 0
+        goldPieces = 0
         goldStash = Nothing
 
         Dim it As Item
@@ -118,7 +118,7 @@ Public Class InventoryModel
                 ' the last one wins.
                 If it.GetItemType().GetId() = TypeSystem.GOLD_ID Then
                     goldStash = it
-                    gp = it.Count
+                    goldPieces = it.Count
                     Continue For
                 End If
                 If it.GetSlot() <> WearableSlots.UNEQUIPPED Then
@@ -131,7 +131,7 @@ Public Class InventoryModel
 
     Public ReadOnly Property GoldCount() As Integer
         Get
-            Return gp
+            Return goldPieces
         End Get
     End Property
 

@@ -38,15 +38,15 @@ Namespace WorldModel
         ''' setting a value on it leaves the source action unchanged.
         ''' </summary>
         Public Sub New(ByVal CloneThisAction As PlayerAction)
-            Dim c As PlayerAction = CloneThisAction.Clone
-            ActId = c.ActId
-            ActCategory = c.Category
-            ActDescription = c.Description
-            ActMana = c.ManaCondition
-            ' c is a temporary clone, so taking its collection directly shares no parameter object
+            Dim copy As PlayerAction = CloneThisAction.Clone
+            ActId = copy.ActId
+            ActCategory = copy.Category
+            ActDescription = copy.Description
+            ActMana = copy.ManaCondition
+            ' copy is a temporary clone, so taking its collection directly shares no parameter object
             ' with CloneThisAction.
-            ActParameters = c.ActParameters
-            Me.AudioId = c.AudioId
+            ActParameters = copy.ActParameters
+            Me.AudioId = copy.AudioId
         End Sub
 
         Public Function Clone() As PlayerAction
@@ -104,14 +104,14 @@ Namespace WorldModel
         ''' value, and one empty value makes the whole result False.
         ''' </summary>
         Public Function IsComplete() As Boolean
-            Dim b As Boolean = True
+            Dim complete As Boolean = True
             Dim actionparameter As PlayerActionParameter
             If Parameters IsNot Nothing Then
                 For Each actionparameter In Parameters
-                    b = b And (actionparameter.ParamValue <> "")
+                    complete = complete And (actionparameter.ParamValue <> "")
                 Next
             End If
-            Return b
+            Return complete
         End Function
 
         ''' <summary>
@@ -143,15 +143,15 @@ Namespace WorldModel
         End Function
 
         Public Overrides Function ToString() As String
-            Dim c As String = "Action :" + ActId + " Descr: " + ActDescription + vbCrLf
+            Dim text As String = "Action :" + ActId + " Descr: " + ActDescription + vbCrLf
             If ActParameters IsNot Nothing Then
                 For Each Parameter As PlayerActionParameter In Me.ActParameters
-                    c += Parameter.ToString + vbCrLf
+                    text += Parameter.ToString + vbCrLf
                 Next
             Else
-                c += "Your puny action does not have parameters." + vbCrLf
+                text += "Your puny action does not have parameters." + vbCrLf
             End If
-            Return c
+            Return text
         End Function
 
        

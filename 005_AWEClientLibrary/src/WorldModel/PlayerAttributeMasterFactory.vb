@@ -40,9 +40,9 @@ Namespace WorldModel
             ' the attribute block element.
             For i = 0 To readAttributes.Length - 1
                 Try
-                    Dim s As String = readAttributes(i)
-                    If Not s = "" Then
-                        value = Integer.Parse(pPreparedReader.GetAttribute(s))
+                    Dim attributeName As String = readAttributes(i)
+                    If Not attributeName = "" Then
+                        value = Integer.Parse(pPreparedReader.GetAttribute(attributeName))
                     Else
                         value = 0
                     End If

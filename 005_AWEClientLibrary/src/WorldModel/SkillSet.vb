@@ -45,24 +45,24 @@ Public Class SkillSet
     End Sub
 
     Public Function MoveNext() As Boolean Implements System.Collections.IEnumerator.MoveNext
-        Dim r As Boolean = True
+        Dim hasNext As Boolean = True
 
         ' With a filter set, non-matching skills are passed over. Count and GetSkill ignore the
         ' filter.
         If Me.Skills.Count > 0 And Not Me.Filter Is Nothing Then
             Dim matched As Boolean = False
             Do
-                r = EEnum.MoveNext()
+                hasNext = EEnum.MoveNext()
 
-                If r Then
+                If hasNext Then
                     matched = Me.Filter.Match(CType(EEnum.Current, Skill))
                 End If
-            Loop Until matched = True Or r = False
+            Loop Until matched = True Or hasNext = False
         Else
-            r = EEnum.MoveNext()
+            hasNext = EEnum.MoveNext()
         End If
 
-        Return r
+        Return hasNext
     End Function
 
     Public ReadOnly Property Current() As Object Implements System.Collections.IEnumerator.Current
@@ -92,16 +92,16 @@ Public Class SkillSet
 #End Region
 
     Public Overrides Function ToString() As String
-        Dim r As String
-        r = "=== Skill Set ===" & Chr(&HD) & Chr(&HA)
-        Dim e As Skill
+        Dim text As String
+        text = "=== Skill Set ===" & Chr(&HD) & Chr(&HA)
+        Dim skill As Skill
         ' Uses For Each, so the active filter applies here too.
-        For Each e In Me
-            r = r & e.ToString() & Chr(&HD) & Chr(&HA)
-        Next e
+        For Each skill In Me
+            text = text & skill.ToString() & Chr(&HD) & Chr(&HA)
+        Next skill
 
-        r = r & "=== End Skill Set ==="
-        Return r
+        text = text & "=== End Skill Set ==="
+        Return text
     End Function
 End Class
 End Namespace
