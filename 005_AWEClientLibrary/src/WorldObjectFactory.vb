@@ -117,7 +117,6 @@ Public Class WorldObjectFactory
         Dim wearSlot As InventoryModel.WearableSlots
         ' Splits on commas without trimming, so "A, B" hands " B" to ParseWearableSlot.
         Dim slotarray() As String = slotList.Split(","c)
-        Dim sList As New Collection
         Dim i As Integer
         For i = 0 To slotarray.Length - 1
             wearSlot = InventoryModel.ParseWearableSlot(slotarray(i))

@@ -32,7 +32,6 @@ Public Class CommandQueueInterpreter
     Private UpdateLockObject As Object = New Object()
     Private VersionInfo As String
 
-    Private ServerThread As Thread
     Private Running As Boolean
     Private ResendThreshold As Integer = 0
 
