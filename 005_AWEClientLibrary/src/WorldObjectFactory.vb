@@ -39,7 +39,7 @@ Public Class WorldObjectFactory
             Dim slots As String
             ' this is a world object, parse all relevant information
             id = pPreparedTextReader.GetAttribute(sep.attr_id)
-            type = Types.TypeSystem.GetWOType(pPreparedTextReader.GetAttribute((sep.attr_type)))
+            type = Types.TypeSystem.GetWOType(pPreparedTextReader.GetAttribute(sep.attr_type))
             position = PositionParser.parsePosition(pPreparedTextReader, sep)
             name = pPreparedTextReader.GetAttribute(sep.attr_name)
 
@@ -155,7 +155,7 @@ Public Class WorldObjectFactory
                 Try
                     ' Names are matched case-sensitively. An unknown name becomes TEST, so
                     ' each token still yields one entry.
-                    modifier = CInt([Enum].Parse(GetType(RenderModifier), modifierArray(j), False))
+                    modifier = CType([Enum].Parse(GetType(RenderModifier), modifierArray(j), False), RenderModifier)
                 Catch ex As Exception
                     modifier = RenderModifier.TEST
                 End Try

@@ -309,7 +309,6 @@ Public Class CommandQueueInterpreter
         Dim res As ServerEventList = Nothing
         Dim theServerCommand As String
         Dim isLoginCommand As Boolean
-		Dim pe As ParseResultException
 
         'check whether this command needs a server call or can be answered offline
         If pCurrentCommand.sendRequest Then
@@ -338,7 +337,7 @@ Public Class CommandQueueInterpreter
                 ' Every reply overwrites the stored session, and that session authenticates the
                 ' following commands.
                 D20Session = res.D20Session
-            Catch pe
+            Catch pe As ParseResultException
                 MsgBox(pe.Message)
             End Try
         Else
