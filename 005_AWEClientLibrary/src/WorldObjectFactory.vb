@@ -1,7 +1,6 @@
 Imports System.Xml
 Imports AWEClientLibrary.WorldModel
 Imports AWEClientLibrary.Protocol
-Imports GeoFramework.Geometry
 Imports ZalleRex
 
 Public Class WorldObjectFactory
@@ -40,7 +39,7 @@ Public Class WorldObjectFactory
             Dim slots As String
             ' this is a world object, parse all relevant information
             id = pPreparedTextReader.GetAttribute(sep.attr_id)
-            type = Types.TypeSystem.GetWOType(pPreparedTextReader.GetAttribute((sep.attr_type)))
+            type = Types.TypeSystem.GetWOType(pPreparedTextReader.GetAttribute(sep.attr_type))
             position = PositionParser.parsePosition(pPreparedTextReader, sep)
             name = pPreparedTextReader.GetAttribute(sep.attr_name)
 
@@ -57,7 +56,7 @@ Public Class WorldObjectFactory
                     Catch ex As Exception
                     End Try
                 Else
-                    itemcount = -1
+                    itemcount = Item.NOT_COUNTED
                 End If
 
                 renderModifiers = parseRenderModifiers(pPreparedTextReader.GetAttribute(sep.attr_render))
@@ -118,7 +117,6 @@ Public Class WorldObjectFactory
         Dim wearSlot As InventoryModel.WearableSlots
         ' Splits on commas without trimming, so "A, B" hands " B" to ParseWearableSlot.
         Dim slotarray() As String = slotList.Split(","c)
-        Dim sList As New Collection
         Dim i As Integer
         For i = 0 To slotarray.Length - 1
             wearSlot = InventoryModel.ParseWearableSlot(slotarray(i))
@@ -157,7 +155,7 @@ Public Class WorldObjectFactory
                 Try
                     ' Names are matched case-sensitively. An unknown name becomes TEST, so
                     ' each token still yields one entry.
-                    modifier = CInt([Enum].Parse(GetType(RenderModifier), modifierArray(j), False))
+                    modifier = CType([Enum].Parse(GetType(RenderModifier), modifierArray(j), False), RenderModifier)
                 Catch ex As Exception
                     modifier = RenderModifier.TEST
                 End Try

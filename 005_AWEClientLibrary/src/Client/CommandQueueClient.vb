@@ -1,4 +1,3 @@
-Imports System.Xml
 Imports AWEClientLibrary.Protocol
 Imports AWEClientLibrary.WorldModel
 Imports ZalleRex
@@ -456,9 +455,7 @@ Public Class CommandQueueClient
     End Function
 
     Public Function CreateActionInstance(ByVal pa As PlayerAction) As PlayerActionInstance Implements WorldServer.CreateActionInstance
-        Dim ai As PlayerActionInstance
-        ai = New PlayerActionInstance(pa)
-        Return ai
+        Return New PlayerActionInstance(pa)
     End Function
 
 
@@ -569,7 +566,7 @@ Public Class CommandQueueClient
 
                     ' Environment and Inventory are applied together,
                     ' the world update follows at the end (declared by "updateWorldAtEnd = true")
-                Case CommandQueueInterpreter.SE_ENIVRONMENT
+                Case CommandQueueInterpreter.SE_ENVIRONMENT
                     ' Setting only the flag here means an environment and an inventory in the same
                     ' batch produce a single NotifyNewWorld. It comes after the online status and
                     ' login notifications, once both parts of World are in place.
@@ -620,10 +617,9 @@ Public Class CommandQueueClient
         ' After applying the NetworkStatus, determine whether the server denied access
         '
         If Not lastError Is Nothing Then
-            Dim errorText As String = lastError.Message?.MessageText
             ' Only error code 2 counts as refused access. Any other code still leads to the
             ' not-logged-in notice with the flag False.
-            serverRefusedAccess = (lastError.Code = 2)
+            serverRefusedAccess = (lastError.Code = ErrorEvent.UNKNOWN_LOGIN_HANDLE)
         End If
 
         ' Request a new Login ONLY if there is no valid session anymore

@@ -14,7 +14,7 @@ Public Class CommandQueueInterpreter
     Public Shared ReadOnly SE_PLAYER_CHARACTER As Integer = 1
     Public Shared ReadOnly SE_CAPABILITIES As Integer = 2
     Public Shared ReadOnly SE_MESSAGE As Integer = 3
-    Public Shared ReadOnly SE_ENIVRONMENT As Integer = 4
+    Public Shared ReadOnly SE_ENVIRONMENT As Integer = 4
     Public Shared ReadOnly SE_INVENTORY As Integer = 5
     Public Shared ReadOnly SE_SKILLS As Integer = 6
     Public Shared ReadOnly SE_QUESTS As Integer = 7
@@ -32,7 +32,6 @@ Public Class CommandQueueInterpreter
     Private UpdateLockObject As Object = New Object()
     Private VersionInfo As String
 
-    Private ServerThread As Thread
     Private Running As Boolean
     Private ResendThreshold As Integer = 0
 
@@ -310,7 +309,6 @@ Public Class CommandQueueInterpreter
         Dim res As ServerEventList = Nothing
         Dim theServerCommand As String
         Dim isLoginCommand As Boolean
-		Dim pe As ParseResultException
 
         'check whether this command needs a server call or can be answered offline
         If pCurrentCommand.sendRequest Then
@@ -339,13 +337,13 @@ Public Class CommandQueueInterpreter
                 ' Every reply overwrites the stored session, and that session authenticates the
                 ' following commands.
                 D20Session = res.D20Session
-            Catch pe
+            Catch pe As ParseResultException
                 MsgBox(pe.Message)
             End Try
         Else
             'no sever call needed, create empty reply
             res = New ServerEventList
-            If pCurrentCommand.GetCommandId() = "upload" Then
+            If pCurrentCommand.GetCommandId() = UploadCommand.COM_ID Then
                 Dim ul_cmd As UploadCommand = CType(pCurrentCommand, UploadCommand)
                 ' The upload runs inside this tick, so later commands wait until it finishes.
                 Dim upload_event As UploadFinishedEvent = ul_cmd.Upload()

@@ -1,6 +1,3 @@
-Imports System.Xml
-Imports AWEClientLibrary.Types
-Imports ZalleRex
 Imports AWEClientLibrary.WorldModel
 
 
@@ -25,7 +22,7 @@ Public Class EnvironmentEvent
     End Property
 
 	Public Overrides Function GetEventCode() As Integer
-		Return CommandQueueInterpreter.SE_ENIVRONMENT
+		Return CommandQueueInterpreter.SE_ENVIRONMENT
 	End Function
 
     Public Overrides Sub ParseInnerXML(ByRef pPreparedReader As System.Xml.XmlReader)

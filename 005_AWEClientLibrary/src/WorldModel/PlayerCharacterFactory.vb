@@ -13,25 +13,24 @@ Public Class PlayerCharacterFactory
         Dim ID As String = pPreparedReader.GetAttribute(sep.attr_id)
         Dim name, img As String
         Dim life, mana As Integer
-        Dim tenerx As String
+        Dim typeId As String
         Dim attributes As PlayerAttributeMaster
         Dim pos As ZalleRex.TemporaryPosition
         Dim race As String
         Dim imgId As ZalleRex.TypedMediaId
-        Dim r As PlayerCharacterModel
         Dim chara As Character
         Dim [type] As Types.WorldObjectType
 
         ' Parse character element =>
-        tenerx = pPreparedReader.GetAttribute(sep.attr_type)
+        typeId = pPreparedReader.GetAttribute(sep.attr_type)
         race = pPreparedReader.GetAttribute(sep.attr_race)
 
         pos = Protocol.PositionParser.parsePosition(pPreparedReader, sep)
 
         name = pPreparedReader.GetAttribute(sep.attr_name)
 
-        Dim mmm As New PlayerAttributeMasterFactory()
-        attributes = mmm.readAttributeBlock(pPreparedReader)
+        Dim attributeFactory As New PlayerAttributeMasterFactory()
+        attributes = attributeFactory.readAttributeBlock(pPreparedReader)
 
         life = 0
         mana = 0
@@ -43,7 +42,7 @@ Public Class PlayerCharacterFactory
         Catch ex As Exception
 
         End Try
-        [type] = Types.TypeSystem.GetWOType(tenerx)
+        [type] = Types.TypeSystem.GetWOType(typeId)
 
 
         pPreparedReader.Read()
@@ -60,9 +59,7 @@ Public Class PlayerCharacterFactory
         End If
 
         chara = New Character(ID, name, 0.0, [type], race, pos, "This is you. You will have to live with it.", img, Nothing)
-        r = New PlayerCharacterModel(chara, attributes, life, mana)
-
-        Return r
+        Return New PlayerCharacterModel(chara, attributes, life, mana)
     End Function
 
 
