@@ -1,4 +1,3 @@
-using System.Runtime.CompilerServices;
 using AWEClientLibrary.Client;
 using AWEClientLibrary.WorldModel;
 using GeoFramework;
