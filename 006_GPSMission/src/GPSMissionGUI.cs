@@ -16,9 +16,6 @@ namespace GPSMission
         Searching,
         OK,
         Error,
-        Ok = OK,
-        Okay = OK,
-        ServerAvailable = OK,
         Connecting = Searching,
         NotConnected = Uninitialized,
     }

@@ -142,7 +142,7 @@ namespace GPSMissionWM5PPC
 			this.ResumeLayout();
 
 			gpsMissionObj.ServerStatusUpdate += new StatusUpdateEventHandler(gpsMissionObj_ServerStatusUpdate);
-			if (gpsMissionObj.ServerStatus.Type == StatusType.ServerAvailable)
+			if (gpsMissionObj.ServerStatus.Type == StatusType.OK)
 			{
 				gpsMissionObj.ServerStatusUpdate -= new StatusUpdateEventHandler(gpsMissionObj_ServerStatusUpdate);
 
@@ -239,7 +239,7 @@ namespace GPSMissionWM5PPC
 
 		private void gpsMissionObj_ServerStatusUpdate(StatusUpdateEventArgs status)
 		{
-			if (status.Status.Type == StatusType.ServerAvailable)
+			if (status.Status.Type == StatusType.OK)
 			{
 				gpsMissionObj.ServerStatusUpdate -= new StatusUpdateEventHandler(gpsMissionObj_ServerStatusUpdate);
 

@@ -161,7 +161,7 @@ namespace GPSMissionWM5PPC
                 this.BeginInvoke(new ShowStatusMessageDelegate(DropWayMarkDone), new Object[] { status });
                 return;
             }
-            if (status.Type == GPSMission.StatusType.Okay)
+            if (status.Type == GPSMission.StatusType.OK)
             {
                 
                 this.BeginInvoke(new SendDoneDelegate(SendDone));

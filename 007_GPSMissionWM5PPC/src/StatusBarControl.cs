@@ -163,7 +163,7 @@ public sealed class StatusBarControl : BaseScreen
 	private delegate void UpdateSLCDelegate(StopLightControl slc, StopLightControl.StopLightControlState state);
 	
 	/// <summary>
-	/// Maps server status to the network light: Connecting is yellow, Ok is green, and NotConnected
+	/// Maps server status to the network light: Connecting is yellow, OK is green, and NotConnected
 	/// or Error is red. Any other status type leaves the light unchanged. Each update is posted
 	/// with BeginInvoke, so the event can be raised from any thread.
 	/// </summary>
@@ -176,7 +176,7 @@ public sealed class StatusBarControl : BaseScreen
 						this.BeginInvoke(usl, new Object[] { NetworkStatusCntrl,
 								 					 		 StopLightControl.StopLightControlState.Yellow});
 						break;
-			case GPSMission.StatusType.Ok:
+			case GPSMission.StatusType.OK:
 						UpdateSLCDelegate usl2 = new UpdateSLCDelegate(UpdateSLC);
 						this.BeginInvoke(usl2, new Object[] { NetworkStatusCntrl,
 								 					 		  StopLightControl.StopLightControlState.Green});
@@ -196,7 +196,7 @@ public sealed class StatusBarControl : BaseScreen
 	{		
 		switch (args.Status.Type)
 		{	
-			case GPSMission.StatusType.Ok:
+			case GPSMission.StatusType.OK:
 						UpdateSLCDelegate usl2 = new UpdateSLCDelegate(UpdateSLC);
 						this.BeginInvoke(usl2, new Object[] { GPSStatusCntrl,
 								 					 		  StopLightControl.StopLightControlState.Green});
