@@ -16,7 +16,6 @@ namespace GPSMission
         Searching,
         OK,
         Error,
-        Connecting = Searching,
         NotConnected = Uninitialized,
     }
     /// <summary>

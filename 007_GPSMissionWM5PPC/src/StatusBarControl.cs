@@ -163,7 +163,7 @@ public sealed class StatusBarControl : BaseScreen
 	private delegate void UpdateSLCDelegate(StopLightControl slc, StopLightControl.StopLightControlState state);
 	
 	/// <summary>
-	/// Maps server status to the network light: Connecting is yellow, OK is green, and NotConnected
+	/// Maps server status to the network light: Searching is yellow, OK is green, and NotConnected
 	/// or Error is red. Any other status type leaves the light unchanged. Each update is posted
 	/// with BeginInvoke, so the event can be raised from any thread.
 	/// </summary>
@@ -171,7 +171,7 @@ public sealed class StatusBarControl : BaseScreen
 	{		
 		switch (args.Status.Type)
 		{	
-			case GPSMission.StatusType.Connecting:
+			case GPSMission.StatusType.Searching:
 						UpdateSLCDelegate usl = new UpdateSLCDelegate(UpdateSLC);
 						this.BeginInvoke(usl, new Object[] { NetworkStatusCntrl,
 								 					 		 StopLightControl.StopLightControlState.Yellow});
@@ -201,7 +201,7 @@ public sealed class StatusBarControl : BaseScreen
 						this.BeginInvoke(usl2, new Object[] { GPSStatusCntrl,
 								 					 		  StopLightControl.StopLightControlState.Green});
 						break;
-			case GPSMission.StatusType.Connecting:
+			case GPSMission.StatusType.Searching:
 						UpdateSLCDelegate usl = new UpdateSLCDelegate(UpdateSLC);
 						this.BeginInvoke(usl, new Object[] { GPSStatusCntrl,
 								 					 		 StopLightControl.StopLightControlState.Yellow});
