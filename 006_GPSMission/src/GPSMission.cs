@@ -81,8 +81,8 @@ namespace GPSMission
         private CommandQueueClient cqc;
         private GPSHelper gps;
         private AutomatedInteraction automated;
-        private Status serverStatus = new Status(StatusType.Uninitialized, "");
-        private Status gpsStatus = new Status(StatusType.Uninitialized, "");
+        private Status serverStatus = new Status(StatusType.NotConnected, "");
+        private Status gpsStatus = new Status(StatusType.NotConnected, "");
         private TemporaryPosition currentPosition;
         private bool cheating;
         private ArrayList questEntries = new ArrayList();
@@ -400,7 +400,7 @@ namespace GPSMission
                     SetGPSStatus(StatusType.Error);
                     break;
                 default:
-                    SetGPSStatus(StatusType.Uninitialized);
+                    SetGPSStatus(StatusType.NotConnected);
                     break;
             }
         }

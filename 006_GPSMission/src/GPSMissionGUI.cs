@@ -7,16 +7,15 @@ namespace GPSMission
     public delegate void ItemPickupHandler(ItemPickupEventArgs args);
     public delegate void NewNewsHandler(NewNewsEventArgs args);
     /// <summary>
-    /// Connection or position state shown to the user; starts Uninitialized, then Searching until
+    /// Connection or position state shown to the user; starts NotConnected, then Searching until
     /// OK or Error.
     /// </summary>
     public enum StatusType
     {
-        Uninitialized,
+        NotConnected,
         Searching,
         OK,
         Error,
-        NotConnected = Uninitialized,
     }
     /// <summary>
     /// Carries the new status to subscribers each time it changes.
