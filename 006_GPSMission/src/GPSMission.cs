@@ -20,7 +20,6 @@ namespace GPSMission
     {
         InQuestMode,
         OutQuestMode,
-        QuestMission = InQuestMode,
     }
 
     public delegate void GameModeChangedHandler(GameModeChangedEventArgs args);

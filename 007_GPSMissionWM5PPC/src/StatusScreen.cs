@@ -198,7 +198,7 @@ namespace GPSMissionWM5PPC
 		{
 			String closeMessage = "";
 			// tell user that he'll still be in the mission when restarting
-			if( GPSMissionObj.GameMode == GPSMission.GameMode.QuestMission )
+			if( GPSMissionObj.GameMode == GPSMission.GameMode.InQuestMode )
 			{
 				closeMessage = "You will still be in the same mission when restarting the next time! ";
 			}
