@@ -1,7 +1,6 @@
 using AWEClientLibrary.WorldModel;
 using System.Collections;
 
-using GeoFramework;
 using ZalleRex;
 
 namespace GPSMission
@@ -23,10 +22,7 @@ namespace GPSMission
 				return (double)cache[obj.GetId()];
 			}
 			
-			double dist;
-			
-			Distance d = pos.DistanceTo(obj.GetPosition());
-			dist = d.ToMeters().Value;
+			double dist = pos.DistanceTo(obj.GetPosition()).ToMeters().Value;
 			
 			cache.Add(obj.GetId(), dist);
 			
