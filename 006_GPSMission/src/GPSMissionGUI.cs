@@ -20,5 +20,5 @@ namespace GPSMission
     /// <summary>
     /// Carries the new status to subscribers each time it changes.
     /// </summary>
-    public delegate void StatusUpdateEventHandler(StatusUpdateEventArgs status);
+    public delegate void StatusUpdateEventHandler(StatusUpdateEventArgs args);
 }
