@@ -22,7 +22,7 @@ namespace GPSMission
 
         public int AutoReceive(InventoryModel currentInvModel, GPSMission caller)
         {
-            int ret = 0;
+            int received = 0;
             // Snapshots are compared by reference, so passing the same instance again counts
             // nothing.
             if (currentInvModel != null && currentInvModel != lastInvModel)
@@ -50,7 +50,7 @@ namespace GPSMission
                                 expectedGold = 0;
                             }
 
-                            ret = diff;
+                            received = diff;
                         }
                     }
                 }
@@ -59,7 +59,7 @@ namespace GPSMission
             // Updated on every call, including null, so a null snapshot resets the baseline.
             lastInvModel = currentInvModel;
 
-            return ret;
+            return received;
         }
 
 
