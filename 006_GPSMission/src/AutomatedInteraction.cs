@@ -1,4 +1,3 @@
-using System.Runtime.CompilerServices;
 using AWEClientLibrary.Client;
 using AWEClientLibrary.WorldModel;
 using GeoFramework;
@@ -23,7 +22,7 @@ namespace GPSMission
 
         public int AutoReceive(InventoryModel currentInvModel, GPSMission caller)
         {
-            int ret = 0;
+            int received = 0;
             // Snapshots are compared by reference, so passing the same instance again counts
             // nothing.
             if (currentInvModel != null && currentInvModel != lastInvModel)
@@ -51,7 +50,7 @@ namespace GPSMission
                                 expectedGold = 0;
                             }
 
-                            ret = diff;
+                            received = diff;
                         }
                     }
                 }
@@ -60,7 +59,7 @@ namespace GPSMission
             // Updated on every call, including null, so a null snapshot resets the baseline.
             lastInvModel = currentInvModel;
 
-            return ret;
+            return received;
         }
 
 
