@@ -201,12 +201,12 @@ namespace GPSMissionWM5PPC
 		{
 			SizeF scale = AutoScaleDimensions;
 
-			if(resolution == Resolution.Resolution480)
+			if(resolution == Resolution.WIDTH_480_HEIGHT_640)
 			{
 				Paint_480x640(e);
 				
 			}
-			else if (resolution == Resolution.Resolution240)
+			else if (resolution == Resolution.WIDTH_240_HEIGHT_320)
 			{
 				Paint_240x320(e);
 			}

@@ -672,8 +672,8 @@ namespace GPSMissionWM5PPC
 		
     protected void DrawTextBoxDown(Resolution res)
     {
-      if (res == Resolution.Resolution_240x320) DrawTextBoxDown_240x320();
-      if (res == Resolution.Resolution_480x640) DrawTextBoxDown_480x640();
+      if (res == Resolution.WIDTH_240_HEIGHT_320) DrawTextBoxDown_240x320();
+      if (res == Resolution.WIDTH_480_HEIGHT_640) DrawTextBoxDown_480x640();
     }
     
     protected void DrawTextBoxDown_240x320()
@@ -719,11 +719,11 @@ namespace GPSMissionWM5PPC
 				LoginName.Focus();
 			}
 
-			if (resolution == Resolution.Resolution_480x640)
+			if (resolution == Resolution.WIDTH_480_HEIGHT_640)
 			{
 	      Paint_480x640(e);
 			}
-			if (resolution == Resolution.Resolution_240x320)
+			if (resolution == Resolution.WIDTH_240_HEIGHT_320)
 			{
 	
 				Paint_240x320(e);

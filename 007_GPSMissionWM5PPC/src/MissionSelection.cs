@@ -430,9 +430,9 @@ namespace GPSMissionWM5PPC
 		{
 			SizeF sizeF = this.AutoScaleDimensions;
 
-			if (this.resolution == Resolution.High)
+			if (this.resolution == Resolution.WIDTH_480_HEIGHT_640)
 				Paint_480x640(e);
-			else if (this.resolution == Resolution.Low)
+			else if (this.resolution == Resolution.WIDTH_240_HEIGHT_320)
 				Paint_240x320(e);
 		}
 

@@ -324,11 +324,11 @@ namespace GPSMissionWM5PPC
                 soundPlayed = true;
             }
             SizeF autoScaleSize = this.AutoScaleDimensions; 
-            if (resolution == Resolution.standardLandscape)
+            if (resolution == Resolution.WIDTH_480_HEIGHT_640)
             {
                 Paint_480x640(e);
             }
-            else if (resolution == Resolution.QVGA)
+            else if (resolution == Resolution.WIDTH_240_HEIGHT_320)
             {
                 Paint_240x320(e);
             };

@@ -102,9 +102,9 @@ namespace GPSMissionWM5PPC
 		{
 			SizeF sizeF = this.AutoScaleDimensions;
 
-			if (resolution == Resolution.High)
+			if (resolution == Resolution.WIDTH_480_HEIGHT_640)
 				Paint_480x640(e);
-			else if (resolution == Resolution.Low)
+			else if (resolution == Resolution.WIDTH_240_HEIGHT_320)
 				Paint_240x320(e);
 			else
 				return;

@@ -464,11 +464,11 @@ namespace GPSMissionWM5PPC
         {
             System.Drawing.SizeF size = this.AutoScaleDimensions;
             // For any other resolution nothing is drawn, and the sound is not played either.
-            if (this.resolution == SeldeTor.Resolution.res480x640)
+            if (this.resolution == SeldeTor.Resolution.WIDTH_480_HEIGHT_640)
             {
                 Paint_480x640(e);
             }
-            else if (this.resolution == SeldeTor.Resolution.res240x320)
+            else if (this.resolution == SeldeTor.Resolution.WIDTH_240_HEIGHT_320)
             {
                 Paint_240x320(e);
             }

@@ -190,17 +190,17 @@ namespace GPSMissionWM5PPC
         }
 
         /// <summary>
-        /// Only standardLandscape and QVGA are painted; any other resolution returns early, so
+        /// Only the 480x640 and 240x320 layouts are painted; any other resolution returns early, so
         /// nothing is drawn and no sound plays.
         /// </summary>
         protected override void OnPaint(System.Windows.Forms.PaintEventArgs e)
         {
             SizeF autoScaleSize = this.AutoScaleDimensions; 
-            if (resolution == Resolution.standardLandscape)
+            if (resolution == Resolution.WIDTH_480_HEIGHT_640)
             {
                 Paint_480x640(e);
             }
-            else if (resolution == Resolution.QVGA)
+            else if (resolution == Resolution.WIDTH_240_HEIGHT_320)
             {
                 Paint_240x320(e);
             }

@@ -144,17 +144,17 @@ namespace GPSMissionWM5PPC
 
 		private void setMissionMode()
 		{
-			if( resolution == Resolution.Res_480x640 )
+			if( resolution == Resolution.WIDTH_480_HEIGHT_640 )
 				setMissionMode_480x640();
-			else if( resolution == Resolution.Res_240x320 )
+			else if( resolution == Resolution.WIDTH_240_HEIGHT_320 )
 				setMissionMode_240x320();
 		}
 
 		private void clearMissionMode()
 		{
-			if( resolution == Resolution.Res_480x640 )
+			if( resolution == Resolution.WIDTH_480_HEIGHT_640 )
 				clearMissionMode_480x640();
-			else if( resolution == Resolution.Res_240x320 )
+			else if( resolution == Resolution.WIDTH_240_HEIGHT_320 )
 				clearMissionMode_240x320();
 		}
 
@@ -420,9 +420,9 @@ namespace GPSMissionWM5PPC
 		/// </summary>
 		protected override void OnPaint( PaintEventArgs e )
 		{
-			if( resolution == Resolution.Res_480x640 )
+			if( resolution == Resolution.WIDTH_480_HEIGHT_640 )
 				Paint_480x640( e );
-			else if( resolution == Resolution.Res_240x320 )
+			else if( resolution == Resolution.WIDTH_240_HEIGHT_320 )
 				Paint_240x320( e );
 			else
 				return;

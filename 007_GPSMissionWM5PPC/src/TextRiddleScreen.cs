@@ -209,9 +209,9 @@ namespace GPSMissionWM5PPC
 
 		protected void DrawTextBoxDown (Resolution res)
 		{
-			if(res == Resolution.RESOLUTION_240_320)
+			if(res == Resolution.WIDTH_240_HEIGHT_320)
 				{DrawTextBoxDown_240x320();}
-			else if (res == Resolution.RESOLUTION_480_640)
+			else if (res == Resolution.WIDTH_480_HEIGHT_640)
 				{DrawTextBoxDown_480x640();}
 
 		}
@@ -290,11 +290,11 @@ namespace GPSMissionWM5PPC
 		{
 			SizeF baseAutoScaleSize = this.AutoScaleDimensions;
 
-			if(resolution == Resolution.RESOLUTION_480_640)
+			if(resolution == Resolution.WIDTH_480_HEIGHT_640)
 			{
 	            Paint_480x640(e);
 			}
-			else if(resolution == Resolution.RESOLUTION_240_320)
+			else if(resolution == Resolution.WIDTH_240_HEIGHT_320)
 			{
 				Paint_240x320(e);
 			}

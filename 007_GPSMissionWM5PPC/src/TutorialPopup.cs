@@ -55,11 +55,11 @@ namespace GPSMissionWM5PPC
         {
             SizeF AutoSize = this.AutoScaleDimensions;
 
-            if (resolution == Resolution.HIGH)
+            if (resolution == Resolution.WIDTH_480_HEIGHT_640)
             {
                 Paint_480x640(e);
             }
-            else if (resolution == Resolution.LOW)
+            else if (resolution == Resolution.WIDTH_240_HEIGHT_320)
             {
                 Paint_240x320(e);
             }

@@ -417,9 +417,9 @@ namespace GPSMissionWM5PPC
         protected override void OnPaint(System.Windows.Forms.PaintEventArgs e)
         {
             SizeF size = this.AutoScaleDimensions;
-            if (resolution == Resolution.R480_640)
+            if (resolution == Resolution.WIDTH_480_HEIGHT_640)
             { Paint_480x640(e); }
-            else if (resolution == Resolution.R240_320)
+            else if (resolution == Resolution.WIDTH_240_HEIGHT_320)
             { Paint_240x320(e); }
         }
         private void FocusTextBox()

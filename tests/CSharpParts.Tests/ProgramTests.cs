@@ -151,7 +151,7 @@ namespace CSharpParts.Tests
 
         private static NavigationBar Bar(params string[] tabs)
         {
-            NavigationBar bar = new NavigationBar(SeldeTor.Resolution.Low);
+            NavigationBar bar = new NavigationBar(SeldeTor.Resolution.WIDTH_240_HEIGHT_320);
             foreach (string tab in tabs)
             {
                 bar.AddItem(new NavigationBarItem(tab, null, null));
