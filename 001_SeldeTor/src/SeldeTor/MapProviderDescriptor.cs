@@ -1,5 +1,4 @@
 using GeoFramework;
-using SeldeTor.net.mappoint.staging;
 
 namespace SeldeTor {
     /// <summary>

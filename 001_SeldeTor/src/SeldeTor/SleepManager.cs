@@ -1,5 +1,3 @@
-using System;
-
 namespace SeldeTor {
     //Interface created for Sleep Delegate
     public interface SleepManager {

@@ -1,5 +1,3 @@
-using System.Xml.Serialization;
-
 namespace SeldeTor.net.mappoint.staging
 {
     /// <remarks/>
