@@ -145,8 +145,7 @@ namespace Radar
             }
             else
             {
-                Distance result = map.GetMapViewportXRange();
-                return result.ToMeters().Value;
+                return map.GetMapViewportXRange().ToMeters().Value;
             }
         }
         #endregion private double GetRangeMeters()
@@ -501,8 +500,7 @@ namespace Radar
 			Point point1 = new Point((int)tmpPoint1.x + centerX, (int)tmpPoint1.y + centerY);
 			Point point2 = new Point((int)tmpPoint2.x + centerX, (int)tmpPoint2.y + centerY);
 			Point point3 = new Point((int)tmpPoint3.x + centerX, (int)tmpPoint3.y + centerY);
-			Point[] result = new Point[] {point1, point2, point3};
-			return result;
+			return new Point[] {point1, point2, point3};
 		}
 
 		private Point[] GetRotatedPolygon(double scaleFactor, 
