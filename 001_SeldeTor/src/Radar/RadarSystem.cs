@@ -581,7 +581,7 @@ namespace Radar
 				if (pcModel != null)
 				{
 					// The player's own object is filtered out below by comparing ids.
-					pcID = ((WorldObject)pcModel.GetStandardCharacter()).GetId();
+					pcID = pcModel.GetStandardCharacter().GetId();
 				}
 				if (worldObjects != null)
 				{
