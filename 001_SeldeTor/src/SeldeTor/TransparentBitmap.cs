@@ -79,13 +79,13 @@ namespace SeldeTor
         /// </summary>
         private void PrepareImages(Bitmap fromBitmap, Color keyColor)
         {
-            Graphics screenGraphics = Graphics.FromImage(fromBitmap);
-            IntPtr screenDC = IntPtr.Zero;
+            Graphics sourceGraphics = Graphics.FromImage(fromBitmap);
+            IntPtr sourceDC = IntPtr.Zero;
             try
             {
                 // GetHdc fails if the same Graphics already has an HDC out, so the inner exception
                 // is wrapped with a hint about an unreleased HDC.
-                screenDC = screenGraphics.GetHdc();
+                sourceDC = sourceGraphics.GetHdc();
             }
             catch (Exception e)
             {
@@ -94,10 +94,10 @@ namespace SeldeTor
             width = fromBitmap.Width;
             height = fromBitmap.Height;
 
-            MaskDC = GDIPlus.CreateCompatibleDC(screenDC);
-            ImageDC = GDIPlus.CreateCompatibleDC(screenDC);
-            AlphaDC = GDIPlus.CreateCompatibleDC(screenDC);
-            AlphaBitmap = GDIPlus.CreateCompatibleBitmap(screenDC, width, height);
+            MaskDC = GDIPlus.CreateCompatibleDC(sourceDC);
+            ImageDC = GDIPlus.CreateCompatibleDC(sourceDC);
+            AlphaDC = GDIPlus.CreateCompatibleDC(sourceDC);
+            AlphaBitmap = GDIPlus.CreateCompatibleBitmap(sourceDC, width, height);
             // SelectObject returns the object that was selected before; AlphaBitmap keeps the new
             // bitmap, which Dispose frees after deleting the DC.
             GDIPlus.SelectObject(AlphaDC, AlphaBitmap);
@@ -114,11 +114,11 @@ namespace SeldeTor
             uint keyColorRef = (uint)(keyColor.R | (keyColor.G << 8) | (keyColor.B << 16));
             // The background colour has to be set on the source DC before the colour-to-mono blit,
             // and is restored straight after so the caller's DC is left as it was.
-            uint oldBkColor = GDIPlus.SetBkColor(screenDC, keyColorRef);
-            GDIPlus.BitBlt(monoDC, 0, 0, width, height, screenDC, 0, 0, GDIPlus.SRCCOPY);
-            GDIPlus.SetBkColor(screenDC, oldBkColor);
+            uint oldBkColor = GDIPlus.SetBkColor(sourceDC, keyColorRef);
+            GDIPlus.BitBlt(monoDC, 0, 0, width, height, sourceDC, 0, 0, GDIPlus.SRCCOPY);
+            GDIPlus.SetBkColor(sourceDC, oldBkColor);
 
-            MaskBitmap =  GDIPlus.CreateCompatibleBitmap(screenDC, width, height);
+            MaskBitmap =  GDIPlus.CreateCompatibleBitmap(sourceDC, width, height);
             // The mask is copied into a colour-compatible bitmap so it can later be ANDed against
             // colour DCs without mono conversion.
             GDIPlus.SelectObject(MaskDC, MaskBitmap);
@@ -140,11 +140,11 @@ namespace SeldeTor
             GDIPlus.BitBlt(maskInvDC, 0, 0, width, height, MaskDC, 0, 0, GDIPlus.NOTSRCCOPY);
 
 
-            ImageBitmap = GDIPlus.CreateCompatibleBitmap(screenDC, width, height);
+            ImageBitmap = GDIPlus.CreateCompatibleBitmap(sourceDC, width, height);
             GDIPlus.SelectObject(ImageDC, ImageBitmap );
 
             
-            GDIPlus.BitBlt(ImageDC, 0, 0, width, height, screenDC, 0, 0, GDIPlus.SRCCOPY);
+            GDIPlus.BitBlt(ImageDC, 0, 0, width, height, sourceDC, 0, 0, GDIPlus.SRCCOPY);
             // ANDing with the inverted mask blacks out key-coloured pixels, so the later SRCPAINT
             // leaves the destination unchanged there.
             GDIPlus.BitBlt(ImageDC, 0, 0, width, height, maskInvDC, 0, 0, GDIPlus.SRCAND);
@@ -154,8 +154,8 @@ namespace SeldeTor
 
             // The HDC must be released before the Graphics is disposed, and before any other
             // GetHdc on the same bitmap.
-            screenGraphics.ReleaseHdc(screenDC);
-            screenGraphics.Dispose();
+            sourceGraphics.ReleaseHdc(sourceDC);
+            sourceGraphics.Dispose();
         }
 
         /// <summary>
