@@ -512,11 +512,11 @@ namespace Radar
 			double sinAngle = compassAngle.Sine().Value;
 			double cosAngle = compassAngle.Cosine().Value;
 			int i = 0;
-			foreach (ScreenPosition zero in polygon)
+			foreach (ScreenPosition vertex in polygon)
 			{
 				// Each vertex is offset by the pivot, rotated, then shifted by translation, and
 				// finally centered on the radar.
-				ScreenPosition rotPos = zero.Add(pivot).RotateAndScale(1.0, sinAngle, cosAngle).Add(translation);
+				ScreenPosition rotPos = vertex.Add(pivot).RotateAndScale(1.0, sinAngle, cosAngle).Add(translation);
 				
 				result[i++] = new Point((int)rotPos.x + centerX, (int)rotPos.y + centerY);
 			}
@@ -729,18 +729,18 @@ namespace Radar
 		}
 		public void CreateEcho(ILocatable target, IRadarDescriptor radar)
 		{
-			Echo newMe = new Echo(target, radar, serviceProvider);
+			Echo newEcho = new Echo(target, radar, serviceProvider);
 
-			echoList.Add(newMe);
+			echoList.Add(newEcho);
 			// Hashtable.Add throws on a duplicate id, so each target id may appear only once
 			// between clears.
-			echoHash.Add(target.GetId(), newMe);
+			echoHash.Add(target.GetId(), newEcho);
 
 			// The first echo created becomes selected. An echo whose id matches the selection
 			// saved before the last clear takes the selection over.
-			if (selectedIndex == NO_ECHO_SELECTED || newMe.GetTarget().GetId().Equals(oldSelectedId))
+			if (selectedIndex == NO_ECHO_SELECTED || newEcho.GetTarget().GetId().Equals(oldSelectedId))
 			{
-				SelectEcho(newMe.GetTarget().GetId());
+				SelectEcho(newEcho.GetTarget().GetId());
 			}
 		}
 		public void SelectEcho(String key)
