@@ -23,7 +23,7 @@ namespace SeldeTor
         public static readonly Brush popupTextBrush = new SolidBrush(PopupTextColor);
         public static readonly Brush blackBrush = new SolidBrush(Color.Black);
         public static readonly Brush whiteBrush = new SolidBrush(Color.White);
-        public static readonly Brush darkGreyBrush = new SolidBrush(Color.FromArgb(21, 21, 21));
+        public static readonly Brush darkGreyBrush = new SolidBrush(PopupBackgroundColor);
         public static readonly Brush redBrush = new SolidBrush(Color.Red);
         public static readonly Brush blueBrush = new SolidBrush(Color.Blue);
 
