@@ -145,8 +145,7 @@ namespace Radar
             }
             else
             {
-                Distance result = map.GetMapViewportXRange();
-                return result.ToMeters().Value;
+                return map.GetMapViewportXRange().ToMeters().Value;
             }
         }
         #endregion private double GetRangeMeters()
@@ -501,8 +500,7 @@ namespace Radar
 			Point point1 = new Point((int)tmpPoint1.x + centerX, (int)tmpPoint1.y + centerY);
 			Point point2 = new Point((int)tmpPoint2.x + centerX, (int)tmpPoint2.y + centerY);
 			Point point3 = new Point((int)tmpPoint3.x + centerX, (int)tmpPoint3.y + centerY);
-			Point[] result = new Point[] {point1, point2, point3};
-			return result;
+			return new Point[] {point1, point2, point3};
 		}
 
 		private Point[] GetRotatedPolygon(double scaleFactor, 
@@ -514,11 +512,11 @@ namespace Radar
 			double sinAngle = compassAngle.Sine().Value;
 			double cosAngle = compassAngle.Cosine().Value;
 			int i = 0;
-			foreach (ScreenPosition zero in polygon)
+			foreach (ScreenPosition vertex in polygon)
 			{
 				// Each vertex is offset by the pivot, rotated, then shifted by translation, and
 				// finally centered on the radar.
-				ScreenPosition rotPos = zero.Add(pivot).RotateAndScale(1.0, sinAngle, cosAngle).Add(translation);
+				ScreenPosition rotPos = vertex.Add(pivot).RotateAndScale(1.0, sinAngle, cosAngle).Add(translation);
 				
 				result[i++] = new Point((int)rotPos.x + centerX, (int)rotPos.y + centerY);
 			}
@@ -583,7 +581,7 @@ namespace Radar
 				if (pcModel != null)
 				{
 					// The player's own object is filtered out below by comparing ids.
-					pcID = ((WorldObject)pcModel.GetStandardCharacter()).GetId();
+					pcID = pcModel.GetStandardCharacter().GetId();
 				}
 				if (worldObjects != null)
 				{
@@ -731,18 +729,18 @@ namespace Radar
 		}
 		public void CreateEcho(ILocatable target, IRadarDescriptor radar)
 		{
-			Echo newMe = new Echo(target, radar, serviceProvider);
+			Echo newEcho = new Echo(target, radar, serviceProvider);
 
-			echoList.Add(newMe);
+			echoList.Add(newEcho);
 			// Hashtable.Add throws on a duplicate id, so each target id may appear only once
 			// between clears.
-			echoHash.Add(target.GetId(), newMe);
+			echoHash.Add(target.GetId(), newEcho);
 
 			// The first echo created becomes selected. An echo whose id matches the selection
 			// saved before the last clear takes the selection over.
-			if (selectedIndex == NO_ECHO_SELECTED || newMe.GetTarget().GetId().Equals(oldSelectedId))
+			if (selectedIndex == NO_ECHO_SELECTED || newEcho.GetTarget().GetId().Equals(oldSelectedId))
 			{
-				SelectEcho(newMe.GetTarget().GetId());
+				SelectEcho(newEcho.GetTarget().GetId());
 			}
 		}
 		public void SelectEcho(String key)
