@@ -1,12 +1,8 @@
 using System;
-using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using AWEClientLibrary.WorldModel;
 using SeldeTor;
 using ZalleRex;
-
-using GeoFramework;
 
 using GPSMission;
 

@@ -1,10 +1,8 @@
 using System.Drawing;
-using System.ComponentModel;
 using System.Windows.Forms;
 using ZalleRex;
 using SeldeTor;
 using AWEClientLibrary.WorldModel;
-using GPSMission;
 
 namespace GPSMissionWM5PPC
 {

@@ -1,15 +1,12 @@
 using System;
 using GPSMission;
-using System.Threading;
 using System.Windows.Forms;
 using ZalleRex;
-using GeoFramework;
 using System.Drawing;
-using AWEClientLibrary.Protocol;
 using AWEClientLibrary;
 
 using SeldeTor;
-using System.Reflection;using System.IO;using System.Resources;
+using System.Resources;
 
 namespace GPSMissionWM5PPC
 {

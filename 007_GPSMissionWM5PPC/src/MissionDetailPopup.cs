@@ -1,14 +1,11 @@
 using System;
-using System.ComponentModel;
 using System.Drawing;
-using System.Drawing.Imaging;
 using System.Windows.Forms;
 
 using ZalleRex;
 using SeldeTor;
 using AWEClientLibrary.WorldModel;
 using GPSMission;
-using GeoFramework;
 
 namespace GPSMissionWM5PPC
 {

@@ -1,9 +1,7 @@
 using System;
 using System.Collections;
-using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-
 
 using ZalleRex;
 using SeldeTor;

@@ -1,11 +1,8 @@
 using System;
 using System.Drawing;
 using System.Collections;
-using System.ComponentModel;
 using System.Windows.Forms;
-using ZalleRex;
 using SeldeTor;
-using GM = GPSMission;
 
 namespace GPSMissionWM5PPC
 {

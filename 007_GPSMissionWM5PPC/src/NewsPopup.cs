@@ -1,10 +1,8 @@
 using System;
 using System.Collections;
-using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using ZalleRex;
-using GPSMission;
 using AWEClientLibrary.WorldModel;
 using AlvaLin;
 using SeldeTor;

@@ -1,7 +1,5 @@
-using System;
 using AWEClientLibrary.WorldModel;
 using AWEClientLibrary.Types;
-using GPSMission;
 
 namespace GPSMissionWM5PPC
 {

@@ -1,8 +1,5 @@
 using System;
-using System.Collections.Generic;
 using System.Windows.Forms;
-using Forms = System.Windows.Forms;
-
 
 using ClientFoundation = ZalleRex;
 

@@ -1,6 +1,4 @@
 using System.Drawing;
-using System.Windows.Forms;
-using SeldeTor;
 
 namespace GPSMissionWM5PPC
 {

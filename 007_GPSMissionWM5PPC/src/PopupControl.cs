@@ -1,5 +1,3 @@
-using SeldeTor;
-
 namespace GPSMissionWM5PPC
 {
 	/// <summary>

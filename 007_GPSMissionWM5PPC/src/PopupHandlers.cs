@@ -1,6 +1,3 @@
-using SeldeTor;
-
-
 namespace GPSMissionWM5PPC
 {
 	#region EventHandlers

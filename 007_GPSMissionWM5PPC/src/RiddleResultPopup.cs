@@ -1,11 +1,7 @@
 using System;
-using System.ComponentModel;
 using System.Drawing;
-using System.Windows.Forms;
-using GPSMission;
 using System.Drawing.Imaging;
 using SeldeTor;
-using ZalleRex;
 using AWEClientLibrary.WorldModel;
 
 namespace GPSMissionWM5PPC

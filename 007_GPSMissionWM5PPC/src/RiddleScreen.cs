@@ -1,14 +1,7 @@
-using System;
-using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 
-
-using ZalleRex;
 using SeldeTor;
-using GeoFramework;
-
-using AlvaLin;
 
 using GPSMission;
 using AWEClientLibrary.WorldModel;

@@ -1,8 +1,6 @@
 using System;
 using System.Drawing;
-using AWEClientLibrary.WorldModel;
 using System.Windows.Forms;
-using ZalleRex;
 using SeldeTor;
 
 namespace GPSMissionWM5PPC

@@ -2,9 +2,7 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using Microsoft.WindowsMobile.Forms;
-using ZalleRex;
 using SeldeTor;
-using AWEClientLibrary.WorldModel;
 using GPSMission;
 
 namespace GPSMissionWM5PPC
