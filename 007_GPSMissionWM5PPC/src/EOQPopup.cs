@@ -195,7 +195,6 @@ namespace GPSMissionWM5PPC
 		/// </summary>
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			SizeF scale = AutoScaleDimensions;
 
 			if(resolution == Resolution.Resolution480)
 			{

@@ -182,11 +182,7 @@ namespace GPSMissionWM5PPC
 
         void StartButton_Click(object sender, EventArgs e)
         {
-            double distance;
-            
-            GeoFramework.Distance d = Quest.GetDistanceTo(GPSMissionObj.GetPosition());
-
-            distance = d.ToKilometers().Value;
+            double distance = Quest.GetDistanceTo(GPSMissionObj.GetPosition()).ToKilometers().Value;
          
             // Missions over 2 km away need confirmation. "No" is the default button, and declining
             // closes the popup just as Back does.
@@ -309,7 +305,6 @@ namespace GPSMissionWM5PPC
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            SizeF AutoSize = this.AutoScaleDimensions;
 
             if (resolution == Resolution.HIGH)
             {

@@ -154,14 +154,10 @@ namespace GPSMissionWM5PPC
 
 			if (this.GPSMissionObj.CloseGold != null)
 			{
-				int i = 0;
-
 				Distance minDist = new Distance();
 
 				foreach (Item itm in this.GPSMissionObj.CloseGold)
 				{
-					i++;
-
 					Distance dist = itm.GetDistanceTo(this.GPSMissionObj.CurrentPosition);
 
 					// A fresh Distance is empty, so the first item always seeds the minimum and
@@ -368,8 +364,7 @@ namespace GPSMissionWM5PPC
 				string DistanceToSet = "";
 				if (currentPosition != null && currentPosition.IsValid())
 				{
-					Distance d = thisWO.GetDistanceTo(currentPosition);
-					double dist = d.ToMeters().Value;
+					double dist = thisWO.GetDistanceTo(currentPosition).ToMeters().Value;
 					// Rounded to 0.1 m first, then shown as metres below 1000; for example 1234.56
 					// m becomes 1234.6, then 1.2346, shown as 1.2 km.
 					dist = Math.Round(dist, 1);
@@ -426,7 +421,6 @@ namespace GPSMissionWM5PPC
 
 		protected override void  OnPaint(PaintEventArgs e)
 		{
-			SizeF sizeF = this.AutoScaleDimensions;
 
 			if (this.resolution == Resolution.High)
 				Paint_480x640(e);

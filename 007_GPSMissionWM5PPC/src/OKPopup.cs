@@ -100,7 +100,6 @@ namespace GPSMissionWM5PPC
 
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			SizeF sizeF = this.AutoScaleDimensions;
 
 			if (resolution == Resolution.High)
 				Paint_480x640(e);

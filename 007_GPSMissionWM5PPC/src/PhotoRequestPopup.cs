@@ -247,13 +247,10 @@ namespace GPSMissionWM5PPC
             }
             catch (Exception e)
             {
-                String test = "";
-                // This walks to the innermost exception. The text built along the way is not used
-                // afterwards.
+                // This walks to the innermost exception, which is not used afterwards.
                 while (e.InnerException != null)
                 {
                     e = e.InnerException;
-                    test += "  ";
                 }
                 
                 GC.Collect();
@@ -459,7 +456,6 @@ namespace GPSMissionWM5PPC
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            System.Drawing.SizeF size = this.AutoScaleDimensions;
             // For any other resolution nothing is drawn, and the sound is not played either.
             if (this.resolution == SeldeTor.Resolution.res480x640)
             {

@@ -134,8 +134,6 @@ namespace GPSMissionWM5PPC
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            // This value is read but never used.
-            SizeF size = this.AutoScaleDimensions;
             // With a resolution that neither layout supports, nothing is painted and the sound is
             // not played.
             if (resolution == Resolution.WIDTH_480_HEIGHT_640)

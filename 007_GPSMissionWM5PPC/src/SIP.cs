@@ -60,7 +60,7 @@ namespace GPSMissionWM5PPC
 			SipInfo.cbSize = Marshal.SizeOf(typeof(SIP_INFO));
 			// The result is ignored; if the call fails, the caller gets back the zeroed struct
 			// with only cbSize set.
-			bool result = SipGetInfo(ref SipInfo);
+			SipGetInfo(ref SipInfo);
 			return SipInfo;
 		}
 

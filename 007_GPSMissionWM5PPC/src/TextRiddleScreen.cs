@@ -80,8 +80,7 @@ namespace GPSMissionWM5PPC
 			// Picture
 			Picture = new System.Windows.Forms.PictureBox();
 			Picture.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage;
-			Bitmap image = ImageManager.GetInstance().GetImage(message.ImageId);
-			Picture.Image = image;
+			Picture.Image = ImageManager.GetInstance().GetImage(message.ImageId);
 			this.Controls.Add(Picture);
 		
 			// Send Answer Button
@@ -288,7 +287,6 @@ namespace GPSMissionWM5PPC
 
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			SizeF baseAutoScaleSize = this.AutoScaleDimensions;
 
 			if(resolution == Resolution.RESOLUTION_480_640)
 			{

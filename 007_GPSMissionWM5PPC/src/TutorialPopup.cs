@@ -47,7 +47,6 @@ namespace GPSMissionWM5PPC
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            SizeF AutoSize = this.AutoScaleDimensions;
 
             if (resolution == Resolution.HIGH)
             {

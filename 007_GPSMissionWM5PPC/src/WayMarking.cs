@@ -333,7 +333,6 @@ namespace GPSMissionWM5PPC
             System.GC.Collect();
             System.GC.WaitForPendingFinalizers();
             CameraCaptureDialog dlg = null;
-            string timestamp = System.DateTime.Now.ToString() + ";";
             try
             {
                 dlg = new CameraCaptureDialog();
@@ -349,17 +348,13 @@ namespace GPSMissionWM5PPC
                 {
                     PictureFileName = dlg.FileName;
                 }
-                timestamp += "success";
             }
             catch (System.Exception ex)
             {
-                timestamp += "failed";
-                string spaces = "";
                 // Walks down to the innermost exception. The result is not used any further.
                 while (ex.InnerException != null)
                 {
                     ex = ex.InnerException;
-                    spaces += "  ";
                 }
                 System.GC.Collect();
                 System.GC.WaitForPendingFinalizers();
