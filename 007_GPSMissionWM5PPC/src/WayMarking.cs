@@ -216,12 +216,12 @@ namespace GPSMissionWM5PPC
             this.WayMarkMessage.Size = new System.Drawing.Size(419, 80);
         }
         /// <summary>
-        /// Shows the soft input panel when it reports as off, then lifts the note box above it so
+        /// Shows the soft input panel when one is available, then lifts the note box above it so
         /// the box stays visible.
         /// </summary>
         private void KeyboardButton_Click(object sender, System.EventArgs e)
         {
-            if (SIP.SipStatus() != 0)
+            if (SIP.SipStatus() != SIP.SIP_STATUS_UNAVAILABLE)
             {
                 SIP.SipShowIM(SIP.SIPF_ON);
             }
