@@ -585,27 +585,27 @@ namespace GPSMissionWM5PPC
 			}
 
 			KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_small_240x320.png");
-			KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_small_pressed_240x320.png");
+			KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_small_pressed_240x320.png");
 			KeyboardButton.Location = new System.Drawing.Point(3, 276);
 			KeyboardButton.Size = new System.Drawing.Size(116, 20);
 
 			BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_240x320.png");
-			BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
+			BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
 			BackButton.Location = new System.Drawing.Point(3, 255);
 			BackButton.Size = new System.Drawing.Size(116, 20);
 
 			AGBButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.agb_button.png");
-			AGBButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.agb_button_pressed.png");
+			AGBButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.agb_button_pressed.png");
 			AGBButton.Location = new System.Drawing.Point(120, 255);
 			AGBButton.Size = new System.Drawing.Size(116, 20);
 
 			LoginButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_button.png");
-      LoginButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_button_pressed.png");
+      LoginButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_button_pressed.png");
 			LoginButton.Location = new System.Drawing.Point(120, 276);
 			LoginButton.Size = new System.Drawing.Size(116, 20);
 
 			RegisterButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.register_button.png");
-      RegisterButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.register_button_pressed.png");
+      RegisterButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.register_button_pressed.png");
 			RegisterButton.Location = new System.Drawing.Point(120, 276);
 			RegisterButton.Size = new System.Drawing.Size(116, 20);
 		}
@@ -641,27 +641,27 @@ namespace GPSMissionWM5PPC
 			}
       
       KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_small_480x640.png");
-      KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_small_pressed_480x640.png");
+      KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_small_pressed_480x640.png");
       KeyboardButton.Location = new System.Drawing.Point(7, 555);
       KeyboardButton.Size = new System.Drawing.Size(232, 40);
       
       AGBButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.agb_button.png");
-      AGBButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.agb_button_pressed.png");
+      AGBButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.agb_button_pressed.png");
       AGBButton.Location = new System.Drawing.Point(241, 514);
       AGBButton.Size = new System.Drawing.Size(232, 40);
       
       BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_480x640.png");
-      BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
+      BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
       BackButton.Location = new System.Drawing.Point(7, 514);
       BackButton.Size = new System.Drawing.Size(232, 40);
       
       LoginButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_button.png");
-      LoginButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_button_pressed.png");
+      LoginButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_button_pressed.png");
       LoginButton.Location = new System.Drawing.Point(241, 555);
       LoginButton.Size = new System.Drawing.Size(232, 40);
       
       RegisterButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.register_button.png");
-      RegisterButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.register_button_pressed.png");
+      RegisterButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.register_button_pressed.png");
       RegisterButton.Location = new System.Drawing.Point(241, 555);
       RegisterButton.Size = new System.Drawing.Size(232, 40);
 

@@ -198,7 +198,7 @@ namespace GPSMissionWM5PPC
 			this.AcceptButton.Location = new Point(6, 438);
 			this.AcceptButton.Size = new Size(468, 40);
 			this.AcceptButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.accept_button_480x640.png");
-			this.AcceptButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.accept_button_pressed_480x640.png");
+			this.AcceptButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.accept_button_pressed_480x640.png");
 
 			this.QuestsListView.Location = new Point(8, 8);
 			this.QuestsListView.Size = new Size(466, 426);
@@ -215,7 +215,7 @@ namespace GPSMissionWM5PPC
 			this.AcceptButton.Location = new Point(4, 219);
 			this.AcceptButton.Size = new Size(233, 20);
 			this.AcceptButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.accept_button_240x320.png");
-			this.AcceptButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.accept_button_pressed_240x320.png");
+			this.AcceptButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.accept_button_pressed_240x320.png");
 
 			this.QuestsListView.Location = new Point(4, 4);
 			this.QuestsListView.Size = new Size(233, 213);

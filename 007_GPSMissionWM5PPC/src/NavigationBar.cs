@@ -99,11 +99,11 @@ namespace GPSMissionWM5PPC
 			this.LeftButton.Location		= new Point( 4,  33 );
 			this.LeftButton.Size			= new Size(21, 21 );
 			this.LeftButton.DefaultImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_left_240x320.png");
-			this.LeftButton.pressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_left_pressed_240x320.png");
+			this.LeftButton.PressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_left_pressed_240x320.png");
 			this.RightButton.Location		= new Point( 215, 33 );
 			this.RightButton.Size			= new Size(21, 21);
 			this.RightButton.DefaultImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_right_240x320.png");
-			this.RightButton.pressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_right_pressed_240x320.png");
+			this.RightButton.PressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_right_pressed_240x320.png");
 		}
 		
 		protected override void Layout_480x640()
@@ -114,11 +114,11 @@ namespace GPSMissionWM5PPC
 			this.LeftButton.Location		= new Point( 7, 67 );
 			this.LeftButton.Size			= new Size(40, 40 );
 			this.LeftButton.DefaultImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_left_480x640.png");
-			this.LeftButton.pressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_left_pressed_480x640.png");
+			this.LeftButton.PressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_left_pressed_480x640.png");
 			this.RightButton.Location		= new Point( 433, 67 );
 			this.RightButton.Size			= new Size(40, 40 );
 			this.RightButton.DefaultImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_right_480x640.png");
-			this.RightButton.pressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_right_pressed_480x640.png");
+			this.RightButton.PressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_right_pressed_480x640.png");
 		}
 		#endregion
 		///###################################### OTHER EVENT HANDLER #########################

@@ -249,17 +249,17 @@ namespace GPSMissionWM5PPC
             LegendArrow = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.legend_arrow.png");
 
             LeftButton.DefaultImage =ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_left_button.png");
-            LeftButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_left_button_pressed.png");
+            LeftButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_left_button_pressed.png");
             LeftButton.Location = new System.Drawing.Point(5, 34);
             LeftButton.Size = new System.Drawing.Size(19, 19);
 
             RightButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_right_button.png");
-            RightButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_right_button_pressed.png");
+            RightButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_right_button_pressed.png");
             RightButton.Location = new System.Drawing.Point(215, 34);
             RightButton.Size = new System.Drawing.Size(19, 19);
 
             StartGameButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_playing_button.png");
-            StartGameButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_playing_button_pressed.png");
+            StartGameButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_playing_button_pressed.png");
             StartGameButton.Location = new System.Drawing.Point(3, 252);
             StartGameButton.Size = new System.Drawing.Size(234, 45);
 
@@ -281,17 +281,17 @@ namespace GPSMissionWM5PPC
             LegendArrow = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.legend_arrow.png");
 
             LeftButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_left_button.png");
-            LeftButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_left_button_pressed.png");
+            LeftButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_left_button_pressed.png");
             LeftButton.Location = new System.Drawing.Point(12, 68);
             LeftButton.Size = new System.Drawing.Size(38, 38);
 
             RightButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_right_button.png");
-            RightButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_right_button_pressed.png");
+            RightButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_right_button_pressed.png");
             RightButton.Location = new System.Drawing.Point(433, 68);
             RightButton.Size = new System.Drawing.Size(38, 38);
 
             StartGameButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_playing_button.png");
-            StartGameButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_playing_button_pressed.png");
+            StartGameButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_playing_button_pressed.png");
             StartGameButton.Location = new System.Drawing.Point(5, 505);
             StartGameButton.Size = new System.Drawing.Size(470, 91);
 

@@ -116,7 +116,7 @@ namespace GPSMissionWM5PPC
             CloseButton.Size = new Size(233, 20);
 
             CloseButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_240x320.png");
-            CloseButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_pressed_240x320.png");
+            CloseButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_pressed_240x320.png");
 
 
         }
@@ -142,7 +142,7 @@ namespace GPSMissionWM5PPC
             CloseButton.Size = new Size(466, 40);
 
             CloseButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_480x640.png");
-            CloseButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_pressed_480x640.png");
+            CloseButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_pressed_480x640.png");
         }
 
 

@@ -10,7 +10,7 @@ namespace GPSMissionWM5PPC
 	/// </summary>
 	class PBButton: PictureBox
 	{
-		public Image pressedImage;
+		private Image pressedImage;
 		private Image defaultImage;
 
 		public Image PressedImage

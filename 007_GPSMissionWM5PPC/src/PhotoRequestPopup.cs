@@ -352,7 +352,7 @@ namespace GPSMissionWM5PPC
 
 
             BackButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_240x320.png");
-            BackButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
+            BackButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
             // Back and Accept share the row at y=275 with Cancel, Camera and Share. Only one set
             // is in Controls at a time, so the overlapping positions never show together.
             BackButton.Location = new System.Drawing.Point(4, 275);
@@ -360,25 +360,25 @@ namespace GPSMissionWM5PPC
 
 
             AcceptButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_button_small_240x320.png");
-            AcceptButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_button_small_pressed_240x320.png");
+            AcceptButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_button_small_pressed_240x320.png");
             AcceptButton.Location = new System.Drawing.Point(120, 275);
             AcceptButton.Size = new System.Drawing.Size(116, 21);
 
 
             CancelButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_240x320.png");
-            CancelButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_pressed_240x320.png");
+            CancelButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_pressed_240x320.png");
             CancelButton.Location = new System.Drawing.Point(4, 275);
             CancelButton.Size = new System.Drawing.Size(77, 21);
 
 
             CameraButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_240x320.png");
-            CameraButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_pressed_240x320.png");
+            CameraButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_pressed_240x320.png");
             CameraButton.Location = new System.Drawing.Point(82, 275);
             CameraButton.Size = new System.Drawing.Size(76, 21);
 
 
             ShareButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.share_button_240x320.png");
-            ShareButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.share_button_pressed_240x320.png");
+            ShareButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.share_button_pressed_240x320.png");
             ShareButton.Location = new System.Drawing.Point(159, 275);
             ShareButton.Size = new System.Drawing.Size(77, 21);
 
@@ -415,30 +415,30 @@ namespace GPSMissionWM5PPC
 
 
             BackButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_480x640.png");
-            BackButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
+            BackButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
             BackButton.Location = new System.Drawing.Point(7, 553);
             BackButton.Size = new System.Drawing.Size(232, 40);
 
 
             AcceptButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_button_small_480x640.png");
-            AcceptButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_button_small_pressed_480x640.png");
+            AcceptButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_button_small_pressed_480x640.png");
             AcceptButton.Location = new System.Drawing.Point(241, 553);
             AcceptButton.Size = new System.Drawing.Size(232, 40);
 
             CancelButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_480x640.png");
-            CancelButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_pressed_480x640.png");
+            CancelButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_pressed_480x640.png");
             CancelButton.Location = new System.Drawing.Point(7, 553);
             CancelButton.Size = new System.Drawing.Size(154, 40);
 
 
    
             CameraButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_480x640.png");
-            CameraButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_pressed_480x640.png");
+            CameraButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_pressed_480x640.png");
             CameraButton.Location = new System.Drawing.Point(163, 553);
             CameraButton.Size = new System.Drawing.Size(154, 40);
 
             ShareButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.share_button_480x640.png");
-            ShareButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.share_button_pressed_480x640.png");
+            ShareButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.share_button_pressed_480x640.png");
             ShareButton.Location = new System.Drawing.Point(319, 553);
             ShareButton.Size = new System.Drawing.Size(154, 40);
 

@@ -98,7 +98,7 @@ namespace GPSMissionWM5PPC
             CloseButton.Location = new Point(3, 276);
             CloseButton.Size = new Size(233, 20);
             CloseButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_blue_240x320.png");
-            CloseButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_blue_pressed_240x320.png");
+            CloseButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_blue_pressed_240x320.png");
         }
 
 
@@ -119,7 +119,7 @@ namespace GPSMissionWM5PPC
             CloseButton.Location = new Point(7, 553);
             CloseButton.Size = new Size(466, 40);
             CloseButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_blue_480x640.png");
-            CloseButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_blue_pressed_480x640.png");
+            CloseButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_blue_pressed_480x640.png");
         }
 
 

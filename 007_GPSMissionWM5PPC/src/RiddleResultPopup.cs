@@ -143,7 +143,7 @@ namespace GPSMissionWM5PPC
             CloseButton.Location = new System.Drawing.Point(3, 276);
             CloseButton.Size = new System.Drawing.Size(233, 20);
             CloseButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_blue_240x320.png");
-            CloseButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_blue_pressed_240x320.png");
+            CloseButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_blue_pressed_240x320.png");
         }
 
         override protected void Layout_480x640()
@@ -177,7 +177,7 @@ namespace GPSMissionWM5PPC
             CloseButton.Location = new System.Drawing.Point(7, 553);
             CloseButton.Size = new System.Drawing.Size(466, 40);
             CloseButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_blue_480x640.png");
-            CloseButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_blue_pressed_480x640.png");
+            CloseButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_blue_pressed_480x640.png");
         }
 
         void CloseButton_Click(object sender, EventArgs e)

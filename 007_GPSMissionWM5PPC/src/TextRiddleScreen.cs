@@ -150,16 +150,16 @@ namespace GPSMissionWM5PPC
 			SendAnswerButton.Location = new Point(120,220);
 			SendAnswerButton.Size = new System.Drawing.Size(116,20);
 			SendAnswerButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.send_button_240x320.png");
-			SendAnswerButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.send_button_pressed_240x320.png");
+			SendAnswerButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.send_button_pressed_240x320.png");
 
 			// Open Keyboard
 			KeyboardButton.Location = new Point(4,220);
 			KeyboardButton.Size = new System.Drawing.Size(116,20);
 			KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_small_240x320.png");
-			KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_small_pressed_240x320.png");
+			KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_small_pressed_240x320.png");
 
 			HelpButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.question_button_240x320.png");
-			HelpButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.question_button_pressed_240x320.png");
+			HelpButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.question_button_pressed_240x320.png");
 		}
 
 		protected override void Layout_480x640()
@@ -195,15 +195,15 @@ namespace GPSMissionWM5PPC
 			SendAnswerButton.Location = new Point(241,439);
 			SendAnswerButton.Size = new System.Drawing.Size(232,40);
 			SendAnswerButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.send_button_480x640.png");
-			SendAnswerButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.send_button_pressed_480x640.png");
+			SendAnswerButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.send_button_pressed_480x640.png");
 			
 			KeyboardButton.Location = new Point(7,439);
 			KeyboardButton.Size = new System.Drawing.Size(232,40);
 			KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_small_480x640.png");
-			KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_small_pressed_480x640.png");
+			KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_small_pressed_480x640.png");
 
 			HelpButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.question_button_480x640.png");
-			HelpButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.question_button_pressed_480x640.png");
+			HelpButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.question_button_pressed_480x640.png");
 		}
 
 		protected void DrawTextBoxDown (Resolution res)

@@ -158,17 +158,17 @@ namespace GPSMissionWM5PPC
             this.KeyboardButton.Location = new System.Drawing.Point(4, 253);
             this.KeyboardButton.Size = new System.Drawing.Size(232, 21);
             this.KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_240x320.png");
-            this.KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_pressed_240x320.png");
+            this.KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_pressed_240x320.png");
             this.BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_240x320.png");
-            this.BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_pressed_240x320.png");
+            this.BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_pressed_240x320.png");
             this.BackButton.Location = new System.Drawing.Point(4, 275);
             this.BackButton.Size = new System.Drawing.Size(77, 21);
             this.CameraButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_240x320.png");
-            this.CameraButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_pressed_240x320.png");
+            this.CameraButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_pressed_240x320.png");
             this.CameraButton.Location = new System.Drawing.Point(82, 275);
             this.CameraButton.Size = new System.Drawing.Size(76, 21);
             this.SendButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.drop_button_240x320.png");
-            this.SendButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.drop_button_pressed_240x320.png");
+            this.SendButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.drop_button_pressed_240x320.png");
             this.SendButton.Location = new System.Drawing.Point(159, 275);
             this.SendButton.Size = new System.Drawing.Size(77, 21);
         }
@@ -192,17 +192,17 @@ namespace GPSMissionWM5PPC
             this.KeyboardButton.Location = new System.Drawing.Point(7, 511);
             this.KeyboardButton.Size = new System.Drawing.Size(466, 40);
             this.KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_480x640.png");
-            this.KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_pressed_480x640.png");
+            this.KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_pressed_480x640.png");
             this.BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_480x640.png");
-            this.BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_pressed_480x640.png");
+            this.BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_pressed_480x640.png");
             this.BackButton.Location = new System.Drawing.Point(7, 553);
             this.BackButton.Size = new System.Drawing.Size(154, 40);
             this.CameraButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_480x640.png");
-            this.CameraButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_pressed_480x640.png");
+            this.CameraButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_pressed_480x640.png");
             this.CameraButton.Location = new System.Drawing.Point(163, 553);
             this.CameraButton.Size = new System.Drawing.Size(154, 40);
             this.SendButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.drop_button_480x640.png");
-            this.SendButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.drop_button_pressed_480x640.png");
+            this.SendButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.drop_button_pressed_480x640.png");
             this.SendButton.Location = new System.Drawing.Point(319, 553);
             this.SendButton.Size = new System.Drawing.Size(154, 40);
         }
