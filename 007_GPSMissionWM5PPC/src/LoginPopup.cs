@@ -17,10 +17,10 @@ namespace GPSMissionWM5PPC
 	/// </summary>
 	public class LoginPopup : PopupControl
 	{
-		private OnLoginHandler h;
+		private OnLoginHandler onLogin;
 
 		private Bitmap Header;
-		private Bitmap Header2;
+		private Bitmap HeaderConfirm;
 		private Bitmap HeaderWait;
 		private Bitmap HeaderRegister;
 		private Bitmap Background;
@@ -60,12 +60,12 @@ namespace GPSMissionWM5PPC
 			[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
 			add
 			{
-				h += value;
+				onLogin += value;
 			}
 			[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
 			remove
 			{
-				h -= value;
+				onLogin -= value;
 			}
 		}
 
@@ -317,9 +317,9 @@ namespace GPSMissionWM5PPC
 			gpsMissionObj.Configuration.SetConfig(Config.KEY_PLAYER, LoginName.Text);
 			gpsMissionObj.Configuration.SetConfig(Config.KEY_PASSWORD, LoginPassword.Text);
 			gpsMissionObj.Configuration.WriteConfiguration();
-			if (h != null)
+			if (onLogin != null)
 			{
-				h();
+				onLogin();
 			}
 			this.Controls.Remove(LoginName);
 			this.Controls.Remove(LoginPassword);
@@ -557,7 +557,7 @@ namespace GPSMissionWM5PPC
 		protected override void Layout_240x320()
 		{
 			Header = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_back_240x320.png");
-			Header2 = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_header.png");
+			HeaderConfirm = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_header.png");
 			HeaderWait = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.contacting_header.png");
 			HeaderRegister = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.register_header.png");
 			Background = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.screen_back_240x320.png");
@@ -613,7 +613,7 @@ namespace GPSMissionWM5PPC
 		protected override void Layout_480x640()
 		{
 			Header = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_back_480x640.png");
-			Header2 = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_header.png");
+			HeaderConfirm = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_header.png");
 			HeaderWait = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.contacting_header.png");
 			HeaderRegister = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.register_header.png");
 			Background = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.screen_back_480x640.png");
@@ -745,7 +745,7 @@ namespace GPSMissionWM5PPC
 			{
 				if (!this.RegisterMode)
 				{
-					if (this.Header2 != null) e.Graphics.DrawImage(Header2, 0, 32);
+					if (this.HeaderConfirm != null) e.Graphics.DrawImage(HeaderConfirm, 0, 32);
 				}
 				else
 				{
@@ -823,7 +823,7 @@ namespace GPSMissionWM5PPC
 			{
 				if (!RegisterMode)
 				{
-					if (Header2 != null) e.Graphics.DrawImage(Header2, 0, 65);
+					if (HeaderConfirm != null) e.Graphics.DrawImage(HeaderConfirm, 0, 65);
 				}
 				else
 				{

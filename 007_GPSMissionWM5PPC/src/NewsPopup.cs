@@ -20,7 +20,7 @@ namespace GPSMissionWM5PPC
         
         
         private Bitmap Header;
-        private Bitmap Header2;
+        private Bitmap HeaderNews;
         private Bitmap Background;
         private Bitmap Legend;
         private Bitmap LegendArrow;
@@ -241,9 +241,9 @@ namespace GPSMissionWM5PPC
         override protected void Layout_240x320()
         {
 
-            // Header, Header2 and Background are painted in OnPaint, not hosted as controls.
+            // Header, HeaderNews and Background are painted in OnPaint, not hosted as controls.
             Header = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_back_240x320.png");
-            Header2 = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_header.png");
+            HeaderNews = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_header.png");
             Background = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.screen_back_240x320.png");
             Legend = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.legend_back.png");
             LegendArrow = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.legend_arrow.png");
@@ -275,7 +275,7 @@ namespace GPSMissionWM5PPC
         override protected void Layout_480x640()
         {
             Header = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_back_480x640.png");
-            Header2 = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_header.png");
+            HeaderNews = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_header.png");
             Background = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.screen_back_480x640.png");
             Legend = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.legend_back.png");
             LegendArrow = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.legend_arrow.png");
@@ -338,9 +338,9 @@ namespace GPSMissionWM5PPC
             {
                 e.Graphics.DrawImage(Header, 0, 0);
             }
-            if (Header2 != null)
+            if (HeaderNews != null)
             {
-                e.Graphics.DrawImage(Header2, 0, 32);
+                e.Graphics.DrawImage(HeaderNews, 0, 32);
             }
             if (Background != null)
             {
@@ -376,9 +376,9 @@ namespace GPSMissionWM5PPC
             {
                 e.Graphics.DrawImage(Header, 0, 0);
             }
-            if (Header2 != null)
+            if (HeaderNews != null)
             {
-                e.Graphics.DrawImage(Header2, 0, 65);
+                e.Graphics.DrawImage(HeaderNews, 0, 65);
             }
             if (Background != null)
             {
