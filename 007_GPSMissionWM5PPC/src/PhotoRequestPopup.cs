@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
 
-using ClientFoundation = ZalleRex;
+using ZalleRex;
 
 namespace GPSMissionWM5PPC
 {
@@ -23,7 +23,7 @@ namespace GPSMissionWM5PPC
         private System.Drawing.Bitmap BorderTop;
         private System.Drawing.Bitmap BorderBottom;
         private System.Drawing.Bitmap ArrowLeft;
-        private System.Drawing.Bitmap arrowRight;
+        private System.Drawing.Bitmap ArrowRight;
 
 
         private System.Windows.Forms.PictureBox Picture;
@@ -88,7 +88,7 @@ namespace GPSMissionWM5PPC
             InitializeComponent();
             this.SuspendLayout();
             this.Picture = new PictureBox();
-            Picture.Image = ClientFoundation.ImageManager.GetInstance().GetImage(PhotoTask.GetImageId());
+            Picture.Image = ImageManager.GetInstance().GetImage(PhotoTask.GetImageId());
             Picture.SizeMode = PictureBoxSizeMode.StretchImage;
             this.Controls.Add(Picture);
 
@@ -226,23 +226,23 @@ namespace GPSMissionWM5PPC
             GC.WaitForPendingFinalizers();
          
          
-            Microsoft.WindowsMobile.Forms.CameraCaptureDialog cameraCaptureDialog1 = null;
+            Microsoft.WindowsMobile.Forms.CameraCaptureDialog cameraCaptureDialog = null;
             try
             {
-                cameraCaptureDialog1 = new Microsoft.WindowsMobile.Forms.CameraCaptureDialog();
-                cameraCaptureDialog1.Owner = null;
-                cameraCaptureDialog1.Mode = Microsoft.WindowsMobile.Forms.CameraCaptureMode.Still;
+                cameraCaptureDialog = new Microsoft.WindowsMobile.Forms.CameraCaptureDialog();
+                cameraCaptureDialog.Owner = null;
+                cameraCaptureDialog.Mode = Microsoft.WindowsMobile.Forms.CameraCaptureMode.Still;
                 // Photos are captured at 640x480 with normal quality. This keeps the file uploaded
                 // by SendWayMark at a bounded size.
-                cameraCaptureDialog1.Resolution = new System.Drawing.Size(640, 480);
-                cameraCaptureDialog1.StillQuality = Microsoft.WindowsMobile.Forms.CameraCaptureStillQuality.Normal;
-                cameraCaptureDialog1.Title = "GPS Mission WayMark Capture";
-                cameraCaptureDialog1.ShowDialog();
+                cameraCaptureDialog.Resolution = new System.Drawing.Size(640, 480);
+                cameraCaptureDialog.StillQuality = Microsoft.WindowsMobile.Forms.CameraCaptureStillQuality.Normal;
+                cameraCaptureDialog.Title = "GPS Mission WayMark Capture";
+                cameraCaptureDialog.ShowDialog();
                 // An empty FileName means no photo came back. In that case PictureFileName keeps
                 // the previous shot, so a cancelled retake leaves the last photo in place.
-                if (cameraCaptureDialog1.FileName != "")
+                if (cameraCaptureDialog.FileName != "")
                 {
-                    this.PictureFileName = cameraCaptureDialog1.FileName;
+                    this.PictureFileName = cameraCaptureDialog.FileName;
                 }
             }
             catch (Exception e)
@@ -308,10 +308,10 @@ namespace GPSMissionWM5PPC
 
             // The dialog is disposed here, after the finally block. It is created null and stays
             // null if its constructor threw.
-            if (cameraCaptureDialog1 != null)
+            if (cameraCaptureDialog != null)
             {
-                cameraCaptureDialog1.Dispose();
-                cameraCaptureDialog1 = null;
+                cameraCaptureDialog.Dispose();
+                cameraCaptureDialog = null;
             }
 
         }
@@ -328,7 +328,7 @@ namespace GPSMissionWM5PPC
             Background = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.background_blue.png");
             Header = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_header.png");
             ArrowLeft = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_al.png");
-            arrowRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_ar.png");
+            ArrowRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_ar.png");
             BorderTop = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_bt.png");
             BorderLeft = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_bl.png");
             BorderRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_br.png");
@@ -390,7 +390,7 @@ namespace GPSMissionWM5PPC
             Background = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.background_blue.png");
             Header = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_header.png");
             ArrowLeft = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_al.png");
-            arrowRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_ar.png");
+            ArrowRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_ar.png");
             BorderTop = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_bt.png");
             BorderLeft = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_bl.png");
             BorderRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_br.png");
@@ -473,7 +473,7 @@ namespace GPSMissionWM5PPC
             // only once the popup is actually on screen.
             if (!soundPlayed)
             {
-                ClientFoundation.SoundManager.GetInstance().PlaySound("phototask.mp3");
+                SoundManager.GetInstance().PlaySound("phototask.mp3");
                 soundPlayed = true;
             }
         }
@@ -494,9 +494,9 @@ namespace GPSMissionWM5PPC
             {
                 e.Graphics.DrawImage(ArrowLeft, 35, 129);
             }
-            if (arrowRight != null)
+            if (ArrowRight != null)
             {
-                e.Graphics.DrawImage(arrowRight, 195, 129);
+                e.Graphics.DrawImage(ArrowRight, 195, 129);
             }
             if (BorderTop != null)
             {
@@ -532,9 +532,9 @@ namespace GPSMissionWM5PPC
             {
                 e.Graphics.DrawImage(ArrowLeft, 71, 258);
             }
-            if (arrowRight != null)
+            if (ArrowRight != null)
             {
-                e.Graphics.DrawImage(arrowRight, 391, 258);
+                e.Graphics.DrawImage(ArrowRight, 391, 258);
             }
             if (BorderTop != null)
             {
@@ -561,9 +561,9 @@ namespace GPSMissionWM5PPC
             // While no photo has been taken and the shown image is still a download placeholder,
             // this reloads the task image. Once a photo exists, a finished download never
             // overwrites it.
-            if (PictureFileName.Equals("") && Picture.Image != null && ClientFoundation.ImageManager.GetInstance().IsDownloadingBitmap((System.Drawing.Bitmap)Picture.Image))
+            if (PictureFileName.Equals("") && Picture.Image != null && ImageManager.GetInstance().IsDownloadingBitmap((System.Drawing.Bitmap)Picture.Image))
             {
-                Picture.Image = ClientFoundation.ImageManager.GetInstance().GetImage(PhotoTask.GetImageId());
+                Picture.Image = ImageManager.GetInstance().GetImage(PhotoTask.GetImageId());
                 Picture.Invalidate();
             }
         }
