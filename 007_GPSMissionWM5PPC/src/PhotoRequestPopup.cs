@@ -143,7 +143,7 @@ namespace GPSMissionWM5PPC
             Cursor.Current = Cursors.WaitCursor;
       
             // The upload reports back through DropWayMarkDone. Waiting stays true and the wait
-            // cursor stays up until SendDone or ShowStatusMessge clears them.
+            // cursor stays up until SendDone or ShowStatusMessage clears them.
             GPSMissionObj.SendWayMark("", this.PictureFileName, true, new GPSMission.GPSMission.WayMarkDropedDelegate(this.DropWayMarkDone));
             
         }
@@ -169,7 +169,7 @@ namespace GPSMissionWM5PPC
             }
             else
             {
-                this.BeginInvoke(new ShowStatusMessageDelegate(ShowStatusMessge), new Object[] { status });
+                this.BeginInvoke(new ShowStatusMessageDelegate(ShowStatusMessage), new Object[] { status });
             }
 
         }
@@ -196,7 +196,7 @@ namespace GPSMissionWM5PPC
         /// Shows the upload error and keeps the popup open, so the player can retake the photo or
         /// cancel.
         /// </summary>
-        void ShowStatusMessge(GPSMission.Status status)
+        void ShowStatusMessage(GPSMission.Status status)
         {
             if (Waiting)
             {

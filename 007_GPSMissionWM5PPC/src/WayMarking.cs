@@ -275,7 +275,7 @@ namespace GPSMissionWM5PPC
             }
             else
             {
-                this.BeginInvoke(new ShowStatusMessageDelegate(this.ShowStatusMessge), new object[] { status });
+                this.BeginInvoke(new ShowStatusMessageDelegate(this.ShowStatusMessage), new object[] { status });
             }
         }
         /// <summary>
@@ -301,7 +301,7 @@ namespace GPSMissionWM5PPC
         /// On failure the popup stays open with the inputs re-enabled, so the user can retry, and
         /// the status is shown as an error dialog.
         /// </summary>
-        private void ShowStatusMessge(Status status)
+        private void ShowStatusMessage(Status status)
         {
             this.SendButton.Enabled = true;
             this.CameraButton.Enabled = true;
