@@ -156,9 +156,9 @@ namespace GPSMissionWM5PPC
 			{
 				Distance minDist = new Distance();
 
-				foreach (Item itm in this.GPSMissionObj.CloseGold)
+				foreach (Item item in this.GPSMissionObj.CloseGold)
 				{
-					Distance dist = itm.GetDistanceTo(this.GPSMissionObj.CurrentPosition);
+					Distance dist = item.GetDistanceTo(this.GPSMissionObj.CurrentPosition);
 
 					// A fresh Distance is empty, so the first item always seeds the minimum and
 					// later ones replace it only when closer.
@@ -349,7 +349,7 @@ namespace GPSMissionWM5PPC
 			{
 				WorldObject thisWO = (WorldObject)thisDE.Value;
 
-				int iterator = (int)thisDE.Key;
+				int index = (int)thisDE.Key;
 
 				// Update some values
 				bool IsActive = false;
@@ -387,7 +387,7 @@ namespace GPSMissionWM5PPC
 					DistanceToSet += " ??? m";
 				}
 
-				CustomListViewItem thisCustomQuestEntry = QuestsListView.Items[iterator];
+				CustomListViewItem thisCustomQuestEntry = QuestsListView.Items[index];
 
 				// Update all parameters of the quest
 				thisCustomQuestEntry.id = Int64.Parse(thisWO.GetId());
@@ -397,7 +397,7 @@ namespace GPSMissionWM5PPC
 
 				// The item is written back by index in case the indexer returns a copy rather than
 				// the stored item.
-				QuestsListView.Items[iterator] = thisCustomQuestEntry;
+				QuestsListView.Items[index] = thisCustomQuestEntry;
 			}
 			QuestsListView.Refresh();
 		}

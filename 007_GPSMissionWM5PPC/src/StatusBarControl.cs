@@ -80,7 +80,7 @@ public sealed class StatusBarControl : BaseScreen
 		// (60-45)*1000 = 15000 ms, so the clock changes at 12:01:00 rather than up to a minute
 		// late.
 		TimeUpdateTimer.Interval = (60-DateTime.Now.Second)*1000;
-		TimeUpdateTimer.Tick      +=new EventHandler(tClock_Tick);
+		TimeUpdateTimer.Tick      +=new EventHandler(TimeUpdateTimer_Tick);
 		TimeUpdateTimer.Enabled   = true;
 	}
 	//////////////////////////////////////////////////////////////////////
@@ -131,7 +131,7 @@ public sealed class StatusBarControl : BaseScreen
 	/// --- Event Handling ---
 	//////////////////////////////////////////////////////////////////////
 
-	private void tClock_Tick(Object sender, EventArgs e)
+	private void TimeUpdateTimer_Tick(Object sender, EventArgs e)
 	{
 		// The time is read once, before the interval is recalculated, so the label shows the
 		// minute that has just begun.

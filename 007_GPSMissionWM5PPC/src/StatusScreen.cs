@@ -114,7 +114,7 @@ namespace GPSMissionWM5PPC
 
 			// Close Button
 			CloseButton = new PBButton();
-			CloseButton.Click += new EventHandler(m_closeButton_Click);
+			CloseButton.Click += new EventHandler(CloseButton_Click);
 			this.Controls.Add( CloseButton );
 
 			// Cancel Button
@@ -131,10 +131,10 @@ namespace GPSMissionWM5PPC
 		/// Toggles the bottom bar: in mission mode the leave-mission button appears beside a narrow
 		/// quit button; otherwise a wide quit button fills the same spot.
 		/// </summary>
-		public void setGameMode( bool mm )
+		public void setGameMode( bool inMission )
 		{
-			gameMode	= mm;
-			if( mm == true )
+			gameMode	= inMission;
+			if( inMission == true )
 				setMissionMode();
 			else
 				clearMissionMode();
@@ -193,7 +193,7 @@ namespace GPSMissionWM5PPC
 		/// In a quest mission the prompt warns that the mission resumes on the next start. Closing
 		/// the parent Form ends the game.
 		/// </summary>
-		private void m_closeButton_Click(object sender, EventArgs e)
+		private void CloseButton_Click(object sender, EventArgs e)
 		{
 			String closeMessage = "";
 			// tell user that he'll still be in the mission when restarting
