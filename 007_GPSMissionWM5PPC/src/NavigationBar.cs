@@ -129,7 +129,7 @@ namespace GPSMissionWM5PPC
 			// The modulo wraps past the last tab back to index 0, e.g. 3 tabs: 2 -> 3 -> 0. With
 			// no tabs Count is zero and the modulo throws DivideByZeroException.
 			this.selectedIndex %= this.Tabs.Count;
-			this.selectedIndexChanged();
+			this.OnSelectedIndexChanged();
 		}
 		#endregion
 		#region LeftButton_Click
@@ -141,7 +141,7 @@ namespace GPSMissionWM5PPC
 			if (this.selectedIndex < 0)
 				this.selectedIndex += this.Tabs.Count;
 			this.selectedIndex %= this.Tabs.Count;
-			this.selectedIndexChanged();
+			this.OnSelectedIndexChanged();
 		}
 		#endregion
 		#region AddItem
@@ -156,9 +156,9 @@ namespace GPSMissionWM5PPC
 		public void SetIndex(int i) {
 			selectedIndex = i;
 			// Only an index past the end wraps; a negative argument stays negative and makes the
-			// lookup in selectedIndexChanged throw.
+			// lookup in OnSelectedIndexChanged throw.
 			selectedIndex %= this.Tabs.Count;
-			selectedIndexChanged();
+			OnSelectedIndexChanged();
 		}
 		//Mengatur Current Index Innernya
 		public void GoRight() {
@@ -202,11 +202,11 @@ namespace GPSMissionWM5PPC
 			if (this.Tabs.Count == 0)
 				return;
 			selectedIndex %= this.Tabs.Count;
-			selectedIndexChanged();
+			OnSelectedIndexChanged();
 		}
 		#endregion
 		#region other event handler
-		private void selectedIndexChanged() {
+		private void OnSelectedIndexChanged() {
 			// Shows the chosen tab's image before telling listeners, so handlers see the strip
 			// already updated.
 			this.navigationText.Image = ((NavigationBarItem) this.Tabs[this.selectedIndex]).Background;
