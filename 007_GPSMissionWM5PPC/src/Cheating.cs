@@ -33,7 +33,7 @@ namespace GPSMissionWM5PPC
         private Button RamblaPositionButton;
         private Button CloseButton;
         private Button ResetUserButton;
-        private Button Ersingen;
+        private Button ErsingenPositionButton;
         private GPSMission.GPSMission GPSMissionObj;
 
         /// <summary>
@@ -194,10 +194,10 @@ namespace GPSMissionWM5PPC
             RamblaPositionButton.ForeColor = GlobalDrawingObjects.TextColor;
             Controls.Add(RamblaPositionButton);
 
-            Ersingen = new Button();
-            Ersingen.Text = "Ersingen";
-            Ersingen.Click += new System.EventHandler(Ersingen_Click);
-            Controls.Add(Ersingen);
+            ErsingenPositionButton = new Button();
+            ErsingenPositionButton.Text = "Ersingen";
+            ErsingenPositionButton.Click += new System.EventHandler(ErsingenPositionButton_Click);
+            Controls.Add(ErsingenPositionButton);
 
             ResetUserButton = new Button();
             ResetUserButton.Text = "Change User";
@@ -223,7 +223,7 @@ namespace GPSMissionWM5PPC
         /// Same two-string order as the other position handlers. This button is not given the
         /// shared colours.
         /// </summary>
-        private void Ersingen_Click(object sender, EventArgs e)
+        private void ErsingenPositionButton_Click(object sender, EventArgs e)
         {
             GPSMissionObj.CheatingSetPosition(new ZalleRex.TemporaryPosition("8.6450", "48.9350"));
         }
@@ -295,8 +295,8 @@ namespace GPSMissionWM5PPC
             RamblaPositionButton.Location = new Point(120, 130);
             RamblaPositionButton.Size = new Size(100, 15);
 
-            Ersingen.Location = new Point(120, 150);
-            Ersingen.Size = new Size(100, 15);
+            ErsingenPositionButton.Location = new Point(120, 150);
+            ErsingenPositionButton.Size = new Size(100, 15);
 
             ResetUserButton.Location= new Point(10, 220);
             ResetUserButton.Size= new Size(100, 15);
@@ -364,8 +364,8 @@ namespace GPSMissionWM5PPC
             RamblaPositionButton.Location = new Point(240, 260);
             RamblaPositionButton.Size = new Size(200, 30);
 
-            Ersingen.Location = new Point(240, 300);
-            Ersingen.Size = new Size(200, 30);
+            ErsingenPositionButton.Location = new Point(240, 300);
+            ErsingenPositionButton.Size = new Size(200, 30);
 
             ResetUserButton.Location= new Point(20, 440);
             ResetUserButton.Size = new Size(200, 30);
