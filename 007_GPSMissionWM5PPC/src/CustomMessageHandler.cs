@@ -27,8 +27,7 @@ namespace GPSMissionWM5PPC
 
 		protected override void WndProc(ref Message msg)
 		{
-			int messageId = msg.Msg;
-			switch (messageId)
+			switch (msg.Msg)
 			{
 				case WM_HOTKEY:
 					// WParam carries the hotkey id given at registration, which RegisterRecordKey
