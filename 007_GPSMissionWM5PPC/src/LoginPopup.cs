@@ -1,15 +1,12 @@
 using System;
 using GPSMission;
-using System.Threading;
 using System.Windows.Forms;
 using ZalleRex;
-using GeoFramework;
 using System.Drawing;
-using AWEClientLibrary.Protocol;
 using AWEClientLibrary;
 
 using SeldeTor;
-using System.Reflection;using System.IO;using System.Resources;
+using System.Resources;
 
 namespace GPSMissionWM5PPC
 {
@@ -20,10 +17,10 @@ namespace GPSMissionWM5PPC
 	/// </summary>
 	public class LoginPopup : PopupControl
 	{
-		private OnLoginHandler h;
+		private OnLoginHandler onLogin;
 
 		private Bitmap Header;
-		private Bitmap Header2;
+		private Bitmap HeaderConfirm;
 		private Bitmap HeaderWait;
 		private Bitmap HeaderRegister;
 		private Bitmap Background;
@@ -63,12 +60,12 @@ namespace GPSMissionWM5PPC
 			[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
 			add
 			{
-				h += value;
+				onLogin += value;
 			}
 			[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
 			remove
 			{
-				h -= value;
+				onLogin -= value;
 			}
 		}
 
@@ -320,9 +317,9 @@ namespace GPSMissionWM5PPC
 			gpsMissionObj.Configuration.SetConfig(Config.KEY_PLAYER, LoginName.Text);
 			gpsMissionObj.Configuration.SetConfig(Config.KEY_PASSWORD, LoginPassword.Text);
 			gpsMissionObj.Configuration.WriteConfiguration();
-			if (h != null)
+			if (onLogin != null)
 			{
-				h();
+				onLogin();
 			}
 			this.Controls.Remove(LoginName);
 			this.Controls.Remove(LoginPassword);
@@ -560,7 +557,7 @@ namespace GPSMissionWM5PPC
 		protected override void Layout_240x320()
 		{
 			Header = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_back_240x320.png");
-			Header2 = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_header.png");
+			HeaderConfirm = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_header.png");
 			HeaderWait = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.contacting_header.png");
 			HeaderRegister = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.register_header.png");
 			Background = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.screen_back_240x320.png");
@@ -588,27 +585,27 @@ namespace GPSMissionWM5PPC
 			}
 
 			KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_small_240x320.png");
-			KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_small_pressed_240x320.png");
+			KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_small_pressed_240x320.png");
 			KeyboardButton.Location = new System.Drawing.Point(3, 276);
 			KeyboardButton.Size = new System.Drawing.Size(116, 20);
 
 			BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_240x320.png");
-			BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
+			BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
 			BackButton.Location = new System.Drawing.Point(3, 255);
 			BackButton.Size = new System.Drawing.Size(116, 20);
 
 			AGBButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.agb_button.png");
-			AGBButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.agb_button_pressed.png");
+			AGBButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.agb_button_pressed.png");
 			AGBButton.Location = new System.Drawing.Point(120, 255);
 			AGBButton.Size = new System.Drawing.Size(116, 20);
 
 			LoginButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_button.png");
-      LoginButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_button_pressed.png");
+      LoginButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.confirm_button_pressed.png");
 			LoginButton.Location = new System.Drawing.Point(120, 276);
 			LoginButton.Size = new System.Drawing.Size(116, 20);
 
 			RegisterButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.register_button.png");
-      RegisterButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.register_button_pressed.png");
+      RegisterButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.register_button_pressed.png");
 			RegisterButton.Location = new System.Drawing.Point(120, 276);
 			RegisterButton.Size = new System.Drawing.Size(116, 20);
 		}
@@ -616,7 +613,7 @@ namespace GPSMissionWM5PPC
 		protected override void Layout_480x640()
 		{
 			Header = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_back_480x640.png");
-			Header2 = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_header.png");
+			HeaderConfirm = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_header.png");
 			HeaderWait = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.contacting_header.png");
 			HeaderRegister = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.register_header.png");
 			Background = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.screen_back_480x640.png");
@@ -644,27 +641,27 @@ namespace GPSMissionWM5PPC
 			}
       
       KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_small_480x640.png");
-      KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_small_pressed_480x640.png");
+      KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_small_pressed_480x640.png");
       KeyboardButton.Location = new System.Drawing.Point(7, 555);
       KeyboardButton.Size = new System.Drawing.Size(232, 40);
       
       AGBButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.agb_button.png");
-      AGBButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.agb_button_pressed.png");
+      AGBButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.agb_button_pressed.png");
       AGBButton.Location = new System.Drawing.Point(241, 514);
       AGBButton.Size = new System.Drawing.Size(232, 40);
       
       BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_480x640.png");
-      BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
+      BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
       BackButton.Location = new System.Drawing.Point(7, 514);
       BackButton.Size = new System.Drawing.Size(232, 40);
       
       LoginButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_button.png");
-      LoginButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_button_pressed.png");
+      LoginButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.confirm_button_pressed.png");
       LoginButton.Location = new System.Drawing.Point(241, 555);
       LoginButton.Size = new System.Drawing.Size(232, 40);
       
       RegisterButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.register_button.png");
-      RegisterButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.register_button_pressed.png");
+      RegisterButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.register_button_pressed.png");
       RegisterButton.Location = new System.Drawing.Point(241, 555);
       RegisterButton.Size = new System.Drawing.Size(232, 40);
 
@@ -748,7 +745,7 @@ namespace GPSMissionWM5PPC
 			{
 				if (!this.RegisterMode)
 				{
-					if (this.Header2 != null) e.Graphics.DrawImage(Header2, 0, 32);
+					if (this.HeaderConfirm != null) e.Graphics.DrawImage(HeaderConfirm, 0, 32);
 				}
 				else
 				{
@@ -826,7 +823,7 @@ namespace GPSMissionWM5PPC
 			{
 				if (!RegisterMode)
 				{
-					if (Header2 != null) e.Graphics.DrawImage(Header2, 0, 65);
+					if (HeaderConfirm != null) e.Graphics.DrawImage(HeaderConfirm, 0, 65);
 				}
 				else
 				{

@@ -1,14 +1,11 @@
 using System;
-using System.ComponentModel;
 using System.Drawing;
-using System.Drawing.Imaging;
 using System.Windows.Forms;
 
 using ZalleRex;
 using SeldeTor;
 using AWEClientLibrary.WorldModel;
 using GPSMission;
-using GeoFramework;
 
 namespace GPSMissionWM5PPC
 {
@@ -185,11 +182,7 @@ namespace GPSMissionWM5PPC
 
         void StartButton_Click(object sender, EventArgs e)
         {
-            double distance;
-            
-            GeoFramework.Distance d = Quest.GetDistanceTo(GPSMissionObj.GetPosition());
-
-            distance = d.ToKilometers().Value;
+            double distance = Quest.GetDistanceTo(GPSMissionObj.GetPosition()).ToKilometers().Value;
          
             // Missions over 2 km away need confirmation. "No" is the default button, and declining
             // closes the popup just as Back does.
@@ -244,12 +237,12 @@ namespace GPSMissionWM5PPC
             QuestText.Size = new Size(230, 67);
 
             BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_240x320.png");
-            BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
+            BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
             BackButton.Location = new Point(4, 275);
             BackButton.Size = new Size(116, 21);
 
             StartButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_button_small_240x320.png");
-            StartButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_button_small_pressed_240x320.png");
+            StartButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_button_small_pressed_240x320.png");
             StartButton.Location = new Point(120, 275);
             StartButton.Size = new Size(116, 21);
 
@@ -280,12 +273,12 @@ namespace GPSMissionWM5PPC
             QuestText.Size = new Size(464, 189);
 
             BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_480x640.png");
-            BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
+            BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
             BackButton.Location = new Point(7, 553);
             BackButton.Size = new Size(232, 40);
 
             StartButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_button_small_480x640.png");
-            StartButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_button_small_pressed_480x640.png");
+            StartButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_button_small_pressed_480x640.png");
             StartButton.Location = new Point(241, 553);
             StartButton.Size = new Size(232, 40);
 
@@ -312,7 +305,6 @@ namespace GPSMissionWM5PPC
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            SizeF AutoSize = this.AutoScaleDimensions;
 
             if (resolution == Resolution.WIDTH_480_HEIGHT_640)
             {

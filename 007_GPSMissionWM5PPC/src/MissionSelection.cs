@@ -1,9 +1,7 @@
 using System;
 using System.Collections;
-using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-
 
 using ZalleRex;
 using SeldeTor;
@@ -156,15 +154,11 @@ namespace GPSMissionWM5PPC
 
 			if (this.GPSMissionObj.CloseGold != null)
 			{
-				int i = 0;
-
 				Distance minDist = new Distance();
 
-				foreach (Item itm in this.GPSMissionObj.CloseGold)
+				foreach (Item item in this.GPSMissionObj.CloseGold)
 				{
-					i++;
-
-					Distance dist = itm.GetDistanceTo(this.GPSMissionObj.CurrentPosition);
+					Distance dist = item.GetDistanceTo(this.GPSMissionObj.CurrentPosition);
 
 					// A fresh Distance is empty, so the first item always seeds the minimum and
 					// later ones replace it only when closer.
@@ -204,7 +198,7 @@ namespace GPSMissionWM5PPC
 			this.AcceptButton.Location = new Point(6, 438);
 			this.AcceptButton.Size = new Size(468, 40);
 			this.AcceptButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.accept_button_480x640.png");
-			this.AcceptButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.accept_button_pressed_480x640.png");
+			this.AcceptButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.accept_button_pressed_480x640.png");
 
 			this.QuestsListView.Location = new Point(8, 8);
 			this.QuestsListView.Size = new Size(466, 426);
@@ -221,7 +215,7 @@ namespace GPSMissionWM5PPC
 			this.AcceptButton.Location = new Point(4, 219);
 			this.AcceptButton.Size = new Size(233, 20);
 			this.AcceptButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.accept_button_240x320.png");
-			this.AcceptButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.accept_button_pressed_240x320.png");
+			this.AcceptButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.accept_button_pressed_240x320.png");
 
 			this.QuestsListView.Location = new Point(4, 4);
 			this.QuestsListView.Size = new Size(233, 213);
@@ -355,7 +349,7 @@ namespace GPSMissionWM5PPC
 			{
 				WorldObject thisWO = (WorldObject)thisDE.Value;
 
-				int iterator = (int)thisDE.Key;
+				int index = (int)thisDE.Key;
 
 				// Update some values
 				bool IsActive = false;
@@ -370,8 +364,7 @@ namespace GPSMissionWM5PPC
 				string DistanceToSet = "";
 				if (currentPosition != null && currentPosition.IsValid())
 				{
-					Distance d = thisWO.GetDistanceTo(currentPosition);
-					double dist = d.ToMeters().Value;
+					double dist = thisWO.GetDistanceTo(currentPosition).ToMeters().Value;
 					// Rounded to 0.1 m first, then shown as metres below 1000; for example 1234.56
 					// m becomes 1234.6, then 1.2346, shown as 1.2 km.
 					dist = Math.Round(dist, 1);
@@ -394,7 +387,7 @@ namespace GPSMissionWM5PPC
 					DistanceToSet += " ??? m";
 				}
 
-				CustomListViewItem thisCustomQuestEntry = QuestsListView.Items[iterator];
+				CustomListViewItem thisCustomQuestEntry = QuestsListView.Items[index];
 
 				// Update all parameters of the quest
 				thisCustomQuestEntry.id = Int64.Parse(thisWO.GetId());
@@ -404,7 +397,7 @@ namespace GPSMissionWM5PPC
 
 				// The item is written back by index in case the indexer returns a copy rather than
 				// the stored item.
-				QuestsListView.Items[iterator] = thisCustomQuestEntry;
+				QuestsListView.Items[index] = thisCustomQuestEntry;
 			}
 			QuestsListView.Refresh();
 		}
@@ -428,7 +421,6 @@ namespace GPSMissionWM5PPC
 
 		protected override void  OnPaint(PaintEventArgs e)
 		{
-			SizeF sizeF = this.AutoScaleDimensions;
 
 			if (this.resolution == Resolution.WIDTH_480_HEIGHT_640)
 				Paint_480x640(e);

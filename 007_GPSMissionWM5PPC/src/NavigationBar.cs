@@ -1,11 +1,8 @@
 using System;
 using System.Drawing;
 using System.Collections;
-using System.ComponentModel;
 using System.Windows.Forms;
-using ZalleRex;
 using SeldeTor;
-using GM = GPSMission;
 
 namespace GPSMissionWM5PPC
 {
@@ -102,11 +99,11 @@ namespace GPSMissionWM5PPC
 			this.LeftButton.Location		= new Point( 4,  33 );
 			this.LeftButton.Size			= new Size(21, 21 );
 			this.LeftButton.DefaultImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_left_240x320.png");
-			this.LeftButton.pressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_left_pressed_240x320.png");
+			this.LeftButton.PressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_left_pressed_240x320.png");
 			this.RightButton.Location		= new Point( 215, 33 );
 			this.RightButton.Size			= new Size(21, 21);
 			this.RightButton.DefaultImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_right_240x320.png");
-			this.RightButton.pressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_right_pressed_240x320.png");
+			this.RightButton.PressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_button_right_pressed_240x320.png");
 		}
 		
 		protected override void Layout_480x640()
@@ -117,11 +114,11 @@ namespace GPSMissionWM5PPC
 			this.LeftButton.Location		= new Point( 7, 67 );
 			this.LeftButton.Size			= new Size(40, 40 );
 			this.LeftButton.DefaultImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_left_480x640.png");
-			this.LeftButton.pressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_left_pressed_480x640.png");
+			this.LeftButton.PressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_left_pressed_480x640.png");
 			this.RightButton.Location		= new Point( 433, 67 );
 			this.RightButton.Size			= new Size(40, 40 );
 			this.RightButton.DefaultImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_right_480x640.png");
-			this.RightButton.pressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_right_pressed_480x640.png");
+			this.RightButton.PressedImage	= ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_button_right_pressed_480x640.png");
 		}
 		#endregion
 		///###################################### OTHER EVENT HANDLER #########################
@@ -132,7 +129,7 @@ namespace GPSMissionWM5PPC
 			// The modulo wraps past the last tab back to index 0, e.g. 3 tabs: 2 -> 3 -> 0. With
 			// no tabs Count is zero and the modulo throws DivideByZeroException.
 			this.selectedIndex %= this.Tabs.Count;
-			this.selectedIndexChanged();
+			this.OnSelectedIndexChanged();
 		}
 		#endregion
 		#region LeftButton_Click
@@ -144,7 +141,7 @@ namespace GPSMissionWM5PPC
 			if (this.selectedIndex < 0)
 				this.selectedIndex += this.Tabs.Count;
 			this.selectedIndex %= this.Tabs.Count;
-			this.selectedIndexChanged();
+			this.OnSelectedIndexChanged();
 		}
 		#endregion
 		#region AddItem
@@ -159,9 +156,9 @@ namespace GPSMissionWM5PPC
 		public void SetIndex(int i) {
 			selectedIndex = i;
 			// Only an index past the end wraps; a negative argument stays negative and makes the
-			// lookup in selectedIndexChanged throw.
+			// lookup in OnSelectedIndexChanged throw.
 			selectedIndex %= this.Tabs.Count;
-			selectedIndexChanged();
+			OnSelectedIndexChanged();
 		}
 		//Mengatur Current Index Innernya
 		public void GoRight() {
@@ -205,11 +202,11 @@ namespace GPSMissionWM5PPC
 			if (this.Tabs.Count == 0)
 				return;
 			selectedIndex %= this.Tabs.Count;
-			selectedIndexChanged();
+			OnSelectedIndexChanged();
 		}
 		#endregion
 		#region other event handler
-		private void selectedIndexChanged() {
+		private void OnSelectedIndexChanged() {
 			// Shows the chosen tab's image before telling listeners, so handlers see the strip
 			// already updated.
 			this.navigationText.Image = ((NavigationBarItem) this.Tabs[this.selectedIndex]).Background;

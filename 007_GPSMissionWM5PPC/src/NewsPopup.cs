@@ -1,10 +1,8 @@
 using System;
 using System.Collections;
-using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using ZalleRex;
-using GPSMission;
 using AWEClientLibrary.WorldModel;
 using AlvaLin;
 using SeldeTor;
@@ -22,7 +20,7 @@ namespace GPSMissionWM5PPC
         
         
         private Bitmap Header;
-        private Bitmap Header2;
+        private Bitmap HeaderNews;
         private Bitmap Background;
         private Bitmap Legend;
         private Bitmap LegendArrow;
@@ -243,25 +241,25 @@ namespace GPSMissionWM5PPC
         override protected void Layout_240x320()
         {
 
-            // Header, Header2 and Background are painted in OnPaint, not hosted as controls.
+            // Header, HeaderNews and Background are painted in OnPaint, not hosted as controls.
             Header = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.nav_back_240x320.png");
-            Header2 = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_header.png");
+            HeaderNews = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_header.png");
             Background = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.screen_back_240x320.png");
             Legend = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.legend_back.png");
             LegendArrow = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.legend_arrow.png");
 
             LeftButton.DefaultImage =ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_left_button.png");
-            LeftButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_left_button_pressed.png");
+            LeftButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_left_button_pressed.png");
             LeftButton.Location = new System.Drawing.Point(5, 34);
             LeftButton.Size = new System.Drawing.Size(19, 19);
 
             RightButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_right_button.png");
-            RightButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_right_button_pressed.png");
+            RightButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.news_right_button_pressed.png");
             RightButton.Location = new System.Drawing.Point(215, 34);
             RightButton.Size = new System.Drawing.Size(19, 19);
 
             StartGameButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_playing_button.png");
-            StartGameButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_playing_button_pressed.png");
+            StartGameButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_playing_button_pressed.png");
             StartGameButton.Location = new System.Drawing.Point(3, 252);
             StartGameButton.Size = new System.Drawing.Size(234, 45);
 
@@ -277,23 +275,23 @@ namespace GPSMissionWM5PPC
         override protected void Layout_480x640()
         {
             Header = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.nav_back_480x640.png");
-            Header2 = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_header.png");
+            HeaderNews = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_header.png");
             Background = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.screen_back_480x640.png");
             Legend = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.legend_back.png");
             LegendArrow = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.legend_arrow.png");
 
             LeftButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_left_button.png");
-            LeftButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_left_button_pressed.png");
+            LeftButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_left_button_pressed.png");
             LeftButton.Location = new System.Drawing.Point(12, 68);
             LeftButton.Size = new System.Drawing.Size(38, 38);
 
             RightButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_right_button.png");
-            RightButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_right_button_pressed.png");
+            RightButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.news_right_button_pressed.png");
             RightButton.Location = new System.Drawing.Point(433, 68);
             RightButton.Size = new System.Drawing.Size(38, 38);
 
             StartGameButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_playing_button.png");
-            StartGameButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_playing_button_pressed.png");
+            StartGameButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_playing_button_pressed.png");
             StartGameButton.Location = new System.Drawing.Point(5, 505);
             StartGameButton.Size = new System.Drawing.Size(470, 91);
 
@@ -340,9 +338,9 @@ namespace GPSMissionWM5PPC
             {
                 e.Graphics.DrawImage(Header, 0, 0);
             }
-            if (Header2 != null)
+            if (HeaderNews != null)
             {
-                e.Graphics.DrawImage(Header2, 0, 32);
+                e.Graphics.DrawImage(HeaderNews, 0, 32);
             }
             if (Background != null)
             {
@@ -378,9 +376,9 @@ namespace GPSMissionWM5PPC
             {
                 e.Graphics.DrawImage(Header, 0, 0);
             }
-            if (Header2 != null)
+            if (HeaderNews != null)
             {
-                e.Graphics.DrawImage(Header2, 0, 65);
+                e.Graphics.DrawImage(HeaderNews, 0, 65);
             }
             if (Background != null)
             {

@@ -1,10 +1,7 @@
 using System;
-using System.Collections.Generic;
 using System.Windows.Forms;
-using Forms = System.Windows.Forms;
 
-
-using ClientFoundation = ZalleRex;
+using ZalleRex;
 
 namespace GPSMissionWM5PPC
 {
@@ -26,7 +23,7 @@ namespace GPSMissionWM5PPC
         private System.Drawing.Bitmap BorderTop;
         private System.Drawing.Bitmap BorderBottom;
         private System.Drawing.Bitmap ArrowLeft;
-        private System.Drawing.Bitmap arrowRight;
+        private System.Drawing.Bitmap ArrowRight;
 
 
         private System.Windows.Forms.PictureBox Picture;
@@ -91,7 +88,7 @@ namespace GPSMissionWM5PPC
             InitializeComponent();
             this.SuspendLayout();
             this.Picture = new PictureBox();
-            Picture.Image = ClientFoundation.ImageManager.GetInstance().GetImage(PhotoTask.GetImageId());
+            Picture.Image = ImageManager.GetInstance().GetImage(PhotoTask.GetImageId());
             Picture.SizeMode = PictureBoxSizeMode.StretchImage;
             this.Controls.Add(Picture);
 
@@ -146,7 +143,7 @@ namespace GPSMissionWM5PPC
             Cursor.Current = Cursors.WaitCursor;
       
             // The upload reports back through DropWayMarkDone. Waiting stays true and the wait
-            // cursor stays up until SendDone or ShowStatusMessge clears them.
+            // cursor stays up until SendDone or ShowStatusMessage clears them.
             GPSMissionObj.SendWayMark("", this.PictureFileName, true, new GPSMission.GPSMission.WayMarkDropedDelegate(this.DropWayMarkDone));
             
         }
@@ -172,7 +169,7 @@ namespace GPSMissionWM5PPC
             }
             else
             {
-                this.BeginInvoke(new ShowStatusMessageDelegate(ShowStatusMessge), new Object[] { status });
+                this.BeginInvoke(new ShowStatusMessageDelegate(ShowStatusMessage), new Object[] { status });
             }
 
         }
@@ -199,7 +196,7 @@ namespace GPSMissionWM5PPC
         /// Shows the upload error and keeps the popup open, so the player can retake the photo or
         /// cancel.
         /// </summary>
-        void ShowStatusMessge(GPSMission.Status status)
+        void ShowStatusMessage(GPSMission.Status status)
         {
             if (Waiting)
             {
@@ -229,34 +226,31 @@ namespace GPSMissionWM5PPC
             GC.WaitForPendingFinalizers();
          
          
-            Microsoft.WindowsMobile.Forms.CameraCaptureDialog cameraCaptureDialog1 = null;
+            Microsoft.WindowsMobile.Forms.CameraCaptureDialog cameraCaptureDialog = null;
             try
             {
-                cameraCaptureDialog1 = new Microsoft.WindowsMobile.Forms.CameraCaptureDialog();
-                cameraCaptureDialog1.Owner = null;
-                cameraCaptureDialog1.Mode = Microsoft.WindowsMobile.Forms.CameraCaptureMode.Still;
+                cameraCaptureDialog = new Microsoft.WindowsMobile.Forms.CameraCaptureDialog();
+                cameraCaptureDialog.Owner = null;
+                cameraCaptureDialog.Mode = Microsoft.WindowsMobile.Forms.CameraCaptureMode.Still;
                 // Photos are captured at 640x480 with normal quality. This keeps the file uploaded
                 // by SendWayMark at a bounded size.
-                cameraCaptureDialog1.Resolution = new System.Drawing.Size(640, 480);
-                cameraCaptureDialog1.StillQuality = Microsoft.WindowsMobile.Forms.CameraCaptureStillQuality.Normal;
-                cameraCaptureDialog1.Title = "GPS Mission WayMark Capture";
-                cameraCaptureDialog1.ShowDialog();
+                cameraCaptureDialog.Resolution = new System.Drawing.Size(640, 480);
+                cameraCaptureDialog.StillQuality = Microsoft.WindowsMobile.Forms.CameraCaptureStillQuality.Normal;
+                cameraCaptureDialog.Title = "GPS Mission WayMark Capture";
+                cameraCaptureDialog.ShowDialog();
                 // An empty FileName means no photo came back. In that case PictureFileName keeps
                 // the previous shot, so a cancelled retake leaves the last photo in place.
-                if (cameraCaptureDialog1.FileName != "")
+                if (cameraCaptureDialog.FileName != "")
                 {
-                    this.PictureFileName = cameraCaptureDialog1.FileName;
+                    this.PictureFileName = cameraCaptureDialog.FileName;
                 }
             }
             catch (Exception e)
             {
-                String test = "";
-                // This walks to the innermost exception. The text built along the way is not used
-                // afterwards.
+                // This walks to the innermost exception, which is not used afterwards.
                 while (e.InnerException != null)
                 {
                     e = e.InnerException;
-                    test += "  ";
                 }
                 
                 GC.Collect();
@@ -314,10 +308,10 @@ namespace GPSMissionWM5PPC
 
             // The dialog is disposed here, after the finally block. It is created null and stays
             // null if its constructor threw.
-            if (cameraCaptureDialog1 != null)
+            if (cameraCaptureDialog != null)
             {
-                cameraCaptureDialog1.Dispose();
-                cameraCaptureDialog1 = null;
+                cameraCaptureDialog.Dispose();
+                cameraCaptureDialog = null;
             }
 
         }
@@ -334,7 +328,7 @@ namespace GPSMissionWM5PPC
             Background = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.background_blue.png");
             Header = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_header.png");
             ArrowLeft = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_al.png");
-            arrowRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_ar.png");
+            ArrowRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_ar.png");
             BorderTop = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_bt.png");
             BorderLeft = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_bl.png");
             BorderRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.photorequest_br.png");
@@ -358,7 +352,7 @@ namespace GPSMissionWM5PPC
 
 
             BackButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_240x320.png");
-            BackButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
+            BackButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.back_button_small_pressed_240x320.png");
             // Back and Accept share the row at y=275 with Cancel, Camera and Share. Only one set
             // is in Controls at a time, so the overlapping positions never show together.
             BackButton.Location = new System.Drawing.Point(4, 275);
@@ -366,25 +360,25 @@ namespace GPSMissionWM5PPC
 
 
             AcceptButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_button_small_240x320.png");
-            AcceptButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_button_small_pressed_240x320.png");
+            AcceptButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.start_button_small_pressed_240x320.png");
             AcceptButton.Location = new System.Drawing.Point(120, 275);
             AcceptButton.Size = new System.Drawing.Size(116, 21);
 
 
             CancelButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_240x320.png");
-            CancelButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_pressed_240x320.png");
+            CancelButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_pressed_240x320.png");
             CancelButton.Location = new System.Drawing.Point(4, 275);
             CancelButton.Size = new System.Drawing.Size(77, 21);
 
 
             CameraButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_240x320.png");
-            CameraButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_pressed_240x320.png");
+            CameraButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_pressed_240x320.png");
             CameraButton.Location = new System.Drawing.Point(82, 275);
             CameraButton.Size = new System.Drawing.Size(76, 21);
 
 
             ShareButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.share_button_240x320.png");
-            ShareButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.share_button_pressed_240x320.png");
+            ShareButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.share_button_pressed_240x320.png");
             ShareButton.Location = new System.Drawing.Point(159, 275);
             ShareButton.Size = new System.Drawing.Size(77, 21);
 
@@ -396,7 +390,7 @@ namespace GPSMissionWM5PPC
             Background = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.background_blue.png");
             Header = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_header.png");
             ArrowLeft = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_al.png");
-            arrowRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_ar.png");
+            ArrowRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_ar.png");
             BorderTop = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_bt.png");
             BorderLeft = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_bl.png");
             BorderRight = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.photorequest_br.png");
@@ -421,30 +415,30 @@ namespace GPSMissionWM5PPC
 
 
             BackButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_480x640.png");
-            BackButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
+            BackButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.back_button_small_pressed_480x640.png");
             BackButton.Location = new System.Drawing.Point(7, 553);
             BackButton.Size = new System.Drawing.Size(232, 40);
 
 
             AcceptButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_button_small_480x640.png");
-            AcceptButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_button_small_pressed_480x640.png");
+            AcceptButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.start_button_small_pressed_480x640.png");
             AcceptButton.Location = new System.Drawing.Point(241, 553);
             AcceptButton.Size = new System.Drawing.Size(232, 40);
 
             CancelButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_480x640.png");
-            CancelButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_pressed_480x640.png");
+            CancelButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_pressed_480x640.png");
             CancelButton.Location = new System.Drawing.Point(7, 553);
             CancelButton.Size = new System.Drawing.Size(154, 40);
 
 
    
             CameraButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_480x640.png");
-            CameraButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_pressed_480x640.png");
+            CameraButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_pressed_480x640.png");
             CameraButton.Location = new System.Drawing.Point(163, 553);
             CameraButton.Size = new System.Drawing.Size(154, 40);
 
             ShareButton.DefaultImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.share_button_480x640.png");
-            ShareButton.pressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.share_button_pressed_480x640.png");
+            ShareButton.PressedImage = SeldeTor.ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.share_button_pressed_480x640.png");
             ShareButton.Location = new System.Drawing.Point(319, 553);
             ShareButton.Size = new System.Drawing.Size(154, 40);
 
@@ -462,7 +456,6 @@ namespace GPSMissionWM5PPC
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            System.Drawing.SizeF size = this.AutoScaleDimensions;
             // For any other resolution nothing is drawn, and the sound is not played either.
             if (this.resolution == SeldeTor.Resolution.WIDTH_480_HEIGHT_640)
             {
@@ -480,7 +473,7 @@ namespace GPSMissionWM5PPC
             // only once the popup is actually on screen.
             if (!soundPlayed)
             {
-                ClientFoundation.SoundManager.GetInstance().PlaySound("phototask.mp3");
+                SoundManager.GetInstance().PlaySound("phototask.mp3");
                 soundPlayed = true;
             }
         }
@@ -501,9 +494,9 @@ namespace GPSMissionWM5PPC
             {
                 e.Graphics.DrawImage(ArrowLeft, 35, 129);
             }
-            if (arrowRight != null)
+            if (ArrowRight != null)
             {
-                e.Graphics.DrawImage(arrowRight, 195, 129);
+                e.Graphics.DrawImage(ArrowRight, 195, 129);
             }
             if (BorderTop != null)
             {
@@ -539,9 +532,9 @@ namespace GPSMissionWM5PPC
             {
                 e.Graphics.DrawImage(ArrowLeft, 71, 258);
             }
-            if (arrowRight != null)
+            if (ArrowRight != null)
             {
-                e.Graphics.DrawImage(arrowRight, 391, 258);
+                e.Graphics.DrawImage(ArrowRight, 391, 258);
             }
             if (BorderTop != null)
             {
@@ -568,9 +561,9 @@ namespace GPSMissionWM5PPC
             // While no photo has been taken and the shown image is still a download placeholder,
             // this reloads the task image. Once a photo exists, a finished download never
             // overwrites it.
-            if (PictureFileName.Equals("") && Picture.Image != null && ClientFoundation.ImageManager.GetInstance().IsDownloadingBitmap((System.Drawing.Bitmap)Picture.Image))
+            if (PictureFileName.Equals("") && Picture.Image != null && ImageManager.GetInstance().IsDownloadingBitmap((System.Drawing.Bitmap)Picture.Image))
             {
-                Picture.Image = ClientFoundation.ImageManager.GetInstance().GetImage(PhotoTask.GetImageId());
+                Picture.Image = ImageManager.GetInstance().GetImage(PhotoTask.GetImageId());
                 Picture.Invalidate();
             }
         }

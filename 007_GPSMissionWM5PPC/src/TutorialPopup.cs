@@ -1,14 +1,8 @@
 using System;
-using System.ComponentModel;
 using System.Drawing;
-using System.Drawing.Imaging;
 using System.Windows.Forms;
 
-using ZalleRex;
 using SeldeTor;
-using AWEClientLibrary.WorldModel;
-using GPSMission;
-using GeoFramework;
 
 namespace GPSMissionWM5PPC
 {
@@ -53,7 +47,6 @@ namespace GPSMissionWM5PPC
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            SizeF AutoSize = this.AutoScaleDimensions;
 
             if (resolution == Resolution.WIDTH_480_HEIGHT_640)
             {

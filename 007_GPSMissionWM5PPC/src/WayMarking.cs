@@ -2,9 +2,7 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using Microsoft.WindowsMobile.Forms;
-using ZalleRex;
 using SeldeTor;
-using AWEClientLibrary.WorldModel;
 using GPSMission;
 
 namespace GPSMissionWM5PPC
@@ -160,17 +158,17 @@ namespace GPSMissionWM5PPC
             this.KeyboardButton.Location = new System.Drawing.Point(4, 253);
             this.KeyboardButton.Size = new System.Drawing.Size(232, 21);
             this.KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_240x320.png");
-            this.KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_pressed_240x320.png");
+            this.KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.keyboard_button_pressed_240x320.png");
             this.BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_240x320.png");
-            this.BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_pressed_240x320.png");
+            this.BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.cancel_button_pressed_240x320.png");
             this.BackButton.Location = new System.Drawing.Point(4, 275);
             this.BackButton.Size = new System.Drawing.Size(77, 21);
             this.CameraButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_240x320.png");
-            this.CameraButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_pressed_240x320.png");
+            this.CameraButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.camera_button_pressed_240x320.png");
             this.CameraButton.Location = new System.Drawing.Point(82, 275);
             this.CameraButton.Size = new System.Drawing.Size(76, 21);
             this.SendButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.drop_button_240x320.png");
-            this.SendButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.drop_button_pressed_240x320.png");
+            this.SendButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_240x320.drop_button_pressed_240x320.png");
             this.SendButton.Location = new System.Drawing.Point(159, 275);
             this.SendButton.Size = new System.Drawing.Size(77, 21);
         }
@@ -194,17 +192,17 @@ namespace GPSMissionWM5PPC
             this.KeyboardButton.Location = new System.Drawing.Point(7, 511);
             this.KeyboardButton.Size = new System.Drawing.Size(466, 40);
             this.KeyboardButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_480x640.png");
-            this.KeyboardButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_pressed_480x640.png");
+            this.KeyboardButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.keyboard_button_pressed_480x640.png");
             this.BackButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_480x640.png");
-            this.BackButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_pressed_480x640.png");
+            this.BackButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.cancel_button_pressed_480x640.png");
             this.BackButton.Location = new System.Drawing.Point(7, 553);
             this.BackButton.Size = new System.Drawing.Size(154, 40);
             this.CameraButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_480x640.png");
-            this.CameraButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_pressed_480x640.png");
+            this.CameraButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.camera_button_pressed_480x640.png");
             this.CameraButton.Location = new System.Drawing.Point(163, 553);
             this.CameraButton.Size = new System.Drawing.Size(154, 40);
             this.SendButton.DefaultImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.drop_button_480x640.png");
-            this.SendButton.pressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.drop_button_pressed_480x640.png");
+            this.SendButton.PressedImage = ResourceHelper.LoadBitmapResource("GPSMissionWM5PPC.Graphics_480x640.drop_button_pressed_480x640.png");
             this.SendButton.Location = new System.Drawing.Point(319, 553);
             this.SendButton.Size = new System.Drawing.Size(154, 40);
         }
@@ -218,12 +216,12 @@ namespace GPSMissionWM5PPC
             this.WayMarkMessage.Size = new System.Drawing.Size(419, 80);
         }
         /// <summary>
-        /// Shows the soft input panel when it reports as off, then lifts the note box above it so
+        /// Shows the soft input panel when one is available, then lifts the note box above it so
         /// the box stays visible.
         /// </summary>
         private void KeyboardButton_Click(object sender, System.EventArgs e)
         {
-            if (SIP.SipStatus() != 0)
+            if (SIP.SipStatus() != SIP.SIP_STATUS_UNAVAILABLE)
             {
                 SIP.SipShowIM(SIP.SIPF_ON);
             }
@@ -277,7 +275,7 @@ namespace GPSMissionWM5PPC
             }
             else
             {
-                this.BeginInvoke(new ShowStatusMessageDelegate(this.ShowStatusMessge), new object[] { status });
+                this.BeginInvoke(new ShowStatusMessageDelegate(this.ShowStatusMessage), new object[] { status });
             }
         }
         /// <summary>
@@ -303,7 +301,7 @@ namespace GPSMissionWM5PPC
         /// On failure the popup stays open with the inputs re-enabled, so the user can retry, and
         /// the status is shown as an error dialog.
         /// </summary>
-        private void ShowStatusMessge(Status status)
+        private void ShowStatusMessage(Status status)
         {
             this.SendButton.Enabled = true;
             this.CameraButton.Enabled = true;
@@ -335,7 +333,6 @@ namespace GPSMissionWM5PPC
             System.GC.Collect();
             System.GC.WaitForPendingFinalizers();
             CameraCaptureDialog dlg = null;
-            string timestamp = System.DateTime.Now.ToString() + ";";
             try
             {
                 dlg = new CameraCaptureDialog();
@@ -351,17 +348,13 @@ namespace GPSMissionWM5PPC
                 {
                     PictureFileName = dlg.FileName;
                 }
-                timestamp += "success";
             }
             catch (System.Exception ex)
             {
-                timestamp += "failed";
-                string spaces = "";
                 // Walks down to the innermost exception. The result is not used any further.
                 while (ex.InnerException != null)
                 {
                     ex = ex.InnerException;
-                    spaces += "  ";
                 }
                 System.GC.Collect();
                 System.GC.WaitForPendingFinalizers();
