@@ -106,7 +106,6 @@ namespace GPSMissionWM5PPC
         }
         protected override void OnPaint(System.Windows.Forms.PaintEventArgs e)
         {
-            SizeF size = this.AutoScaleDimensions;
             if (resolution == Resolution.WIDTH_480_HEIGHT_640)
             { Paint_480x640(e); }
             else if (resolution == Resolution.WIDTH_240_HEIGHT_320)

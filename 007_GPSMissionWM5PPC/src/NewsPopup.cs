@@ -321,7 +321,6 @@ namespace GPSMissionWM5PPC
                 ZalleRex.SoundManager.GetInstance().PlaySound("news.mp3");
                 soundPlayed = true;
             }
-            SizeF autoScaleSize = this.AutoScaleDimensions; 
             if (resolution == Resolution.WIDTH_480_HEIGHT_640)
             {
                 Paint_480x640(e);
