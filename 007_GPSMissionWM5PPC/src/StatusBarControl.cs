@@ -170,19 +170,16 @@ public sealed class StatusBarControl : BaseScreen
 		switch (args.Status.Type)
 		{	
 			case GPSMission.StatusType.Searching:
-						UpdateSLCDelegate usl = new UpdateSLCDelegate(UpdateSLC);
-						this.BeginInvoke(usl, new Object[] { NetworkStatusCntrl,
+						this.BeginInvoke(new UpdateSLCDelegate(UpdateSLC), new Object[] { NetworkStatusCntrl,
 								 					 		 StopLightControl.StopLightControlState.Yellow});
 						break;
 			case GPSMission.StatusType.OK:
-						UpdateSLCDelegate usl2 = new UpdateSLCDelegate(UpdateSLC);
-						this.BeginInvoke(usl2, new Object[] { NetworkStatusCntrl,
+						this.BeginInvoke(new UpdateSLCDelegate(UpdateSLC), new Object[] { NetworkStatusCntrl,
 								 					 		  StopLightControl.StopLightControlState.Green});
 						break;
 			case GPSMission.StatusType.NotConnected:
 			case GPSMission.StatusType.Error:
-						UpdateSLCDelegate usl3 = new UpdateSLCDelegate(UpdateSLC);
-						this.BeginInvoke(usl3, new Object[] { NetworkStatusCntrl,
+						this.BeginInvoke(new UpdateSLCDelegate(UpdateSLC), new Object[] { NetworkStatusCntrl,
 									 					 	  StopLightControl.StopLightControlState.Red});
 						break;
 		}
@@ -195,19 +192,16 @@ public sealed class StatusBarControl : BaseScreen
 		switch (args.Status.Type)
 		{	
 			case GPSMission.StatusType.OK:
-						UpdateSLCDelegate usl2 = new UpdateSLCDelegate(UpdateSLC);
-						this.BeginInvoke(usl2, new Object[] { GPSStatusCntrl,
+						this.BeginInvoke(new UpdateSLCDelegate(UpdateSLC), new Object[] { GPSStatusCntrl,
 								 					 		  StopLightControl.StopLightControlState.Green});
 						break;
 			case GPSMission.StatusType.Searching:
-						UpdateSLCDelegate usl = new UpdateSLCDelegate(UpdateSLC);
-						this.BeginInvoke(usl, new Object[] { GPSStatusCntrl,
+						this.BeginInvoke(new UpdateSLCDelegate(UpdateSLC), new Object[] { GPSStatusCntrl,
 								 					 		 StopLightControl.StopLightControlState.Yellow});
 						break;
 			case GPSMission.StatusType.NotConnected:
 			case GPSMission.StatusType.Error:
-						UpdateSLCDelegate usl3 = new UpdateSLCDelegate(UpdateSLC);
-						this.BeginInvoke(usl3, new Object[] { GPSStatusCntrl,
+						this.BeginInvoke(new UpdateSLCDelegate(UpdateSLC), new Object[] { GPSStatusCntrl,
 									 					 	  StopLightControl.StopLightControlState.Red});
 						break;
 		}
