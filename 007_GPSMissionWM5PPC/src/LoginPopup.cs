@@ -46,7 +46,7 @@ namespace GPSMissionWM5PPC
 
 		Resolution resolution;
 
-		private System.Diagnostics.Process webBrwoserProc;
+		private System.Diagnostics.Process webBrowserProc;
 
 		/// <summary>
 		/// Different than in PocketPC because the Popup is higher (menu removed)
@@ -336,7 +336,7 @@ namespace GPSMissionWM5PPC
 		private void AGBButton_Click(object sender, EventArgs e)
 		{
 			AGBClicked = true;
-			webBrwoserProc = System.Diagnostics.Process.Start("iexplore.exe", "http://www.terms-host.example/tos.htm");
+			webBrowserProc = System.Diagnostics.Process.Start("iexplore.exe", "http://www.terms-host.example/tos.htm");
 		}
 
 		private void SwitchToRegistration()
@@ -429,13 +429,13 @@ namespace GPSMissionWM5PPC
 				if (AGBClicked)
 				{
 					/// BEGIN OBFUSCATION FOR ANTICHEATING TECHNIQUES
-					if (webBrwoserProc != null)
+					if (webBrowserProc != null)
 					{
-						if (!webBrwoserProc.HasExited)
+						if (!webBrowserProc.HasExited)
 						{
-							webBrwoserProc.Kill();
-							webBrwoserProc.Dispose();
-							webBrwoserProc = null;
+							webBrowserProc.Kill();
+							webBrowserProc.Dispose();
+							webBrowserProc = null;
 						}
 					}
 					if (Email.Text == "Email")

@@ -26,45 +26,45 @@ namespace GPSMissionWM5PPC
 		/// <summary>
 		/// Creates a nice name.
 		/// </summary>
-		/// <param name="lo">A world object for which a description is to be generated.</param>
-		public NiceNamer(ILocatable lo)
+		/// <param name="locatable">A world object for which a description is to be generated.</param>
+		public NiceNamer(ILocatable locatable)
 		{
-			target = lo;
+			target = locatable;
 
-			if(lo == null)
+			if(locatable == null)
 			{
 				SetBothLines("---", "no selection");
 				return;
 			}
-			else if(lo.GetTypeInfo() == ILocatable.LocatableType.WorldObject) // the object is some arbitrary world object
+			else if(locatable.GetTypeInfo() == ILocatable.LocatableType.WorldObject) // the object is some arbitrary world object
 			{
-				WorldObject WObj = (WorldObject) lo;
+				WorldObject worldObject = (WorldObject) locatable;
 
 
-        if(WObj.GetItemType().HasType(TypeSystem.GetWOType("QUESTENTRY")))
+        if(worldObject.GetItemType().HasType(TypeSystem.GetWOType("QUESTENTRY")))
           SetHeadlineAsName("Mission entry point.");
 
-        else if(WObj.GetItemType().HasType(TypeSystem.GetWOType(TypeSystem.GOLD_ID)))  // a gold heap
+        else if(worldObject.GetItemType().HasType(TypeSystem.GetWOType(TypeSystem.GOLD_ID)))  // a gold heap
 					SetHeadlineAsName("A heap of gold.");
 				
-        else if(WObj.GetItemType().HasType(TypeSystem.GetWOType("PC")))	// a player
+        else if(worldObject.GetItemType().HasType(TypeSystem.GetWOType("PC")))	// a player
 					SetHeadlineAsName("Another player.");
 
-        else if(WObj.GetItemType().HasType(TypeSystem.GetWOType("PHOTOTASK")))	// a photo task
+        else if(worldObject.GetItemType().HasType(TypeSystem.GetWOType("PHOTOTASK")))	// a photo task
 					SetBothLines("Photo spot", "Take a photo here.");    
         
         else	// some other wo
-					SetHeadlineAsName(WObj.GetItemType().ToString());
+					SetHeadlineAsName(worldObject.GetItemType().ToString());
         
 			}
 
 			// Quest messages and airnotes are also cast to MessageModel here, so
 			// they must be MessageModel instances.
-			if(lo.GetTypeInfo() == ILocatable.LocatableType.Message ||
-				 lo.GetTypeInfo() == ILocatable.LocatableType.QuestMessage ||
-				 lo.GetTypeInfo() == ILocatable.LocatableType.Airnote ) // the world object is a waymark or a checkpoint
+			if(locatable.GetTypeInfo() == ILocatable.LocatableType.Message ||
+				 locatable.GetTypeInfo() == ILocatable.LocatableType.QuestMessage ||
+				 locatable.GetTypeInfo() == ILocatable.LocatableType.Airnote ) // the world object is a waymark or a checkpoint
 			{
-				MessageModel messageModel = (MessageModel) lo;
+				MessageModel messageModel = (MessageModel) locatable;
         
 				// checkpoint symbols
 				if(messageModel.Type == MessageModel.MessageType.RIDDLE_LOC) {

@@ -41,7 +41,7 @@ namespace GPSMissionWM5PPC
                 {
                     components.Dispose();
                 }
-                ia.Dispose();
+                imageAttributes.Dispose();
             }
             base.Dispose( disposing );
         }
@@ -61,7 +61,7 @@ namespace GPSMissionWM5PPC
         }
         #endregion
 
-        System.Drawing.Imaging.ImageAttributes ia = new ImageAttributes();
+        System.Drawing.Imaging.ImageAttributes imageAttributes = new ImageAttributes();
         
         /// <summary>
         /// Fields are stored before Layout runs because the layout methods pick bitmaps from Failed
@@ -98,9 +98,9 @@ namespace GPSMissionWM5PPC
             // Loads bitmaps and places controls for the given resolution via Layout_240x320 or
             // Layout_480x640.
             Layout(res);
-            // Pixels of the global transparent colour would be keyed out by ia, but no DrawImage
-            // call here passes ia.
-            this.ia.SetColorKey(SeldeTor.GlobalDrawingObjects.globalTransparentColor, SeldeTor.GlobalDrawingObjects.globalTransparentColor);
+            // Pixels of the global transparent colour would be keyed out by imageAttributes, but no
+            // DrawImage call here passes them.
+            this.imageAttributes.SetColorKey(SeldeTor.GlobalDrawingObjects.globalTransparentColor, SeldeTor.GlobalDrawingObjects.globalTransparentColor);
 
             ResumeLayout();
         }
@@ -191,7 +191,6 @@ namespace GPSMissionWM5PPC
         /// </summary>
         protected override void OnPaint(System.Windows.Forms.PaintEventArgs e)
         {
-            SizeF autoScaleSize = this.AutoScaleDimensions; 
             if (resolution == Resolution.WIDTH_480_HEIGHT_640)
             {
                 Paint_480x640(e);
