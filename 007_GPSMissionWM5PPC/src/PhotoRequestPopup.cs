@@ -247,12 +247,6 @@ namespace GPSMissionWM5PPC
             }
             catch (Exception e)
             {
-                // This walks to the innermost exception, which is not used afterwards.
-                while (e.InnerException != null)
-                {
-                    e = e.InnerException;
-                }
-                
                 GC.Collect();
                 GC.WaitForPendingFinalizers();
                 // If the capture dialog throws, Camera.OpenBuildInCamera is tried instead. Its

@@ -351,11 +351,6 @@ namespace GPSMissionWM5PPC
             }
             catch (System.Exception ex)
             {
-                // Walks down to the innermost exception. The result is not used any further.
-                while (ex.InnerException != null)
-                {
-                    ex = ex.InnerException;
-                }
                 System.GC.Collect();
                 System.GC.WaitForPendingFinalizers();
                 Camera cam = new Camera();
